@@ -146,9 +146,9 @@ Public Class Inactive
                 If oItem.Checked = True Then
                     'check the item type
                     If oItem.SubItems(1).Text = "Project" Then
-                        dataClass.UnArchiveItem(BriveNor.BriveNorData.ObjectType.Projects, oItem.Text)
+                        dataClass.UnArchiveItem(BriveNor.BriveNorData.ObjectType.Project, oItem.Text)
                     Else
-                        dataClass.UnArchiveItem(BriveNor.BriveNorData.ObjectType.Clients, oItem.Text)
+                        dataClass.UnArchiveItem(BriveNor.BriveNorData.ObjectType.Client, oItem.Text)
                     End If
                 End If
             Next

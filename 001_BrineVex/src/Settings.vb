@@ -53,11 +53,11 @@ Public Class settings
         Select Case cmbHoursFormat.Text
 
             Case "Decimal (e.g. 1.5)"
-                BriveNorData.DataManager.Settings.DurationFormat = BriveNorData.TimeDisplayOptions.DecimalHours
+                BriveNorData.DataManager.Settings.DurationFormat = BriveNorData.TimeDisplayOptions.DecimalDisplay
             Case "Minutes (e.g. 90)"
-                BriveNorData.DataManager.Settings.DurationFormat = BriveNorData.TimeDisplayOptions.Minutes
+                BriveNorData.DataManager.Settings.DurationFormat = BriveNorData.TimeDisplayOptions.MinutesDisplay
             Case Else
-                BriveNorData.DataManager.Settings.DurationFormat = BriveNorData.TimeDisplayOptions.Standard
+                BriveNorData.DataManager.Settings.DurationFormat = BriveNorData.TimeDisplayOptions.TimeDisplay
         End Select
 
         pgbSettings.Value = pgbSettings.Value + 1

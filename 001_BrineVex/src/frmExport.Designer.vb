@@ -75,14 +75,14 @@ Partial Class frmExport
         Me.m_StartPicker.BackColor = System.Drawing.SystemColors.Window
         Me.m_StartPicker.ForeColor = System.Drawing.SystemColors.WindowText
         Me.m_StartPicker.Format = BrineVex.DateTimePickerControl.DateTimePickerFormat.[Short]
-        Me.m_StartPicker.Value = New System.DateTime(Year(dtSince), Month(dtSince), Day(dtSince))
+        Me.m_StartPicker.Value = New System.DateTime(Year(dtSince), Month(dtSince), DateAndTime.Day(dtSince))
         Me.m_StartPicker.Font = New System.Drawing.Font("tahoma", 8, FontStyle.Regular)
 
         m_EndPicker = New BrineVex.DateTimePickerControl.DateTimePicker
         Me.m_EndPicker.BackColor = System.Drawing.SystemColors.Window
         Me.m_EndPicker.ForeColor = System.Drawing.SystemColors.WindowText
         Me.m_EndPicker.Format = BrineVex.DateTimePickerControl.DateTimePickerFormat.[Short]
-        Me.m_EndPicker.Value = New System.DateTime(Year(Now), Month(Now), Day(Now))
+        Me.m_EndPicker.Value = New System.DateTime(Year(Now), Month(Now), DateAndTime.Day(Now))
         Me.m_EndPicker.Font = New System.Drawing.Font("Tahoma", 8, FontStyle.Regular)
 
         Me.cmbProjectList.Enabled = False

@@ -101,15 +101,15 @@ Public Class frmJobDetails
   jobDetails.Description = Me.txtDescription.Text
   jobDetails.StartTime = vTime.StartTime
   Select Case Me.cmbStatus.Text
-   Case "Completed" : jobDetails.JobStatus = BriveNor.BriveNorData.JobStatus.Complete
-   Case "In Progress" : jobDetails.JobStatus = BriveNor.BriveNorData.JobStatus.Running
+   Case "Completed" : jobDetails.JobStatus = BriveNor.BriveNorData.JobStatus.Completed
+   Case "In Progress" : jobDetails.JobStatus = BriveNor.BriveNorData.JobStatus.InProgress
    Case "Paused" : jobDetails.JobStatus = BriveNor.BriveNorData.JobStatus.Paused
    ' Any status text that is not one of the three items keeps the job's current status.
    Case Else : jobDetails.JobStatus = jobDetails.JobStatus
   End Select
   ' A running job has no finish yet, so its end time is cleared and its duration is zero whatever
   ' the time boxes show.
-  If jobDetails.JobStatus = BriveNor.BriveNorData.JobStatus.Running Then
+  If jobDetails.JobStatus = BriveNor.BriveNorData.JobStatus.InProgress Then
    jobDetails.EndTime = Nothing
    jobDetails.Duration = 0
   Else
@@ -165,7 +165,7 @@ Public Class frmJobDetails
   LastNode = LastNode.Nodes.Add(sDescription)
 
   Select Case jobDetails.JobStatus
-   Case BriveNor.BriveNorData.JobStatus.Running
+   Case BriveNor.BriveNorData.JobStatus.InProgress
     LastNode.ImageIndex = 6
     LastNode.SelectedImageIndex = 6
     Exit Select
@@ -185,16 +185,16 @@ Public Class frmJobDetails
    Me.m_EndDate.Visible = True
    Me.m_EndDate.Font = myFont
    ' Only the date goes into the picker. The hour and minute go into the time box.
-   Me.m_StartDate.Value = New Date(Year(jobDetails.StartTime), Month(jobDetails.StartTime), Day(jobDetails.StartTime))
+   Me.m_StartDate.Value = New Date(Year(jobDetails.StartTime), Month(jobDetails.StartTime), DateAndTime.Day(jobDetails.StartTime))
   Me.tbStartTime.Time = New TimeBoxControl.Time(jobDetails.StartTime.Hour, jobDetails.StartTime.Minute)
   Me.tbStartTime.MinuteIncrement = BriveNor.BriveNorData.DataManager.Settings.DefaultTimeBlockSize
-  If jobDetails.JobStatus = BriveNor.BriveNorData.JobStatus.Running Then
+  If jobDetails.JobStatus = BriveNor.BriveNorData.JobStatus.InProgress Then
    ' A running job has no finish, so the finish fields show the current date and time.
    Me.m_EndDate.Value = New Date(Now.Year, Now.Month, Now.Day)
    Me.tbEndTime.Time = New TimeBoxControl.Time(Now.Hour, Now.Minute)
 
   Else
-   Me.m_EndDate.Value = New Date(Year(jobDetails.EndTime), Month(jobDetails.EndTime), Day(jobDetails.EndTime))
+   Me.m_EndDate.Value = New Date(Year(jobDetails.EndTime), Month(jobDetails.EndTime), DateAndTime.Day(jobDetails.EndTime))
    Me.tbEndTime.Time = New TimeBoxControl.Time(jobDetails.EndTime.Hour, jobDetails.EndTime.Minute)
   End If
   Me.tbEndTime.MinuteIncrement = BriveNor.BriveNorData.DataManager.Settings.DefaultTimeBlockSize
@@ -207,7 +207,7 @@ Public Class frmJobDetails
    Case Else : Me.cmbChargable.Text = "Not Chargable"
   End Select
   ' Running is mapped by hand because its enum name does not match the "In Progress" item.
-  If jobDetails.JobStatus = BriveNor.BriveNorData.JobStatus.Running Then
+  If jobDetails.JobStatus = BriveNor.BriveNorData.JobStatus.InProgress Then
    Me.cmbStatus.Text = "In Progress"
   Else
    Me.cmbStatus.Text = jobDetails.JobStatus.ToString
@@ -260,7 +260,7 @@ Public Class frmJobDetails
    Case "In Progress"
     ' This asks for confirmation only when the job is not already running and its start date is
     ' not today.
-    If (jobDetails.JobStatus <> BriveNor.BriveNorData.JobStatus.Running) And (DateDiff(DateInterval.Day, Date.Today, Me.m_StartDate.Value.Date) <> 0) Then
+    If (jobDetails.JobStatus <> BriveNor.BriveNorData.JobStatus.InProgress) And (DateDiff(DateInterval.Day, Date.Today, Me.m_StartDate.Value.Date) <> 0) Then
      If MsgBox("This job was not started today.  Are you sure you want it to be in progress?  Selecting No will cancel changes.", MsgBoxStyle.YesNo, "Job in progress") = MsgBoxResult.No Then
       Me.cmbStatus.Text = jobDetails.JobStatus.ToString
       Exit Sub
@@ -269,7 +269,7 @@ Public Class frmJobDetails
     ' The limit only blocks a job that is not already running. A running job passes through
     ' without being added to the running list again.
     If BriveNor.BriveNorData.RunningJobs.Count >= BriveNor.BriveNorData.DataManager.Settings.MaxConcurrentTimedJobs Then
-     If jobDetails.JobStatus <> BriveNor.BriveNorData.JobStatus.Running Then
+     If jobDetails.JobStatus <> BriveNor.BriveNorData.JobStatus.InProgress Then
       MsgBox("You can only have " & CStr(BriveNor.BriveNorData.DataManager.Settings.MaxConcurrentTimedJobs) & " job in progress at one time.  There is already " & CStr(BriveNor.BriveNorData.DataManager.Settings.MaxConcurrentTimedJobs) & " jobs in progress.  Please stop one of these before setting this job in progress", MsgBoxStyle.OkOnly + MsgBoxStyle.Exclamation, "Max Jobs already reached!")
       Me.cmbStatus.Text = jobDetails.JobStatus.ToString
       Exit Sub

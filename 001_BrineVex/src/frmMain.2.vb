@@ -20,7 +20,7 @@ Partial Public Class frmMain
     ''' <summary>
     ''' This is shared by every frmMain, so closing any form closes the one database.
     ''' </summary>
-    Public Shared BClass As BriveNorData
+    Public Shared BClass As New BriveNorData
     Private WithEvents m_JobDatePicker As BrineVex.DateTimePickerControl.DateTimePicker
 
     Friend WithEvents InputPanel1 As Microsoft.WindowsCE.Forms.InputPanel
@@ -54,17 +54,17 @@ Partial Public Class frmMain
         iWeek = DatePart(DateInterval.Minute, JobDetails.StartTime, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)
 
         ' The picker takes only the calendar date. Times of day go to the time boxes below.
-        Me.m_JobDatePicker.Value = New Date(Year(JobDetails.StartTime), Month(JobDetails.StartTime), Day(JobDetails.StartTime))
+        Me.m_JobDatePicker.Value = New Date(Year(JobDetails.StartTime), Month(JobDetails.StartTime), DateAndTime.Day(JobDetails.StartTime))
 
         If DatePart(DateInterval.Minute, JobDetails.StartTime, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1) < 10 Then
             iWeek = DatePart(DateInterval.Minute, JobDetails.StartTime, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)
         End If
 
         'Set the time and duration boxes
-        If DataManager.Settings.EntryMethod = TimeEntryMode.OpenClose Then
+        If DataManager.Settings.EntryMethod = TimeEntryMode.FullTimer Then
             Me.tbStartTime.Time = New TimeBoxControl.Time(JobDetails.StartTime.Hour, JobDetails.StartTime.Minute)
             ' Only stopped or paused jobs have an end time worth showing.
-            If JobDetails.JobStatus = JobStatus.Stopped Or JobDetails.JobStatus = JobStatus.Paused Then
+            If JobDetails.JobStatus = JobStatus.Completed Or JobDetails.JobStatus = JobStatus.Paused Then
                 Me.tbEndTime.Time = New TimeBoxControl.Time(JobDetails.EndTime.Hour, JobDetails.EndTime.Minute)
             Else
                 Me.tbStartTime.Time = New TimeBoxControl.Time(JobDetails.StartTime.Hour, JobDetails.StartTime.Minute)
@@ -92,7 +92,7 @@ Partial Public Class frmMain
         End If
     End Sub
 
-    Private Sub frmMain_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs)
+    Private Sub frmMain_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles MyBase.Closing
         '--------------------------------------------
         '
         '  This subroutine occurrs when the
@@ -199,12 +199,12 @@ Partial Public Class frmMain
         '  it locally.
         '
         '--------------------------------------------
-        If BClass.GetObjectType(tvClients.SelectedNode.Tag) = ObjectType.TempNode Then
+        If BClass.GetObjectType(tvClients.SelectedNode.Tag) = ObjectType.Job Then
             ParentInfo = New TreeParentInfo
             JobDetails = CType(tvClients.SelectedNode.Tag, JobDetails)
             ParentInfo.ItemID = JobDetails.JobID
             ParentInfo.Description = JobDetails.Description
-            ParentInfo.ItemType = ObjectType.TempNode
+            ParentInfo.ItemType = ObjectType.Job
         Else
             ParentInfo = CType(tvClients.SelectedNode.Tag, TreeParentInfo)
         End If
@@ -232,7 +232,7 @@ Partial Public Class frmMain
         'Get the selected node's Job Note
         'If the selected node is a temporary node, create a JobDetails
         'variable with the description passed to that structure.
-        If BClass.GetObjectType(tvClients.SelectedNode.Tag) = ObjectType.TempNode Then
+        If BClass.GetObjectType(tvClients.SelectedNode.Tag) = ObjectType.Job Then
             j = CType(tvClients.SelectedNode.Tag, JobDetails)
         End If
 
@@ -243,7 +243,7 @@ Partial Public Class frmMain
             ' The second date passed to ValidateTimes is the end date. An Update in Open/Close
             ' mode keeps the job's stored end date, Stop uses today, and every other case uses the
             ' picker date for both.
-            If cmdStartStop.Text = "Update" And DataManager.Settings.EntryMethod = TimeEntryMode.OpenClose Then
+            If cmdStartStop.Text = "Update" And DataManager.Settings.EntryMethod = TimeEntryMode.FullTimer Then
                 TimeData = BClass.ValidateTimes(Me.m_JobDatePicker.Value, CDate(j.EndTime.ToShortDateString), _
                                                     Me.tbStartTime.Time.Hours, Me.tbStartTime.Time.Minutes, _
                                                     Me.tbEndTime.Time.Hours, Me.tbEndTime.Time.Minutes, _
@@ -351,7 +351,7 @@ Partial Public Class frmMain
 
                 ' In ClockStamped mode nothing is written here. The node text is still rebuilt
                 ' from the stored job with the entered duration and rest.
-                If DataManager.Settings.EntryMethod = TimeEntryMode.ClockStamped Then
+                If DataManager.Settings.EntryMethod = TimeEntryMode.BlockPunch Then
                 Else
                     BClass.UpdateJob(JobID, strStartTime, strEndTime, JobDesc, strDuration, strRestTime, 0)
                     pgbMain.Value += 2
@@ -384,7 +384,7 @@ Partial Public Class frmMain
                     ' The default Date value stands for "no end time yet" on a running job.
                     .EndTime = CDate(Nothing)
                     .Rest = 0
-                    .JobStatus = JobStatus.Running
+                    .JobStatus = JobStatus.InProgress
                 End With
 
                 pgbMain.Value += 1
@@ -404,7 +404,7 @@ Partial Public Class frmMain
 
                         'Write the completed task data to the database
                         With tmpDetails
-                            .JobStatus = JobStatus.Stopped
+                            .JobStatus = JobStatus.Completed
                             .Duration = strDuration
                             .EndTime = strEndTime
                             .Rest = strRestTime
@@ -540,11 +540,11 @@ Partial Public Class frmMain
         Dim tf As TimeFormat
 
         Select Case itemType
-            Case ObjectType.Description
+            Case ObjectType.Client
                 'Description
                 lblSummary.Text = ""
 
-            Case ObjectType.JobTask
+            Case ObjectType.Project
                 'JobTask
 
                 'First seach for and add the rest time for all the main tasks
@@ -557,7 +557,7 @@ Partial Public Class frmMain
 
                     'Get the total rest time associated with THIS subtask
                     For j = 0 To drSubtask.Length - 1
-                        If drSubtask(j)("JobStatus") = JobStatus.Running Then
+                        If drSubtask(j)("JobStatus") = JobStatus.InProgress Then
                             'if the job is running, calculate the time up to now and remove the subsequent rest time
                             Duration += DateDiff(DateInterval.Minute, fromSQLDate(drSubtask(j)("StartTime")), Now) - drSubtask(j)("Rest")
                         Else
@@ -570,7 +570,7 @@ Partial Public Class frmMain
                 dr = DataManager.dsJobData.Tables("Jobs").Select("parenttype=1 and parentid='" & ItemID.ToString & "'")
 
                 For j = 0 To dr.Length - 1
-                    If dr(j)("JobStatus") = JobStatus.Running Then
+                    If dr(j)("JobStatus") = JobStatus.InProgress Then
                         'if the job is running, calculate the time up to now and remove the subsequent rest time
                         Duration += DateDiff(DateInterval.Minute, fromSQLDate(dr(j)("StartTime")), Now) - dr(j)("Rest")
                     Else
@@ -587,7 +587,7 @@ Partial Public Class frmMain
                     lblSummary.Text = tf.FormatedDuration & " " & tf.FormatString & " in current file"
                 End If
 
-            Case ObjectType.TaskGroup
+            Case ObjectType.Task
                 'Groups
 
                 'first get all the tasks associated with the group
@@ -595,7 +595,7 @@ Partial Public Class frmMain
 
                 'Add JobTask totals
                 For j = 0 To dr.Length - 1
-                    If dr(j)("JobStatus") = JobStatus.Running Then
+                    If dr(j)("JobStatus") = JobStatus.InProgress Then
                         'if the job is running, calculate the time up to now and remove the subsequent rest time
                         Duration += DateDiff(DateInterval.Minute, fromSQLDate(dr(j)("StartTime")), Now) - dr(j)("Rest")
                     Else

@@ -22,10 +22,10 @@ Partial Public Class frmMain
         cmbDescription.SelectedItem = ""
 
         ' Rounded down, so a new timer never starts later than the current minute.
-        curTimeOut = RoundDateTime(Now, RoundingDirection.Down)
+        curTimeOut = BClass.RoundDateTime(Now, RoundingDirection.Backwards)
 
         ' DateSerial drops the time of day, leaving today's date at midnight.
-        m_JobDatePicker.Value = DateSerial(Year(Now), Month(Now), Day(Now))
+        m_JobDatePicker.Value = DateSerial(Year(Now), Month(Now), DateAndTime.Day(Now))
 
         If DataManager.Settings.DescriptionUseCombo = True Then
             cmbDescription.Visible = True
@@ -55,7 +55,7 @@ Partial Public Class frmMain
 
 
         'reset times
-        If DataManager.Settings.EntryMethod = TimeEntryMode.x_DataEntry Then
+        If DataManager.Settings.EntryMethod = TimeEntryMode.Durations Then
             txtDuration.Text = ""
         Else
             tbStartTime.Time = New TimeBoxControl.Time(curTimeOut.HourAfterRounding, curTimeOut.MinsAfterRounding)
@@ -68,25 +68,25 @@ Partial Public Class frmMain
             mnuEditItem2.Enabled = True
 
             Dim objType As ObjectType
-            objType = GetObjectType(tvClients.SelectedNode.Tag)
+            objType = BClass.GetObjectType(tvClients.SelectedNode.Tag)
 
             ' Only client, project and task nodes carry a TreeParentInfo tag. Jobs (-1) and
             ' favourites carry something else, so casting them would fail.
-            If objType <> -1 And objType <> ObjectType.x_Favourites Then
+            If objType <> -1 And objType <> ObjectType.NotSelected Then
                 treeinfo = CType(tvClients.SelectedNode.Tag, TreeParentInfo)
             End If
 
             ' Client and favourites nodes are skipped, so Parent is only read for projects, tasks
             ' and jobs.
-            If objType <> ObjectType.x_Client And objType <> ObjectType.x_Favourites Then
+            If objType <> ObjectType.Client And objType <> ObjectType.NotSelected Then
                 parentinfo = CType(tvClients.SelectedNode.Parent.Tag, TreeParentInfo)
             End If
 
             ' Only projects and tasks keep the context menu's new/copy/archive items. Every other
             ' type, and any failure reading the tag, disables them.
             Try
-                Select Case GetObjectType(tvClients.SelectedNode.Tag)
-                    Case ObjectType.x_Project, ObjectType.x_Task
+                Select Case BClass.GetObjectType(tvClients.SelectedNode.Tag)
+                    Case ObjectType.Project, ObjectType.Task
                     Case Else
                         mnuNewProject.Enabled = False
                         mnuNewTask.Enabled = False
@@ -105,8 +105,8 @@ Partial Public Class frmMain
             End Try
 
             Select Case objType
-                Case ObjectType.x_Client
-                    If DataManager.Settings.EntryMethod = TimeEntryMode.x_DataEntry Then
+                Case ObjectType.Client
+                    If DataManager.Settings.EntryMethod = TimeEntryMode.Durations Then
                         'reset the text 
                         txtDuration.Text = ""
                     End If
@@ -121,8 +121,8 @@ Partial Public Class frmMain
                     mnuCopyItem2.Enabled = False
 
                     ' A client can only take a pasted project.
-                    If CopyObject.copyStatus = CopyStatusEnum.x_CopyFound Then
-                        If CopyObject.dataType = ObjectType.x_Project Then
+                    If CopyObject.copyStatus = CopyStatusEnum.Available Then
+                        If CopyObject.dataType = ObjectType.Project Then
                             mnuPaste2.Enabled = True
                         Else
                             mnuPaste2.Enabled = False
@@ -132,10 +132,10 @@ Partial Public Class frmMain
                     End If
                     mnuArchive2.Enabled = True
 
-                Case ObjectType.x_Project
+                Case ObjectType.Project
                     mnuNewTask2.Enabled = True
 
-                    If DataManager.Settings.EntryMethod = TimeEntryMode.x_DataEntry Then
+                    If DataManager.Settings.EntryMethod = TimeEntryMode.Durations Then
                         'reset the text 
                         txtDuration.Text = ""
                     Else
@@ -152,9 +152,9 @@ Partial Public Class frmMain
                     mnuCopyItem2.Enabled = True
                     mnuArchive2.Enabled = True
 
-                    If CopyObject.copyStatus = CopyStatusEnum.x_CopyFound Then
+                    If CopyObject.copyStatus = CopyStatusEnum.Available Then
                         ' A project can take a pasted task or a job (-1).
-                        If CopyObject.dataType = ObjectType.x_Task Or CopyObject.dataType = -1 Then
+                        If CopyObject.dataType = ObjectType.Task Or CopyObject.dataType = -1 Then
                             mnuPaste2.Enabled = True
                         Else
                             mnuPaste2.Enabled = False
@@ -169,11 +169,11 @@ Partial Public Class frmMain
                     End If
 
 
-                Case ObjectType.x_Task
+                Case ObjectType.Task
 
                     mnuArchive.Enabled = False
                     mnuArchive2.Enabled = False
-                    If DataManager.Settings.EntryMethod = TimeEntryMode.x_DataEntry Then
+                    If DataManager.Settings.EntryMethod = TimeEntryMode.Durations Then
                         'reset the text 
                         txtDuration.Text = ""
                     Else
@@ -190,7 +190,7 @@ Partial Public Class frmMain
 
                     mnuArchive2.Enabled = False
 
-                    If CopyObject.copyStatus = CopyStatusEnum.x_CopyFound Then
+                    If CopyObject.copyStatus = CopyStatusEnum.Available Then
                         ' A task can only take a pasted job.
                         If CopyObject.dataType = -1 Then
                             mnuPaste2.Enabled = True
@@ -250,7 +250,7 @@ Partial Public Class frmMain
 
             Dim objType As ObjectType
 
-            objType = GetObjectType(tvClients.SelectedNode.Tag)
+            objType = BClass.GetObjectType(tvClients.SelectedNode.Tag)
 
             ' Only non-job nodes are cast to TreeParentInfo. Jobs are read as JobDetails in Case
             ' Else.
@@ -259,16 +259,16 @@ Partial Public Class frmMain
             End If
 
             Select Case objType
-                Case ObjectType.x_Client
-                    DeleteClient(treeinfo.ItemID)
+                Case ObjectType.Client
+                    BClass.DeleteClient(treeinfo.ItemID)
                     DataManager.WriteProjectFile()
 
-                Case ObjectType.x_Project
-                    DeleteProject(treeinfo.ItemID)
+                Case ObjectType.Project
+                    BClass.DeleteProject(treeinfo.ItemID)
                     DataManager.WriteProjectFile()
 
-                Case ObjectType.x_Task
-                    DeleteTask(treeinfo.ItemID)
+                Case ObjectType.Task
+                    BClass.DeleteTask(treeinfo.ItemID)
                     DataManager.WriteProjectFile()
 
                 Case Else
@@ -276,7 +276,7 @@ Partial Public Class frmMain
                     Dim jobinfo As JobDetails
                     jobinfo = CType(tvClients.SelectedNode.Tag, JobDetails)
                     jobid = jobinfo.JobID
-                    DeleteJob(jobid)
+                    BClass.DeleteJob(jobid)
                     DataManager.WriteJobFile()
             End Select
 
@@ -292,7 +292,7 @@ Partial Public Class frmMain
 
         If RunningJobs.Count = 0 Then    'no running jobs
             'if set to just a one timer, disable the stop button
-            If DataManager.Settings.EntryMethod = TimeEntryMode.x_DataEntry Then
+            If DataManager.Settings.EntryMethod = TimeEntryMode.Durations Then
                 cmdEnterDuration.Enabled = False
                 cmdEnterDuration.Text = "Enter"
             Else
@@ -314,7 +314,7 @@ Partial Public Class frmMain
 
                 Dim objType As ObjectType
 
-                objType = GetObjectType(tvClients.SelectedNode.Tag)
+                objType = BClass.GetObjectType(tvClients.SelectedNode.Tag)
                 ' GetObjectType returns -1 for job nodes, whose tag is JobDetails and not
                 ' TreeParentInfo.
                 If objType <> -1 Then
@@ -324,24 +324,24 @@ Partial Public Class frmMain
                 End If
 
                 Select Case objType
-                    Case ObjectType.x_Client
+                    Case ObjectType.Client
                         mnuNewProject2.Enabled = True
                         mnuNewTask2.Enabled = False
 
-                    Case ObjectType.x_Project
+                    Case ObjectType.Project
                         mnuNewProject2.Enabled = False
                         mnuNewTask2.Enabled = True
 
                         ctxTasks.MenuItems.Add(mnuProjectReport)
-                        If DataManager.Settings.EntryMethod = TimeEntryMode.x_DataEntry Then
+                        If DataManager.Settings.EntryMethod = TimeEntryMode.Durations Then
                             cmdEnterDuration.Enabled = True
                             cmdEnterDuration.Text = "Enter"
                         Else
                             cmdStartStop.Enabled = True
                             cmdPause.Enabled = False
                         End If
-                    Case ObjectType.x_Task
-                        If DataManager.Settings.EntryMethod = TimeEntryMode.x_DataEntry Then
+                    Case ObjectType.Task
+                        If DataManager.Settings.EntryMethod = TimeEntryMode.Durations Then
                             cmdEnterDuration.Enabled = True
                             cmdEnterDuration.Text = "Enter"
                         Else
@@ -351,7 +351,7 @@ Partial Public Class frmMain
                     'job
                     Case Else
                         Select Case DataManager.Settings.EntryMethod
-                            Case TimeEntryMode.x_DataEntry
+                            Case TimeEntryMode.Durations
                                 cmdEnterDuration.Text = "Update"
                                 cmdEnterDuration.Enabled = True
                             Case Else
@@ -368,7 +368,7 @@ Partial Public Class frmMain
                                         Else
                                             cmdPause.Enabled = False
                                         End If
-                                    Case JobStatus.Running
+                                    Case JobStatus.InProgress
                                         cmdStartStop.Text = "Stop"
                                         cmdStartStop.Enabled = True
                                         cmdPause.Text = "Pause"
@@ -387,19 +387,19 @@ Partial Public Class frmMain
             ' MaxConcurrentTimedJobs.
             mnuFindRunningJob.Enabled = True
             'if nothing selected, or favourites, no timer or standard
-            If IsNothing(tvClients.SelectedNode) And DataManager.Settings.EntryMethod = TimeEntryMode.x_TimedEntry Then
+            If IsNothing(tvClients.SelectedNode) And DataManager.Settings.EntryMethod = TimeEntryMode.FullTimer Then
                 cmdStartStop.Enabled = False
                 cmdPause.Enabled = False
             Else
-                Select Case GetObjectType(tvClients.SelectedNode.Tag)
+                Select Case BClass.GetObjectType(tvClients.SelectedNode.Tag)
                     Case -1
                         Dim jobinfo As JobDetails
                         jobinfo = CType(tvClients.SelectedNode.Tag, JobDetails)
 
                         'can only pause one job at a time so check if within the limit
                         Select Case jobinfo.JobStatus
-                            Case JobStatus.Running
-                                If DataManager.Settings.EntryMethod = TimeEntryMode.x_DataEntry Then
+                            Case JobStatus.InProgress
+                                If DataManager.Settings.EntryMethod = TimeEntryMode.Durations Then
                                     ' The timer for this job can only be stopped in timed mode, so
                                     ' the message appears each time this runs while such a job is
                                     ' selected in data-entry mode.
@@ -413,7 +413,7 @@ Partial Public Class frmMain
                                 End If
 
                             Case JobStatus.Paused
-                                If DataManager.Settings.EntryMethod = TimeEntryMode.x_DataEntry Then
+                                If DataManager.Settings.EntryMethod = TimeEntryMode.Durations Then
                                     MsgBox("BriveNor has detected there is a job paused in full timer mode.  To stop the job switch to full timer mode", MsgBoxStyle.Information, "Job in progress")
                                     cmdEnterDuration.Enabled = True
                                 Else
@@ -428,7 +428,7 @@ Partial Public Class frmMain
                                 End If
                             Case Else   'stopped
 
-                                If DataManager.Settings.EntryMethod = TimeEntryMode.x_DataEntry Then
+                                If DataManager.Settings.EntryMethod = TimeEntryMode.Durations Then
                                     cmdEnterDuration.Enabled = True
                                     'dont update direct from joblist unless expecting to enter a restime or specify a start/end time here
                                 Else
@@ -440,8 +440,8 @@ Partial Public Class frmMain
                         End Select
                     ' In timed mode a new job can be started on a task or project only below the
                     ' concurrency limit. Data-entry mode leaves the buttons unchanged.
-                    Case ObjectType.x_Task, ObjectType.x_Project
-                        If DataManager.Settings.EntryMethod = TimeEntryMode.x_TimedEntry Then
+                    Case ObjectType.Task, ObjectType.Project
+                        If DataManager.Settings.EntryMethod = TimeEntryMode.FullTimer Then
                             ' For example, with a limit of 2 and 2 jobs running, Start is disabled
                             ' until one stops.
                             If RunningJobs.Count < DataManager.Settings.MaxConcurrentTimedJobs Then
@@ -474,9 +474,9 @@ Partial Public Class frmMain
         Dim drTasks() As DataRow
         Dim i As Integer
         Select Case objType
-            Case ObjectType.x_Task
+            Case ObjectType.Task
                 filter = " and (parenttype=0 and parentid='" & objectid.ToString & "')"
-            Case ObjectType.x_Project
+            Case ObjectType.Project
                 filter = " and ((parenttype=1 and parentid='" & objectid.ToString & "') or "
                 drTasks = DataManager.dsProjects.Tables("Tasks").Select("projectid='" & objectid.ToString & "'")
                 For i = 0 To drTasks.Length - 1
@@ -506,19 +506,19 @@ Partial Public Class frmMain
         Return filter
     End Function
 #Region " Popup Menu "
-    Private Sub mnuNewClient_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
-        GetNewItemForm(ObjectType.x_Client, False)
+    Private Sub mnuNewClient_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuNewClient.Click
+        GetNewItemForm(ObjectType.Client, False)
     End Sub
 
-    Private Sub mnuNewProject_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
-        GetNewItemForm(ObjectType.x_Project, False)
+    Private Sub mnuNewProject_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuNewProject.Click
+        GetNewItemForm(ObjectType.Project, False)
     End Sub
 
-    Private Sub mnuNewTask_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
-        GetNewItemForm(ObjectType.x_Task, False)
+    Private Sub mnuNewTask_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuNewTask.Click
+        GetNewItemForm(ObjectType.Task, False)
     End Sub
 
-    Private Sub MenuItem3_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub MenuItem3_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuExit.Click
         Application.Exit()
     End Sub
 
@@ -534,7 +534,7 @@ Partial Public Class frmMain
     End Sub
 
 #End Region
-    Private Sub mnuAbout_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mnuAbout_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuAbout.Click
         Dim abouts As New about
         ' FormatNumber with one decimal place shows a whole version such as 2 as "2.0".
         abouts.VersionString = "BriveNor Version: " & FormatNumber(SysVersion.ToString, 1)
@@ -566,11 +566,11 @@ Partial Public Class frmMain
     ''' same parent rules as the second menu: client takes a project, project takes a task or job,
     ''' task takes a job.
     ''' </summary>
-    Private Sub ctxTasks_Popup(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub ctxTasks_Popup(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ctxTasks.Popup
         Try
-            Select Case GetObjectType(tvClients.SelectedNode.Tag)
+            Select Case BClass.GetObjectType(tvClients.SelectedNode.Tag)
 
-                Case ObjectType.x_Client
+                Case ObjectType.Client
                     mnuNewProject.Enabled = True
                     mnuNewTask.Enabled = False
                     mnuSubCopy.Enabled = False
@@ -578,8 +578,8 @@ Partial Public Class frmMain
                     mnuCopyJob.Enabled = False
                     mnuCopyItem.Enabled = False
                     mnuCut.Enabled = False
-                    If CopyObject.copyStatus = CopyStatusEnum.x_CopyFound Then
-                        If CopyObject.dataType = ObjectType.x_Project Then
+                    If CopyObject.copyStatus = CopyStatusEnum.Available Then
+                        If CopyObject.dataType = ObjectType.Project Then
                             mnuPaste.Enabled = True
                         Else
                             mnuPaste.Enabled = False
@@ -588,7 +588,7 @@ Partial Public Class frmMain
                         mnuPaste.Enabled = False
                     End If
                     mnuArchive.Enabled = True
-                Case ObjectType.x_Project
+                Case ObjectType.Project
                     mnuNewTask.Enabled = True
                     mnuNewProject.Enabled = False
                     mnuSubCopy.Enabled = True
@@ -599,8 +599,8 @@ Partial Public Class frmMain
 
                     mnuArchive.Enabled = True
 
-                    If CopyObject.copyStatus = CopyStatusEnum.x_CopyFound Then
-                        If CopyObject.dataType = ObjectType.x_Task Or CopyObject.dataType = -1 Then
+                    If CopyObject.copyStatus = CopyStatusEnum.Available Then
+                        If CopyObject.dataType = ObjectType.Task Or CopyObject.dataType = -1 Then
                             mnuPaste.Enabled = True
                         Else
                             mnuPaste.Enabled = False
@@ -609,7 +609,7 @@ Partial Public Class frmMain
                         mnuPaste.Enabled = False
                     End If
 
-                Case ObjectType.x_Task
+                Case ObjectType.Task
                     mnuNewProject.Enabled = False
                     mnuNewTask.Enabled = False
                     mnuSubCopy.Enabled = True
@@ -619,7 +619,7 @@ Partial Public Class frmMain
                     mnuCut.Enabled = True
                     mnuArchive.Enabled = False
 
-                    If CopyObject.copyStatus = CopyStatusEnum.x_CopyFound Then
+                    If CopyObject.copyStatus = CopyStatusEnum.Available Then
                         If CopyObject.dataType = -1 Then
                             mnuPaste.Enabled = True
                         Else
@@ -660,11 +660,11 @@ Partial Public Class frmMain
     Private Sub CopyItem()
 
         CopyObject = New CopyDataInfo
-        CopyObject.dataType = GetObjectType(tvClients.SelectedNode.Tag)
+        CopyObject.dataType = BClass.GetObjectType(tvClients.SelectedNode.Tag)
         CopyObject.copyData = tvClients.SelectedNode.Tag
         ' Marks this as a copy, as opposed to a cut.
-        CopyObject.copyAction = CopyActionEnum.x_CopyAction
-        CopyObject.copyStatus = CopyStatusEnum.x_CopyFound
+        CopyObject.copyAction = CopyActionEnum.copy
+        CopyObject.copyStatus = CopyStatusEnum.Available
         ' Refreshes the buttons now that the clipboard holds an item.
         ManageButtons()
 

@@ -30,8 +30,8 @@ Partial Public Class frmMain
             strComment = txtComments.Text
         End If
 
-        Dim times As BriveNor.BriveNorData.RoundedDateTime = BClass.RoundDateTime(Now, BriveNor.BriveNorData.RoundingDirection.Closest)
-        If BClass.DataManager.Settings.EntryMethod = BriveNor.BriveNorData.TimeEntryMode.Duration Then
+        Dim times As BriveNor.BriveNorData.RoundedDateTime = BClass.RoundDateTime(Now, BriveNor.BriveNorData.RoundingDirection.Backwards)
+        If BClass.DataManager.Settings.EntryMethod = BriveNor.BriveNorData.TimeEntryMode.FullTimer Then
             ' In duration mode, start and end are both set to the rounded current time and rest is
             ' cleared, so the new job starts at zero length.
             Me.tbStartTime.Time = New TimeBoxControl.Time(times.HourAfterRounding, times.MinsAfterRounding)
@@ -154,7 +154,7 @@ Partial Public Class frmMain
         Me.frmUnarc.Show()
     End Sub
 
-    Private Sub frmUnarc_Closed(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub frmUnarc_Closed(ByVal sender As Object, ByVal e As System.EventArgs) Handles frmUnarc.Closed
 
         ' The client tree is rebuilt only if something was reactivated.
         If Me.frmUnarc.Changed Then
@@ -165,10 +165,16 @@ Partial Public Class frmMain
     End Sub
 
 
+    Private Sub CheckExpiry()
+        If Not isTrialValid() Then
+            DisableGUI()
+        End If
+    End Sub
+
     Private Function isTrialValid() As Boolean
         ' The creation time of the folder holding the executing assembly stands in as the
         ' first-run date.
-        Dim strfdir As String = Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().GetName().CodeBase)
+        Dim strfdir As String = Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().Location)
         Dim dtFirstRun As Date = Directory.GetCreationTime(strfdir)
 
         ' The days left run from today to 15 days after the program folder was created. A folder
@@ -189,12 +195,12 @@ Partial Public Class frmMain
 
     End Function
 
-    Private Sub mnuHelp_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mnuHelp_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuHelp.Click
         Core.CreateProcess("peghelp.exe", "\Windows\Help\BriveNorHelp.htm")
     End Sub
 
 
-    Private Sub mnuSettings_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mnuSettings_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuSettings.Click
         Cursor.Current = System.Windows.Forms.Cursors.WaitCursor
 
         Me.frmSettings = New settings
@@ -211,9 +217,9 @@ Partial Public Class frmMain
 
 
         Select Case BClass.DataManager.Settings.DurationFormat
-            Case BriveNor.BriveNorData.TimeDisplayOptions.Decimal
+            Case BriveNor.BriveNorData.TimeDisplayOptions.DecimalDisplay
                 frmSettings.cmbHoursFormat.Text = "Decimal (e.g. 1.5)"
-            Case BriveNor.BriveNorData.TimeDisplayOptions.Minutes
+            Case BriveNor.BriveNorData.TimeDisplayOptions.MinutesDisplay
                 frmSettings.cmbHoursFormat.Text = "Minutes (e.g. 90)"
             Case Else
                 frmSettings.cmbHoursFormat.Text = "Time (e.g. 1:30)"
@@ -256,7 +262,7 @@ Partial Public Class frmMain
 
     End Sub
 
-    Private Sub frmSettings_Closed(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub frmSettings_Closed(ByVal sender As Object, ByVal e As System.EventArgs) Handles frmSettings.Closed
 
         Cursor.Current = System.Windows.Forms.Cursors.WaitCursor
 
@@ -278,7 +284,7 @@ Partial Public Class frmMain
 
         Dim strComment As String
 
-        Dim times As BriveNor.BriveNorData.RoundedDateTime = BClass.RoundDateTime(Now, BriveNor.BriveNorData.RoundingDirection.Closest)
+        Dim times As BriveNor.BriveNorData.RoundedDateTime = BClass.RoundDateTime(Now, BriveNor.BriveNorData.RoundingDirection.Forwards)
 
         ' The combo text is used only when the setting is on and the combo is actually showing.
         If BClass.DataManager.Settings.DescriptionUseCombo And cmbDescription.Visible Then
@@ -308,13 +314,13 @@ Partial Public Class frmMain
 
             ' The stored end time is the unrounded current time, while the end box shows the
             ' rounded time.
-            BClass.UpdateJob(JobID, valid.StartTime, Now, strComment, valid.Duration, valid.RestTime, BriveNor.BriveNorData.JobStatus.AlreadyTimed)
+            BClass.UpdateJob(JobID, valid.StartTime, Now, strComment, valid.Duration, valid.RestTime, BriveNor.BriveNorData.JobStatus.Paused)
 
             Me.tbEndTime.Time = New TimeBoxControl.Time(times.HourAfterRounding, times.MinsAfterRounding)
 
             ' lblJobID holds the running job's ID; it is empty while paused.
             lblJobID = ""
-            j.JobStatus = BriveNor.BriveNorData.JobStatus.AlreadyTimed
+            j.JobStatus = BriveNor.BriveNorData.JobStatus.Paused
             tvClients.SelectedNode.Text = BClass.GenerateJobString(j, j.Duration, BriveNor.BriveNorData.DurationToMins(Me.txtRestTime.Text))
             tvClients.SelectedNode.ImageIndex = 5
             ' A paused job moves from the running list to the paused list. Resuming does the
@@ -339,7 +345,7 @@ Partial Public Class frmMain
             lblJobID = JobID.ToString
 
 
-            j.JobStatus = BriveNor.BriveNorData.JobStatus.Running
+            j.JobStatus = BriveNor.BriveNorData.JobStatus.InProgress
             tvClients.SelectedNode.Text = BClass.GenerateJobString(j, DateDiff(DateInterval.Minute, valid.StartTime, valid.EndTime), timerestmins)
             tvClients.SelectedNode.ImageIndex = 6
 
@@ -360,16 +366,16 @@ Partial Public Class frmMain
         Me.ManageButtons()
     End Sub
 
-    Private Sub mnuNewClient2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mnuNewClient2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuNewClient2.Click
         Me.GetNewItemForm(BriveNor.BriveNorData.ObjectType.Client)
 
     End Sub
 
-    Private Sub mnuNewProject2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mnuNewProject2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuNewProject2.Click
         Me.GetNewItemForm(BriveNor.BriveNorData.ObjectType.Project)
     End Sub
 
-    Private Sub mnuNewTask2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mnuNewTask2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuNewTask2.Click
         Me.GetNewItemForm(BriveNor.BriveNorData.ObjectType.Task)
     End Sub
 

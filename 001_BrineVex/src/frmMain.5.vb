@@ -15,11 +15,11 @@ Partial Public Class frmMain
     Private CopyObject As CopyDataInfo
 
     Private WithEvents frmJobDetails As frmJobDetails
-    Public WithEvents DataMan As BriveNor.BriveNorData.DataManager
+    Public WithEvents DataMan As New BriveNor.BriveNorData.DataManager
     Friend WithEvents SaveFileDialog1 As System.Windows.Forms.SaveFileDialog
     Friend WithEvents OpenFileDialog1 As System.Windows.Forms.OpenFileDialog
 
-    Private Sub AddForm_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs)
+    Private Sub AddForm_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles AddForm.Closing
         Dim newNode As TreeNode
         Dim newType As ObjectType
         Dim newName As String
@@ -47,7 +47,7 @@ Partial Public Class frmMain
         ' number.
         newType = CInt(AddForm.txtItemType.Text)
         Select Case newType
-            Case ObjectType.ProjectItem
+            Case ObjectType.Project
                 Dim newProject As New ProjectDetails
                 If AddForm.chkUpdateOnly.Checked Then
                     ' In update mode the selected node is the project itself, so its client is the
@@ -91,10 +91,10 @@ Partial Public Class frmMain
                 ParentDetails = Nothing
                 With ParentDetails
                     .ItemID = newProject.ProjectID
-                    .ItemType = ObjectType.ProjectItem
+                    .ItemType = ObjectType.Project
                     .Description = newProject.ProjectName
                 End With
-            Case ObjectType.TaskItem
+            Case ObjectType.Task
                 Dim ThisTask As TaskDetails
                 newTaskDetails = New TaskDetails
                 newTaskDetails.TaskName = newName
@@ -135,7 +135,7 @@ Partial Public Class frmMain
                     ParentDetails = Nothing
                     With ParentDetails
                         .ItemID = newTaskDetails.TaskID
-                        .ItemType = ObjectType.TaskItem
+                        .ItemType = ObjectType.Task
                         .Description = newTaskDetails.TaskName
                     End With
                 End If
@@ -167,7 +167,7 @@ Partial Public Class frmMain
                     ParentDetails = Nothing
                     With ParentDetails
                         .ItemID = newClientDetails.ClientID
-                        .ItemType = ObjectType.ClientItem
+                        .ItemType = ObjectType.Client
                         .Description = newClientDetails.ClientName
                     End With
                 End If
@@ -184,7 +184,7 @@ Partial Public Class frmMain
 
             ' Projects and tasks go under the selected node, while clients are added at the root
             ' of the tree.
-            If newType <> ObjectType.ClientItem Then
+            If newType <> ObjectType.Client Then
                 newNode = tvClients.SelectedNode.Nodes.Add(newName)
                 newNode.SelectedImageIndex = 4
                 newNode.ImageIndex = ImageIndex
@@ -235,56 +235,56 @@ Partial Public Class frmMain
     End Sub
 
 
-    Private Sub mnuEditItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mnuEditItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuEditItem.Click
         ShowSelectedItemProperties()
     End Sub
 
 
-    Private Sub mnuDelete2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mnuDelete2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuDelete2.Click
         DeleteSelectedItem()
     End Sub
 
-    Private Sub mnuDelete_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mnuDelete_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuDelete.Click
         DeleteSelectedItem()
     End Sub
 
-    Private Sub mnuArchive_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mnuArchive_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuArchive.Click
         ArchiveItem()
     End Sub
 
-    Private Sub mnuArchive2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mnuArchive2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuArchive2.Click
         ArchiveItem()
     End Sub
 
-    Private Sub mnuUnarchive_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mnuUnarchive_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuUnarchive.Click
         UnArchive()
     End Sub
 
-    Private Sub mnuCopyJob_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mnuCopyJob_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuCopyJob.Click
         CopyToNewJob()
     End Sub
 
-    Private Sub mnuCopyJob2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mnuCopyJob2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuCopyJob2.Click
         CopyToNewJob()
     End Sub
 
-    Private Sub mnuCollapse_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mnuCollapse_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuCollapse.Click
         CollapseAll()
     End Sub
 
-    Private Sub mnuExpand_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mnuExpand_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuExpand.Click
         ExpandAll()
     End Sub
 
-    Private Sub mnuExpand2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mnuExpand2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuExpand2.Click
         ExpandAll()
     End Sub
 
-    Private Sub mnuCollapse2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mnuCollapse2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuCollapse2.Click
         CollapseAll()
     End Sub
 
-    Private Sub mnuEditItem2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mnuEditItem2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuEditItem2.Click
         ShowSelectedItemProperties()
     End Sub
 
@@ -335,11 +335,11 @@ Partial Public Class frmMain
     End Function
 
 
-    Private Sub mnuCut2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mnuCut2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuCut2.Click
         Cut()
     End Sub
 
-    Private Sub mnuCut_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mnuCut_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuCut.Click
         Cut()
     End Sub
 
@@ -351,7 +351,7 @@ Partial Public Class frmMain
         CopyObject.dataType = BClass.GetObjectType(tvClients.SelectedNode.Tag)
         CopyObject.copyData = tvClients.SelectedNode.Tag
         CopyObject.copyAction = CopyActionEnum.Cut
-        CopyObject.copyStatus = CopyStatusEnum.Pending
+        CopyObject.copyStatus = CopyStatusEnum.Available
         ' This runs while the node is still in the tree and after CopyObject is filled in, so the
         ' buttons reflect the pending cut.
         ManageButtons()
@@ -362,11 +362,11 @@ Partial Public Class frmMain
 
     End Sub
 
-    Private Sub mnuPaste_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mnuPaste_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuPaste.Click
         Paste()
     End Sub
 
-    Private Sub mnuPaste2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mnuPaste2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuPaste2.Click
         Paste()
     End Sub
 
@@ -381,14 +381,14 @@ Partial Public Class frmMain
         Dim Source_TaskDetails As TaskDetails
 
         Select Case CopyObject.dataType
-            Case ObjectType.JobItem
+            Case ObjectType.Job
                 Copy_JobDetails = DirectCast(CopyObject.copyData, BriveNorData.JobDetails)
             Case Else
                 Copy_NodeDetails = DirectCast(CopyObject.copyData, TreeParentInfo)
         End Select
 
         Select Case CopyObject.dataType
-            Case ObjectType.JobItem
+            Case ObjectType.Job
                 Copy_JobDetails = DirectCast(CopyObject.copyData, BriveNorData.JobDetails)
                 Dim NewNode As TreeNode
                 ' The new job node shows the source job's duration and rest, not values recomputed
@@ -413,7 +413,7 @@ Partial Public Class frmMain
                     Copy_JobDetails.JobID = PocketGuid.NewGuid
                     BClass.AddJob(Copy_JobDetails)
                 End If
-            Case ObjectType.TaskItem
+            Case ObjectType.Task
                 Dim Target_ProjectDetails As ProjectDetails
                 '
                 ' This is a cutnpaste to a different project, nothing else changes apart from the projectid
@@ -422,7 +422,7 @@ Partial Public Class frmMain
                 Target_ProjectDetails = BriveNorData.GetProjectDetails(ParentDetails.ItemID)
                 NodeDetails = Nothing
                 With NodeDetails
-                    .ItemType = ObjectType.TaskItem
+                    .ItemType = ObjectType.Task
                     .Description = Source_TaskDetails.TaskName
                 End With
                 ' A cut keeps the task ID and only moves it to the target project. A copy gets a
@@ -449,7 +449,7 @@ Partial Public Class frmMain
                 ' This fills the new task node from stored jobs for its ID, which are the moved
                 ' task's own jobs after a cut.
                 GetChildJobs(NodeDetails.ItemID, NodeDetails.ItemType, NewNode)
-            Case ObjectType.ProjectItem
+            Case ObjectType.Project
                 '
                 ' This is a cutnpaste to a different client, requires copying of project, tasks and jobs
                 '
@@ -460,7 +460,7 @@ Partial Public Class frmMain
                 Source_ProjectDetails = BriveNorData.GetProjectDetails(Copy_NodeDetails.ItemID)
                 NodeDetails = Nothing
                 With NodeDetails
-                    .ItemType = ObjectType.ProjectItem
+                    .ItemType = ObjectType.Project
                     .Description = Source_ProjectDetails.ProjectName
                 End With
                 If CopyObject.copyAction = CopyActionEnum.Cut Then
@@ -516,11 +516,11 @@ Partial Public Class frmMain
         End Select
         ' Only a cut is marked complete. A copy stays pending, so the same item can be pasted
         ' again under another parent.
-        If CopyObject.copyAction = CopyActionEnum.Cut Then CopyObject.copyStatus = CopyStatusEnum.Complete
+        If CopyObject.copyAction = CopyActionEnum.Cut Then CopyObject.copyStatus = CopyStatusEnum.Unavailable
     End Sub
 
 
-    Private Sub mnuRebuildTree_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mnuRebuildTree_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuRebuildTree.Click
         BuildClientLayer()
     End Sub
     Private Sub txtComments_LostFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtComments.LostFocus
@@ -530,14 +530,17 @@ Partial Public Class frmMain
         End If
 
     End Sub
-    Private Sub frmMain_Load(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub frmMain_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+        Dim splash As New frmSplash
+        splash.Show()
+        DataMan.InitializeSettings()
 
         If tvClients.Nodes.Count = 0 Then
         End If
 
     End Sub
 
-    Private Sub mnuFileOpen_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mnuFileOpen_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuFileOpen.Click
 
         OpenFileDialog1.Filter = "BriveNor Project Files|*.bpf"
         OpenFileDialog1.FileName = "BriveNor.bpf"
@@ -568,7 +571,7 @@ Partial Public Class frmMain
         Dim collAllStoppedNodes As New Collection
 
         For Each SiblingNode In ParentNode.Parent.Nodes
-            If BClass.GetObjectType(SiblingNode.Tag) <> BriveNorData.ObjectType.JobItem Then
+            If BClass.GetObjectType(SiblingNode.Tag) <> BriveNorData.ObjectType.Job Then
                 SiblingDetails = SiblingNode.Tag
                 ' Siblings are compared by ItemID text so the node being updated is skipped.
                 If SiblingDetails.ItemID.ToString <> Details.ItemID.ToString Then
@@ -594,14 +597,14 @@ Partial Public Class frmMain
                 Dim SiblingJob As JobDetails
                 SiblingJob = SiblingNode.Tag
                 ' Any sibling job that is not stopped also counts as active.
-                If SiblingJob.JobStatus <> BriveNorData.JobStatus.Stopped Then
+                If SiblingJob.JobStatus <> BriveNorData.JobStatus.Completed Then
                     collAllStoppedNodes.Add(SiblingJob.JobID.ToString)
                 End If
             End If
         Next
 
         Select Case BClass.GetObjectType(ParentNode.Tag)
-            Case ObjectType.ProjectItem
+            Case ObjectType.Project
                 ParentNode.ImageIndex = 1
                 If SetStopped Then
                     If RunningChildItems > 0 Or collAllStoppedNodes.Count > 0 Then
@@ -617,7 +620,7 @@ Partial Public Class frmMain
                     ParentNode.ImageIndex = 7
                     ParentNode.Parent.ImageIndex = 7
                 End If
-            Case ObjectType.TaskItem
+            Case ObjectType.Task
                 '
                 ' The parent is a task, so the siblings will be tasks under the same project
                 '
@@ -636,7 +639,7 @@ Partial Public Class frmMain
 
     End Function
 
-    Private Sub mnuNewFile_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mnuNewFile_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuNewFile.Click
 
         SaveFileDialog1.Filter = "BriveNor Project Files|*.bpf"
         SaveFileDialog1.FileName = "BriveNor.bpf"
@@ -660,27 +663,27 @@ Partial Public Class frmMain
 
     End Sub
 
-    Private Sub Timer1_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub Timer1_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Timer1.Tick
 
         Select Case DataManager.Settings.EntryMethod
-            Case TimeEntryMode.LiveEntry
+            Case TimeEntryMode.Durations
                 ShowJobRunningTime()
-            Case TimeEntryMode.DurationEntry
+            Case TimeEntryMode.FullTimer
 
                 If IsNothing(tvClients.SelectedNode) = False Then
                     '
                     ' Item is selected
                     '
-                    If BClass.GetObjectType(tvClients.SelectedNode.Tag) = ObjectType.JobItem Then
+                    If BClass.GetObjectType(tvClients.SelectedNode.Tag) = ObjectType.Job Then
                         '
                         ' This item is a job
                         '
                         Dim selectedJob As JobDetails = tvClients.SelectedNode.Tag
                         ' Only a running job that is selected gets the live end time and summary.
                         ' Other selections just fall through to the running-nodes refresh.
-                        If selectedJob.JobStatus = BriveNorData.JobStatus.Running Then
+                        If selectedJob.JobStatus = BriveNorData.JobStatus.InProgress Then
                             Dim rDateTime As BriveNorData.RoundedDateTime
-                            rDateTime = BClass.RoundDateTime(Now, RoundingDirection.Nearest)
+                            rDateTime = BClass.RoundDateTime(Now, RoundingDirection.Forwards)
                             tbEndTime.Time = New TimeBoxControl.Time(rDateTime.HourAfterRounding, rDateTime.MinsAfterRounding)
                             ' Elapsed minutes minus rest. For example, a start of 09:00, a now of
                             ' 10:30 and 15 minutes of rest gives 75 minutes.
@@ -706,10 +709,10 @@ Partial Public Class frmMain
         '
         ' This is the total update if nothing is selected.  It is only done on running jobs
         '
-        roundedEndTime = BClass.RoundDateTime(Now(), RoundingDirection.Nearest)
+        roundedEndTime = BClass.RoundDateTime(Now(), RoundingDirection.Forwards)
         For Each MyNode As TreeNode In BriveNorData.RunningNodes
             Dim runningJob As JobDetails = MyNode.Tag
-            If runningJob.JobStatus = BriveNorData.JobStatus.Running Then
+            If runningJob.JobStatus = BriveNorData.JobStatus.InProgress Then
                 ' The end time is today's date plus the rounded hour and minute. For example,
                 ' rounding to 14:05 with a start of 13:20 gives a duration of 45 minutes. Rest is
                 ' not subtracted here but is passed separately to GenerateJobString.
@@ -725,7 +728,7 @@ Partial Public Class frmMain
 
     End Sub
 
-    Private Sub txtDuration_LostFocus(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub txtDuration_LostFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtDuration.LostFocus
         InputPanel1.Enabled = False
     End Sub
 
@@ -743,12 +746,12 @@ Partial Public Class frmMain
         '
         If File.Exists(PathString) = True Then
             Dim FileDetails As New System.IO.FileInfo(PathString)
-            ValidateFilePath = DataFileLoadValidation.Exists
+            ValidateFilePath = DataFileLoadValidation.ValidFile
             ' The limits are 563200 = 550 × 1024 bytes and 512000 = 500 × 1024 bytes. The
             ' too-large message is always shown, whatever ShowErrors is set to.
             If FileDetails.Length > 563200 Then
                 MsgBox("The data file being opened is over 550kb.  BriveNor cannot open files larger than 550kb in size.    This file will not be loaded", MsgBoxStyle.OkOnly Or MsgBoxStyle.Exclamation, "File too large")
-                Return DataFileLoadValidation.TooLarge
+                Return DataFileLoadValidation.Oversize
             ElseIf FileDetails.Length > 512000 Then
                 ' A file between 500 KB and 550 KB only triggers a warning and is still reported
                 ' as Exists.
@@ -760,7 +763,7 @@ Partial Public Class frmMain
             If ShowErrors = True Then
                 MsgBox("The file " & PathString & " does not exist", MsgBoxStyle.OkOnly Or MsgBoxStyle.Exclamation, "Invalid Path")
             End If
-            ValidateFilePath = DataFileLoadValidation.NotExists
+            ValidateFilePath = DataFileLoadValidation.InvalidFile
         End If
 
     End Function

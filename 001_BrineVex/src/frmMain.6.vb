@@ -101,19 +101,19 @@ Partial Public Class frmMain
                     ' minutes.
                     Select Case r.Item("NonChargable")
                         Case BriveNorData.ChargableType.Chargable
-                            If r.Item("JobStatus") = BriveNorData.JobStatus.Incomplete Then
+                            If r.Item("JobStatus") = BriveNorData.JobStatus.InProgress Then
                                 c = c + DateDiff(DateInterval.Minute, CType(r.Item("starttime"), Date), Now) - r.Item("rest")
                             Else
                                 c = c + r.Item("duration") - r.Item("rest")
                             End If
-                        Case BriveNorData.ChargableType.NonCharagable
-                            If r.Item("JobStatus") = BriveNorData.JobStatus.Incomplete Then
+                        Case BriveNorData.ChargableType.NonChargable
+                            If r.Item("JobStatus") = BriveNorData.JobStatus.InProgress Then
                                 nc = nc + DateDiff(DateInterval.Minute, CType(r.Item("starttime"), Date), Now) - r.Item("rest")
                             Else
                                 nc = nc + r.Item("duration") - r.Item("rest")
                             End If
-                        Case BriveNorData.ChargableType.Prereleased
-                            If r.Item("JobStatus") = BriveNorData.JobStatus.Incomplete Then
+                        Case BriveNorData.ChargableType.PreSales
+                            If r.Item("JobStatus") = BriveNorData.JobStatus.InProgress Then
                                 pre = pre + DateDiff(DateInterval.Minute, CType(r.Item("starttime"), Date), Now) - r.Item("rest")
                             Else
                                 pre = pre + r.Item("duration") - r.Item("rest")
@@ -122,7 +122,7 @@ Partial Public Class frmMain
                         ' into the "Ops" slice.
                         Case Else
                             'internal, executive, any others ????
-                            If r.Item("JobStatus") = BriveNorData.JobStatus.Incomplete Then
+                            If r.Item("JobStatus") = BriveNorData.JobStatus.InProgress Then
                                 o = o + DateDiff(DateInterval.Minute, CType(r.Item("starttime"), Date), Now) - r.Item("rest")
                             Else
                                 o = o + r.Item("duration") - r.Item("rest")
@@ -167,7 +167,7 @@ Partial Public Class frmMain
                 pcPieChart.PieResolution = 20
 
                 For Each r In currentJobsRows
-                    If r.Item("JobStatus") = BriveNorData.JobStatus.Incomplete Then
+                    If r.Item("JobStatus") = BriveNorData.JobStatus.InProgress Then
                         cRate = cRate + DateDiff(DateInterval.Minute, CType(r.Item("starttime"), Date), Now) - r.Item("rest")
                     Else
                         cRate = cRate + r.Item("duration") - r.Item("rest")
@@ -359,7 +359,7 @@ Partial Public Class frmMain
                     .nonChargable = BClass.isObjectNonChargable(currentTreeParentInfo.ItemType, currentTreeParentInfo.ItemID)
                     .EndTime = DateAdd(DateInterval.Minute, currentJobDuration, currentJobStartTime)
                     .Rest = 0
-                    .JobStatus = BriveNorData.JobStatus.Complete
+                    .JobStatus = BriveNorData.JobStatus.Completed
                 End With
                 BClass.AddJob(TempTagJob)
                 pgbMain.Value = pgbMain.Value + 1
@@ -383,7 +383,7 @@ Partial Public Class frmMain
         PopulateDescriptionCombo()
         Cursor.Current = Cursors.Default
     End Sub
-    Private Sub mnuExport_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mnuExport_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuExport.Click
         OpenReportWindow()
 
     End Sub
@@ -415,10 +415,10 @@ Partial Public Class frmMain
         End If
 
     End Sub
-    Private Sub frmExport_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs)
+    Private Sub frmExport_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles frmExport.Closing
 
     End Sub
-    Private Sub frmExport_Closed(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub frmExport_Closed(ByVal sender As Object, ByVal e As System.EventArgs) Handles frmExport.Closed
         Me.Show()
     End Sub
 #End Region

@@ -55,7 +55,7 @@ Partial Public Class frmMain
         If BriveNorData.RunningJobs.Count > 0 Then
             MsgBox("Please stop all running jobs before changing entry modes", MsgBoxStyle.Exclamation, "Jobs still running")
         Else
-            BriveNorData.DataManager.Settings.EntryMethod = TimeEntryMode.TimeEntry
+            BriveNorData.DataManager.Settings.EntryMethod = TimeEntryMode.Durations
             SetOrientation()
             mnuEntryFullTimer.Checked = False
             mnuEntryDurations.Checked = True
@@ -65,13 +65,13 @@ Partial Public Class frmMain
     Private Sub mnuEntryFullTimer_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuEntryFullTimer.Click
         ' Running jobs block the switch only when already in live-timer mode. Switching from
         ' duration entry to the live timer is always allowed.
-        If BriveNorData.DataManager.Settings.EntryMethod = TimeEntryMode.LiveTimer Then
+        If BriveNorData.DataManager.Settings.EntryMethod = TimeEntryMode.FullTimer Then
             If BriveNorData.RunningJobs.Count > 0 Then
                 MsgBox("Please stop all running jobs before changing entry modes", MsgBoxStyle.Exclamation, "Jobs still running")
                 Return
             End If
         End If
-        BriveNorData.DataManager.Settings.EntryMethod = TimeEntryMode.LiveTimer
+        BriveNorData.DataManager.Settings.EntryMethod = TimeEntryMode.FullTimer
         SetOrientation()
         mnuEntryDurations.Checked = False
         mnuEntryFullTimer.Checked = True
@@ -118,11 +118,11 @@ Partial Public Class frmMain
             Dim foundNewJob As Boolean = False
             Dim jd As JobDetails
             If Not IsNothing(tvClients.SelectedNode) Then
-                If BClass.GetObjectType(tvClients.SelectedNode.Tag) = BriveNorData.ObjectType.otJob Then
+                If BClass.GetObjectType(tvClients.SelectedNode.Tag) = BriveNorData.ObjectType.Job Then
                     jd = CType(tvClients.SelectedNode.Tag, JobDetails)
 
 
-                    If jd.JobStatus <> BriveNorData.JobStatus.jsStopped Then
+                    If jd.JobStatus <> BriveNorData.JobStatus.Completed Then
                         Dim jd1 As JobDetails
                         For Each td As TreeNode In RunningNodes
                             jd1 = CType(td.Tag, JobDetails)
@@ -167,7 +167,7 @@ Partial Public Class frmMain
     ''' The summary and stats pages are rebuilt each time they are selected rather than kept
     ''' current.
     ''' </summary>
-    Private Sub tabFunction_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub tabFunction_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles tabFunction.SelectedIndexChanged
         If tabFunction.TabPages(tabFunction.SelectedIndex) Is Me.tabSummary Then
             BuildSummaryTab()
         ElseIf tabFunction.TabPages(tabFunction.SelectedIndex) Is Me.tabStats Then
@@ -200,7 +200,7 @@ Partial Public Class frmMain
         Me.Show()
     End Sub
 
-    Private Sub frmJobDetails_Closed1(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub frmJobDetails_Closed1(ByVal sender As Object, ByVal e As System.EventArgs) Handles frmJobDetails.Closed
         ' This assumes the selected node is still the job node that was opened for editing. Its
         ' Tag, icon and text are all overwritten.
         If frmJobDetails.chkHasChanged = True Then
@@ -212,10 +212,10 @@ Partial Public Class frmMain
             tvClients.SelectedNode.Tag = j
             ' Icon index follows status: 6 for running, 5 for paused and 3 for anything else.
             Select Case j.JobStatus
-                Case JobStatus.jsRunning
+                Case JobStatus.InProgress
                     tvClients.SelectedNode.ImageIndex = 6
 
-                Case JobStatus.jsPaused
+                Case JobStatus.Paused
                     tvClients.SelectedNode.ImageIndex = 5
 
                 Case Else
@@ -233,12 +233,12 @@ Partial Public Class frmMain
 
     End Sub
 
-    Private Sub frmSummaries_Closed(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub frmSummaries_Closed(ByVal sender As Object, ByVal e As System.EventArgs) Handles frmSummaries.Closed
         Me.Show()
         Me.BringToFront()
     End Sub
 
-    Private Sub frmProjectProperties_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs)
+    Private Sub frmProjectProperties_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles frmProjectProperties.Closing
         'save the project
         Dim CanExit As Boolean
         Dim UseIcon As Integer
@@ -248,7 +248,7 @@ Partial Public Class frmMain
         If Not (IsNothing(tvClients.SelectedNode)) Then
             ' Job nodes carry JobDetails in their Tag and all other nodes carry TreeParentInfo.
             ' With a job selected or nothing selected, details stays a blank TreeParentInfo.
-            If BClass.GetObjectType(tvClients.SelectedNode.Tag) <> ObjectType.otJob Then
+            If BClass.GetObjectType(tvClients.SelectedNode.Tag) <> BriveNorData.ObjectType.Job Then
                 details = CType(tvClients.SelectedNode.Tag, TreeParentInfo)
             End If
         End If
@@ -275,13 +275,13 @@ Partial Public Class frmMain
             ' stored as ctNonChargable.
             Select Case frmProjectProperties.cmbChargable.Text
                 Case "Chargable"
-                    proj1.nonChargable = ChargableType.ctChargable
+                    proj1.nonChargable = ChargableType.Chargable
                 Case "Pre Sales"
-                    proj1.nonChargable = ChargableType.ctNonChargable_Presales
+                    proj1.nonChargable = ChargableType.PreSales
                 Case "Operational"
-                    proj1.nonChargable = ChargableType.ctNonChargable_Operational
+                    proj1.nonChargable = ChargableType.Operational
                 Case Else
-                    proj1.nonChargable = ChargableType.ctNonChargable
+                    proj1.nonChargable = ChargableType.NonChargable
             End Select
             proj1.ProjectName = projName
             ' Input that is not numeric is stored as 0 rather than rejected. "12.5" gives 12.5 and
@@ -322,7 +322,7 @@ Partial Public Class frmMain
             Dim newDeets As New TreeParentInfo
             details = newDeets
             details.ItemID = proj1.ProjectID
-            details.ItemType = BriveNorData.ObjectType.otProject
+            details.ItemType = BriveNorData.ObjectType.Project
             details.Description = proj1.ProjectName
 
             If frmProjectProperties.chkUpdateOnly.Checked Then
@@ -366,12 +366,12 @@ Partial Public Class frmMain
             ' never removed. At the top level every childless node goes, whatever its type.
             For Each t As TreeNode In startNode.Nodes
                 Select Case BClass.GetObjectType(t.Tag)
-                    Case BriveNorData.ObjectType.otProject
+                    Case BriveNorData.ObjectType.Project
                         If t.Nodes.Count <> 0 Then
                             FilterChildlessNodes(t)
                         End If
                         If t.Nodes.Count = 0 Then nodesToFiter.Add(t)
-                    Case BriveNorData.ObjectType.otTask
+                    Case BriveNorData.ObjectType.Task
                         If t.Nodes.Count = 0 Then
                             nodesToFiter.Add(t)
                         End If
@@ -412,7 +412,7 @@ Partial Public Class frmMain
         End If
     End Sub
 
-    Private Sub frmTaskDetails_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs)
+    Private Sub frmTaskDetails_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles frmTaskDetails.Closing
         'save the Task
         Dim CanExit As Boolean
         Dim UseIcon As Integer
@@ -427,7 +427,7 @@ Partial Public Class frmMain
         Dim details As New TreeParentInfo
         If Not (IsNothing(tvClients.SelectedNode)) Then
 
-            If BClass.GetObjectType(tvClients.SelectedNode.Tag) <> ObjectType.otJob Then
+            If BClass.GetObjectType(tvClients.SelectedNode.Tag) <> BriveNorData.ObjectType.Job Then
                 details = CType(tvClients.SelectedNode.Tag, TreeParentInfo)
             End If
         End If
@@ -451,14 +451,14 @@ Partial Public Class frmMain
 
             Select Case frmTaskDetails.cmbChargable.Text
                 Case "Chargable"
-                    pd1.NonChargable = ChargableType.ctChargable
+                    pd1.NonChargable = ChargableType.Chargable
                 Case "Pre Sales"
-                    pd1.NonChargable = ChargableType.ctNonChargable_Presales
+                    pd1.NonChargable = ChargableType.PreSales
                 Case "Operational"
-                    pd1.NonChargable = ChargableType.ctNonChargable_Operational
+                    pd1.NonChargable = ChargableType.Operational
 
                 Case Else
-                    pd1.NonChargable = ChargableType.ctNonChargable
+                    pd1.NonChargable = ChargableType.NonChargable
 
             End Select
 
@@ -483,7 +483,7 @@ Partial Public Class frmMain
             Dim newDeets As New TreeParentInfo
             details = newDeets
             details.ItemID = pd1.TaskID
-            details.ItemType = BriveNorData.ObjectType.otTask
+            details.ItemType = BriveNorData.ObjectType.Task
             details.Description = pd1.TaskName
 
             If frmTaskDetails.chkUpdateOnly.Checked Then
@@ -491,7 +491,7 @@ Partial Public Class frmMain
                 ' The task's job nodes are reloaded so they reflect the new chargeable status.
                 If chargableStatusHasChanged Then
                     tvClients.SelectedNode.Nodes.Clear()
-                    GetChildJobs(pd1.TaskID, BriveNorData.ParentType.AsTask, tvClients.SelectedNode)
+                    GetChildJobs(pd1.TaskID, BriveNorData.ParentType.Task, tvClients.SelectedNode)
                 End If
             Else
 
@@ -569,13 +569,18 @@ Partial Public Class frmMain
     ''' <summary>
     ''' Settings are applied before the project file name is taken from them.
     ''' </summary>
-    Private Sub DataMan_SettingsFileLoaded()
+    Private Sub DataMan_SettingsFileLoaded() Handles DataMan.SettingsFileLoaded
         ApplySettings(False)
         DataMan.ProjectFile = BriveNor.BriveNorData.DataManager.Settings.ProjectFile
         CheckExpiry()
     End Sub
 
-    Private Sub DataMan_ProjectFileLoaded()
+    Private Sub DataMan_ProjectFileLoaded() Handles DataMan.ProjectFileLoaded
+        ' Raised on the loader's thread: the tree is only touched on the window's own.
+        If InvokeRequired Then
+            BeginInvoke(New MethodInvoker(AddressOf DataMan_ProjectFileLoaded))
+            Return
+        End If
 
         tvClients.BeginUpdate()
         System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.WaitCursor
@@ -594,7 +599,12 @@ Partial Public Class frmMain
         tvClients.EndUpdate()
     End Sub
 
-    Private Sub DataMan_JobFileLoaded()
+    Private Sub DataMan_JobFileLoaded() Handles DataMan.JobFileLoaded
+        ' Raised on the loader's thread: the tree is only touched on the window's own.
+        If InvokeRequired Then
+            BeginInvoke(New MethodInvoker(AddressOf DataMan_JobFileLoaded))
+            Return
+        End If
         Try
             If BriveNor.BriveNorData.DataManager.Settings.DescriptionUseCombo Then
                 PopulateDescriptionCombo()
@@ -622,7 +632,7 @@ Partial Public Class frmMain
     ''' </summary>
     Private Sub CheckRunningJobs()
         Dim dRows() As DataRow
-        dRows = DataManager.dsJobData.Tables("Jobs").Select("jobstatus=" & CType(JobStatus.jsRunning, String))
+        dRows = DataManager.dsJobData.Tables("Jobs").Select("jobstatus=" & CType(JobStatus.InProgress, String))
 
         If dRows.Length > 0 Then
             Dim dr As DataRow
@@ -634,7 +644,7 @@ Partial Public Class frmMain
             For Each dr In dRows
                 jd = BClass.MakeJobFromRow(dr)
                 'Get the client ID
-                If jd.ParentType = BriveNorData.ObjectType.otProject Then
+                If jd.ParentType = BriveNorData.ObjectType.Project Then
                     pd = BriveNorData.GetProjectDetails(jd.ParentID)
                     client = BriveNorData.GetClientDetails(pd.ClientID)
                 Else
@@ -655,9 +665,10 @@ Partial Public Class frmMain
                     For Each TfNode In lookingInto.Nodes
                         tni = CType(TfNode.Tag, TreeParentInfo)
                         If tni.ItemID.Equals(pd.ProjectID) Then
-                            If jd.ParentType = BriveNorData.ObjectType.otTask Then
+                            If jd.ParentType = BriveNorData.ObjectType.Task Then
                                 'get the tasks for this project.
                                 For Each Tn1 As TreeNode In TfNode.Nodes
+                                    If BClass.GetObjectType(Tn1.Tag) = BriveNorData.ObjectType.Job Then Continue For
                                     tni1 = CType(Tn1.Tag, TreeParentInfo)
                                     If tni1.ItemID.Equals(jd.ParentID) Then
                                         'We found our job!!
@@ -715,7 +726,7 @@ Partial Public Class frmMain
 
         tInfo.Description = Client.ClientName
         tInfo.ItemID = Client.ClientID
-        tInfo.ItemType = BriveNorData.ObjectType.otClient
+        tInfo.ItemType = BriveNorData.ObjectType.Client
 
         t.Tag = tInfo
         Return t
@@ -736,7 +747,7 @@ Partial Public Class frmMain
         Details = p
         Details.Description = Project.ProjectName
         Details.ItemID = Project.ProjectID
-        Details.ItemType = BriveNorData.ObjectType.otProject
+        Details.ItemType = BriveNorData.ObjectType.Project
 
         ProjectTree.Tag = Details
         Return ProjectTree

@@ -13,11 +13,28 @@ Partial Public Class frmMain
 
 #Region " Windows Form Designer generated code "
 
+    Public Sub New()
+        MyBase.New()
+        InitializeComponent()
+        ' The tree's images, in the index order the other forms use.
+        Me.ImageList1.Images.Add(New Icon(System.Reflection.Assembly.GetExecutingAssembly.GetManifestResourceStream("BrineVex.client16.ico"), 16, 16))
+        Me.ImageList1.Images.Add(New Icon(System.Reflection.Assembly.GetExecutingAssembly.GetManifestResourceStream("BrineVex.project16.ico"), 16, 16))
+        Me.ImageList1.Images.Add(New Icon(System.Reflection.Assembly.GetExecutingAssembly.GetManifestResourceStream("BrineVex.task16.ico"), 16, 16))
+        Me.ImageList1.Images.Add(New Icon(System.Reflection.Assembly.GetExecutingAssembly.GetManifestResourceStream("BrineVex.job16.ico"), 16, 16))
+        Me.ImageList1.Images.Add(New Icon(System.Reflection.Assembly.GetExecutingAssembly.GetManifestResourceStream("BrineVex.selected16.ico"), 16, 16))
+        Me.ImageList1.Images.Add(New Icon(System.Reflection.Assembly.GetExecutingAssembly.GetManifestResourceStream("BrineVex.jobpaused.ico"), 16, 16))
+        Me.ImageList1.Images.Add(New Icon(System.Reflection.Assembly.GetExecutingAssembly.GetManifestResourceStream("BrineVex.jobrun.ico"), 16, 16))
+        Me.ImageList1.Images.Add(New Icon(System.Reflection.Assembly.GetExecutingAssembly.GetManifestResourceStream("BrineVex.runningchild16.ico"), 16, 16))
+    End Sub
+
 #End Region
 
 #Region "Constants"
     Private Const DaysToLimitBeta As Integer = 60
     Private Const DaysToLimitTrial As Integer = 15
+    Private Const SysVersion As Double = 3.0
+    Private ReadOnly VersionDate As String = System.IO.File.GetLastWriteTime(System.Reflection.Assembly.GetExecutingAssembly().Location).ToString("yyyy-MM-dd")
+    Private RunningNode As TreeNode
 #End Region
 
 #Region "private properties"
@@ -42,7 +59,7 @@ Partial Public Class frmMain
 
     
 
-    Private Sub tvClients_AfterSelect(ByVal sender As Object, ByVal e As System.Windows.Forms.TreeViewEventArgs)
+    Private Sub tvClients_AfterSelect(ByVal sender As Object, ByVal e As System.Windows.Forms.TreeViewEventArgs) Handles tvClients.AfterSelect
         Dim treeitem As BriveNor.BriveNorData.TreeParentInfo
         ' Reassigning JobFile when the job data set is missing or has no tables comes before any
         ' tree lookups in this handler.
@@ -82,14 +99,14 @@ Partial Public Class frmMain
                 Case BriveNor.BriveNorData.ObjectType.Project
                     'get a list of tasks for this project
                     If tvClients.SelectedNode.Nodes.Count = 0 Then
-                        GetChildJobs(treeitem.ItemID, BriveNor.BriveNorData.ParentType.Projects, tvClients.SelectedNode)
+                        GetChildJobs(treeitem.ItemID, BriveNor.BriveNorData.ParentType.Project, tvClients.SelectedNode)
                         BuildTaskNodes(tvClients.SelectedNode)
                         tvClients.SelectedNode.Expand()
                     End If
 
                 Case BriveNor.BriveNorData.ObjectType.Task
                     If tvClients.SelectedNode.Nodes.Count = 0 Then
-                        GetChildJobs(treeitem.ItemID, BriveNor.BriveNorData.ParentType.Tasks, tvClients.SelectedNode)
+                        GetChildJobs(treeitem.ItemID, BriveNor.BriveNorData.ParentType.Task, tvClients.SelectedNode)
                         tvClients.SelectedNode.Expand()
                     End If
 
@@ -173,7 +190,7 @@ Partial Public Class frmMain
     ''' Only .bjf files are offered. OpenJobFile then checks that the chosen file belongs to the
     ''' open series.
     ''' </summary>
-    Private Sub mnufileopenJobs_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub mnufileopenJobs_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuFileOpenJobs.Click
 
         OpenFileDialog1.Filter = "BriveNor Project Files|*.bjf"
         OpenFileDialog1.FileName = "BriveNor.bjf"
@@ -185,7 +202,7 @@ Partial Public Class frmMain
 
     End Sub
 
-    Private Sub ResizeScreen(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub ResizeScreen(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Resize
         ' On the first call both values are zero, so layout always runs unless the working area
         ' has not changed since the last call.
         If LastWidth = Screen.PrimaryScreen.WorkingArea.Width And LastHeight = Screen.PrimaryScreen.WorkingArea.Height Then
@@ -257,7 +274,7 @@ Partial Public Class frmMain
             lblSupportInfo.Bounds = New Rectangle(4, lblWebSite.Bottom + 2, Me.Width - 8, 40)
 
 
-            If DataManager.Settings.EntryMethod = TimeEntryMode.DurationFirstTouch Then
+            If DataManager.Settings.EntryMethod = TimeEntryMode.Durations Then
                 SetEntryDurations()
             Else
                 SetEntryFullTimer()
@@ -285,7 +302,7 @@ Partial Public Class frmMain
         Dim wd As Integer 'stores the width of the displayed fields, approx 2/3 scrn wd
         tvClients.Font = f 'set the size of the treeview font as well.
 
-        If DataManager.Settings.EntryMethod = TimeEntryMode.DurationFirstTouch Then
+        If DataManager.Settings.EntryMethod = TimeEntryMode.Durations Then
             tabEntry.Text = "Durations"
         Else
             tabEntry.Text = "Full Timer"

@@ -125,7 +125,7 @@ Partial Public Class frmMain
             .Format = DateTimePickerControl.DateTimePickerFormat.[Short]
             ' Built from year, month and day only, so the picker holds today at midnight with no
             ' time part.
-            .Value = New Date(Year(Now()), Month(Now()), Day(Now()))
+            .Value = New Date(Year(Now()), Month(Now()), DateAndTime.Day(Now()))
             .Font = sFont
         End With
 
@@ -344,7 +344,7 @@ Partial Public Class frmMain
         Hide()
     End Sub
 
-    Private Sub mnuProjectReport_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mnuProjectReport_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuProjectReport.Click
         Dim ProjectID As BriveNorData.ProjectDetails
         Dim ginfo As New BriveNorData.TreeParentInfo
         ' Needs a selected tree node whose Tag is a TreeParentInfo. With no selection,
@@ -362,7 +362,7 @@ Partial Public Class frmMain
         frmReports.Show()
     End Sub
 
-    Private Sub frmReports_Closed(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub frmReports_Closed(ByVal sender As Object, ByVal e As System.EventArgs) Handles frmReports.Closed
         Show()
         Focus()
     End Sub
@@ -398,7 +398,11 @@ Partial Public Class frmMain
 
 
 
-    Private Sub DataMan_ArchivejobsLoaded()
+    Private Sub DataMan_ArchivejobsLoaded() Handles DataMan.ArchivejobsLoaded
+        If InvokeRequired Then
+            BeginInvoke(New MethodInvoker(AddressOf DataMan_ArchivejobsLoaded))
+            Return
+        End If
         CheckRunningJobs()
 
     End Sub
@@ -420,7 +424,7 @@ Partial Public Class frmMain
 
     Private Sub txtComments_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles txtComments.TextChanged
         'This is only required on older devices
-        If DataManager.Settings.EntryMethod = TimeEntryMode.PlusMmessagingMode Then
+        If DataManager.Settings.EntryMethod = TimeEntryMode.OneTouchTimer Then
             If Not IsNothing(tbStartTime) Then
                 tbStartTime.Enabled = False
                 ' Every change to the text starts a new thread, so several can be waiting at once.

@@ -47,5 +47,32 @@ Partial Class frmMain
 	Friend WithEvents txtDuration As System.Windows.Forms.TextBox
 	Friend WithEvents cmdEnterDuration As System.Windows.Forms.Button
 	Friend WithEvents cmbDescription As System.Windows.Forms.ComboBox
+	Friend WithEvents MainMenu1 As System.Windows.Forms.MainMenu
+	Friend WithEvents ctxTasks As System.Windows.Forms.ContextMenu
+	Friend WithEvents ImageList1 As System.Windows.Forms.ImageList
+	Friend WithEvents mnuFileNew As System.Windows.Forms.MenuItem
+	Friend WithEvents mnuExit As System.Windows.Forms.MenuItem
+	Friend WithEvents mnuCopyJob2 As System.Windows.Forms.MenuItem
+	Friend WithEvents mnuCut2 As System.Windows.Forms.MenuItem
+	Friend WithEvents mnuPaste2 As System.Windows.Forms.MenuItem
+	Friend WithEvents mnuDelete2 As System.Windows.Forms.MenuItem
+	Friend WithEvents mnuExpand2 As System.Windows.Forms.MenuItem
+	Friend WithEvents mnuCollapse2 As System.Windows.Forms.MenuItem
+	Friend WithEvents mnuRebuildTree As System.Windows.Forms.MenuItem
+	Friend WithEvents mnuArchive2 As System.Windows.Forms.MenuItem
+	Friend WithEvents mnuExport As System.Windows.Forms.MenuItem
+	Friend WithEvents mnuAbout As System.Windows.Forms.MenuItem
+	Friend WithEvents mnuHelp As System.Windows.Forms.MenuItem
+	Friend WithEvents mnuNewClient As System.Windows.Forms.MenuItem
+	Friend WithEvents mnuNewProject As System.Windows.Forms.MenuItem
+	Friend WithEvents mnuNewTask As System.Windows.Forms.MenuItem
+	Friend WithEvents mnuCopyJob As System.Windows.Forms.MenuItem
+	Friend WithEvents mnuCut As System.Windows.Forms.MenuItem
+	Friend WithEvents mnuPaste As System.Windows.Forms.MenuItem
+	Friend WithEvents mnuDelete As System.Windows.Forms.MenuItem
+	Friend WithEvents mnuArchive As System.Windows.Forms.MenuItem
+	Friend WithEvents mnuCollapse As System.Windows.Forms.MenuItem
+	Friend WithEvents mnuExpand As System.Windows.Forms.MenuItem
+	Friend WithEvents mnuProjectReport As System.Windows.Forms.MenuItem
 
 End Class

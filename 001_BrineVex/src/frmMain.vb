@@ -477,7 +477,7 @@ Partial Public Class frmMain
             projNode.Tag = newProjectData
 
             'Get Child Jobs
-            GetChildJobs(projID, ParentType.projectID, projNode)
+            GetChildJobs(projID, ParentType.Project, projNode)
 
             'Get Tasks
             BuildTaskNodes(projNode)
@@ -570,7 +570,7 @@ Partial Public Class frmMain
             JobEndTime = FormatDateTime(newJobData.EndTime, DateFormat.GeneralDate)
             ' A running job has no final duration yet, so its label shows the minutes from its
             ' start time until now.
-            If newJobData.JobStatus = JobStatus.Running Then
+            If newJobData.JobStatus = JobStatus.InProgress Then
                 strJobDesc = BClass.GenerateJobString(newJobData, DateDiff(DateInterval.Minute, newJobData.StartTime, Now), newJobData.Rest)
             Else
                 strJobDesc = BClass.GenerateJobString(newJobData, newJobData.Duration, newJobData.Rest)
@@ -580,7 +580,7 @@ Partial Public Class frmMain
             jobNode.Tag = newJobData
             '***************************************************************************************
             'determine the last timer to be added
-            If DataManager.Settings.EntryMethod = TimeEntryMode.TimerEntries Then
+            If DataManager.Settings.EntryMethod = TimeEntryMode.FullTimer Then
                 ' Every non-archived job overwrites RunningNode, so it ends on the last such job
                 ' built.
                 If newJobData.JobStatus <> JobStatus.Archived Then
@@ -589,7 +589,7 @@ Partial Public Class frmMain
             End If
             '***************************************************************************************
             Select Case newJobData.JobStatus
-                Case JobStatus.Running
+                Case JobStatus.InProgress
                     BClass.AddToRunningJobList(newJobData)
                     jobNode.ImageIndex = 6
                     AddtoRunningNodes(newJobData.JobID, jobNode)
@@ -599,7 +599,7 @@ Partial Public Class frmMain
                     SetParentIcons(jobNode.Parent, False, 0)
                     ' User-parented jobs also mark the node two levels above the node they were
                     ' added to with icon 7, so that node must be at least two levels deep.
-                    If ParentType = BriveNor.BriveNorData.ParentType.userID Then
+                    If ParentType = BriveNor.BriveNorData.ParentType.Task Then
                         NodeToAddTo.Parent.Parent.ImageIndex = 7
                     End If
                 Case JobStatus.Paused
@@ -608,7 +608,7 @@ Partial Public Class frmMain
                     AddtoRunningNodes(newJobData.JobID, jobNode)
                     tvClients.SelectedNode = jobNode
                     SetParentIcons(jobNode.Parent, False, 0)
-                    If ParentType = BriveNor.BriveNorData.ParentType.userID Then
+                    If ParentType = BriveNor.BriveNorData.ParentType.Task Then
                         NodeToAddTo.Parent.Parent.ImageIndex = 7
                     End If
                 Case Else

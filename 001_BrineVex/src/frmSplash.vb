@@ -16,4 +16,15 @@ Public Class frmSplash
 
     End Sub
 
+    ''' <summary>
+    ''' Moves the bar while the files load, and closes the splash once the job file has loaded.
+    ''' </summary>
+    Private Sub myTimer_Tick(ByVal sender As Object, ByVal e As System.EventArgs) Handles myTimer.Tick
+        ProgressBar1.Value = (ProgressBar1.Value + 1) Mod (ProgressBar1.Maximum + 1)
+        If Not BriveNor.BriveNorData.DataManager.StartInProgress Then
+            myTimer.Enabled = False
+            Close()
+        End If
+    End Sub
+
 End Class

@@ -122,6 +122,7 @@ Public Class BriveNorData
         Completed = 0   'Job is finished
         InProgress = 1  'Job is still running
         Paused = 2      'Job has been suspended for this day and will be self-closed
+        Archived = 3    'Never stored: archived jobs move to month files
     End Enum
     ''' <summary>
     ''' The chargability status of an object
@@ -1879,6 +1880,14 @@ Public Class BriveNorData
         TimeDisplay = 1
         DecimalDisplay = 2
         MinutesDisplay = 3
+    End Enum
+    ''' <summary>
+    ''' The bits of Settings.JobDisplay that GenerateJobString reads.
+    ''' </summary>
+    Public Enum JobTimes
+        Description = 1
+        StartTime = 2
+        Duration = 4
     End Enum
     ' This is how we tell the 
     ' time entry system we want 
