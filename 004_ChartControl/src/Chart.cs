@@ -1,16 +1,19 @@
 using System;
+using System.Collections;
 using System.Drawing;
 using System.Windows.Forms;
 
 namespace ChartControl
 {
 	/// <summary>
-	/// Column chart control that draws itself from Values. Every property setter invalidates the
-	/// control, so the next paint picks up the change.
+	/// Bar or line chart control that draws its series, or Values when it has none, under its Text
+	/// as heading. Every property setter invalidates the control, so the next paint picks up the
+	/// change.
 	/// </summary>
 	public class Chart : System.Windows.Forms.Control
 	{
 		private DataPointDictionary m_dpdValues = new DataPointDictionary();
+		private ArrayList m_alSeries = new ArrayList();
 
 		private const int iY_AXIS_SECTIONS = 10;
 
@@ -29,6 +32,10 @@ namespace ChartControl
 		private bool m_draw_scale_values = true;
 		private bool m_draw_scale_lines = false;
 		private bool m_draw_bottom_values = true;
+		private ChartType m_type = ChartType.Bars;
+		private bool m_filled_line = true;
+		private bool m_auto_y_scale = true;
+		private int m_scale_intervals = 1;
 
 		private float				fCenterX;
 		private int					iFontLabelHeight;
@@ -43,15 +50,42 @@ namespace ChartControl
 			Invalidate();
 		}
 
+		public void ClearAll()
+		{
+			m_alSeries.Clear();
+			Clear();
+		}
+
+		public void AddSeries(Series s)
+		{
+			m_alSeries.Add(s);
+			Invalidate();
+		}
+
 		/// <summary>
-		/// Starts from zero, so an empty list or one holding only negative values yields 0, and the
-		/// scale then tops out at 0.
+		/// The series drawn: those added, or else Values in BarColor.
+		/// </summary>
+		private ArrayList DrawnSeries()
+		{
+			if(m_alSeries.Count > 0)
+				return m_alSeries;
+			Series s = new Series();
+			s.m_dpdValues = m_dpdValues;
+			s.SeriesColor = m_bar_color;
+			ArrayList al = new ArrayList();
+			al.Add(s);
+			return al;
+		}
+
+		/// <summary>
+		/// Starts from zero, so an empty list or one holding only negative values yields 0.
 		/// </summary>
 		private float CalculateMaxValue()
 		{
 			float		max=0, currvalue=0;
 
-			foreach(PointObject p in m_dpdValues)
+			foreach(Series s in DrawnSeries())
+			foreach(PointObject p in s.m_dpdValues)
 			{
 				currvalue = (float)p.param;
 
@@ -60,6 +94,62 @@ namespace ChartControl
 			}
 
 			return max;
+		}
+
+		/// <summary>
+		/// The control's Text is the chart's title, drawn as the heading.
+		/// </summary>
+		protected override void OnTextChanged(EventArgs e)
+		{
+			m_strHeading = Text;
+			Invalidate();
+			base.OnTextChanged(e);
+		}
+
+		public ChartType Type {
+			get	{ return m_type; }
+			set
+			{
+				m_type = value;
+				Invalidate();
+			}
+		}
+
+		/// <summary>
+		/// For a line chart, fills the area under each line in its series colour.
+		/// </summary>
+		public bool FilledLine {
+			get	{ return m_filled_line; }
+			set
+			{
+				m_filled_line = value;
+				Invalidate();
+			}
+		}
+
+		/// <summary>
+		/// True splits the Y axis into ten sections up to the largest value; false steps it by
+		/// ScaleIntervals.
+		/// </summary>
+		public bool AutoYScale {
+			get	{ return m_auto_y_scale; }
+			set
+			{
+				m_auto_y_scale = value;
+				Invalidate();
+			}
+		}
+
+		/// <summary>
+		/// The Y step in data units when AutoYScale is off.
+		/// </summary>
+		public int ScaleIntervals {
+			get	{ return m_scale_intervals; }
+			set
+			{
+				m_scale_intervals = value;
+				Invalidate();
+			}
 		}
 
 		/// <summary>
@@ -334,6 +424,9 @@ namespace ChartControl
 			if(!m_draw_scale_values)
 				chart_left_margin = 0;
 
+			// The legend takes a strip at the bottom, under the X values.
+			int iLegendHeight = DrawLegend(g, 0, false);
+
 			// The top margin leaves room for headings: 0 with none, 12 with a heading only, 25
 			// with both.
 			if(m_strHeading == "")
@@ -360,25 +453,34 @@ namespace ChartControl
 			rcChart = new Rectangle(chart_left_margin,
 									chart_top_margin,
 									Width-chart_left_margin,
-									Height-chart_top_margin-chart_bottom_margin);
+									Height-chart_top_margin-chart_bottom_margin-iLegendHeight);
 			g.FillRectangle(new SolidBrush(m_chart_back_color), rcChart);
+			DrawLegend(g, rcChart.Bottom+chart_bottom_margin, true);
 
-
-			// The division is done on integers before the result becomes a float. A 205 px chart
-			// gives 20 px sections, so the ten sections span 200 px and the top 5 px get no grid
-			// line.
-			sectionheight = rcChart.Height/iY_AXIS_SECTIONS;
 			i = 0;
 			j = 0;
 			// This height is used to centre each scale value vertically on its grid line.
 			iFontLabelHeight = (int)g.MeasureString("01234567890", Font).Height;
 
 			fMaxValue = CalculateMaxValue();
-			// With a maximum of 50, the eleven labels run 0, 5, ..., 50, each rounded to three
-			// decimals.
-			float fStepValue = fMaxValue/iY_AXIS_SECTIONS;
+			// AutoYScale: with a maximum of 50, the eleven labels run 0, 5, ..., 50, each rounded
+			// to three decimals. Otherwise the scale steps by ScaleIntervals up to the first step
+			// at or above the maximum. An all-zero chart still gets a scale above 0.
+			int iSections = iY_AXIS_SECTIONS;
+			float fStepValue;
+			if(m_auto_y_scale)
+				fStepValue = (fMaxValue > 0 ? fMaxValue : iY_AXIS_SECTIONS)/iY_AXIS_SECTIONS;
+			else
+			{
+				fStepValue = m_scale_intervals;
+				iSections = Math.Max(1, (int)Math.Ceiling(fMaxValue/fStepValue));
+			}
+			float fScaleMax = iSections*fStepValue;
+			sectionheight = (float)rcChart.Height/iSections;
+			// Steps closer than a line of text get a label only every nth step.
+			int iLabelEvery = Math.Max(1, (int)Math.Ceiling(iFontLabelHeight/sectionheight));
 
-			for(int y = 0; y <= iY_AXIS_SECTIONS; y++)
+			for(int y = 0; y <= iSections; y++)
 			{
 				string strValue = string.Format( "{0}", Math.Round(y*fStepValue, 3) );
 				j = (int)(rcChart.Bottom-(sectionheight * y));
@@ -391,41 +493,58 @@ namespace ChartControl
 				if(i > rcChart.Height-3)
 					i-=3;
 			
-				if(m_draw_scale_values)
+				if(m_draw_scale_values && y % iLabelEvery == 0)
 					g.DrawString(strValue, Font, new SolidBrush(Color.Black), 0, i);
 
 				// The lines at the chart bottom (y = 0) and at the topmost step are left out.
-				if(m_draw_scale_lines && y != iY_AXIS_SECTIONS && y!=0)
+				if(m_draw_scale_lines && y != iSections && y!=0)
 					g.DrawLine(new Pen(m_scale_line_color), rcChart.Left, j, rcChart.Right-1, j);
 			}
 
+			// Bars take a column for every point of every series. A line chart's series share the
+			// columns by position.
+			ArrayList alSeries = DrawnSeries();
+			int iColumns = 0;
+			foreach(Series s in alSeries)
+				iColumns = m_type == ChartType.Line ? Math.Max(iColumns, s.m_dpdValues.Count) : iColumns + s.m_dpdValues.Count;
+
 			// With no values only the background and scale are drawn, and the column-width
 			// division below never runs with a zero count.
-			if(m_dpdValues.Count == 0)
+			if(iColumns == 0)
 				return;
+
+			// X values that would overlap the one before are left out.
+			float fLabelRight = float.MinValue;
+
+			if(m_type == ChartType.Line)
+			{
+				DrawLines(g, alSeries, rcChart, iColumns, fScaleMax, ref fLabelRight);
+				return;
+			}
 
 			int columnwidth;
 			Rectangle rcColumn;
 
 			// A width of 300 with four values and zero margin gives 75 px per column. Any
 			// remainder of the integer division is left unused.
-			columnwidth = (rcChart.Width - (m_dpdValues.Count+1) * m_column_margin)/m_dpdValues.Count;
+			columnwidth = (rcChart.Width - (iColumns+1) * m_column_margin)/iColumns;
 			rcColumn = new Rectangle(0, 0, 
 									 columnwidth, 0);
 
 			int			currcolumn;
 
-			foreach(PointObject p in m_dpdValues)
+			foreach(Series s in alSeries)
+			foreach(PointObject p in s.m_dpdValues)
 			{
-				// Column height is proportional to the largest value: with a chart height of 200
-				// and a maximum of 50, a value of 25 gives a 100 px column.
-				currcolumn = (int)((float)p.param * (rcChart.Height / fMaxValue));
+				// Column height is proportional to the top of the scale: with a chart height of 200
+				// and a scale to 50, a value of 25 gives a 100 px column.
+				currcolumn = (int)((float)p.param * (rcChart.Height / fScaleMax));
 
 				rcColumn.Y = rcChart.Bottom - currcolumn;
 				// Half the leftover width is added to centre the group. Width 302 with four 75 px
 				// columns leaves 2 px, so the first column starts 1 px in, then one pixel further
 				// left because of the -1.
-				rcColumn.X = rcChart.Left + (rcChart.Width - (columnwidth * m_dpdValues.Count))/2 
+				rcColumn.X = rcChart.Left + (rcChart.Width - (columnwidth * iColumns))/2 
 						   + (cntColor+1) * m_column_margin + cntColor * columnwidth - 1;
 				rcColumn.Height = currcolumn;
 				
@@ -433,7 +552,7 @@ namespace ChartControl
 				if(m_multi_color)
 					g.FillRectangle(brc[cntColor], rcColumn);
 				else
-					g.FillRectangle(new SolidBrush(m_bar_color ), rcColumn);
+					g.FillRectangle(new SolidBrush(s.SeriesColor), rcColumn);
 
 				if(m_draw_bar_border)
 				{
@@ -443,19 +562,91 @@ namespace ChartControl
 					g.DrawRectangle(new Pen(m_bar_border_color), rcColumn);
 				}
 
-				// Centres the name under its column. A name wider than the column spreads over its
-				// neighbours.
-				fCenterX = rcColumn.X + (rcColumn.Width - g.MeasureString(p.name, Font).Width)/2;
-
-				// Names sit 5 px below the chart, inside the bottom margin.
-				g.DrawString(p.name, 
-							Font,
-							new SolidBrush(Color.Black), 
-							fCenterX , 
-							rcChart.Bottom+5); 
+				DrawXValue(g, p.name, rcColumn.X + rcColumn.Width/2f, rcChart.Bottom, ref fLabelRight);
 
 				cntColor++;
 			}
+		}
+
+		/// <summary>
+		/// Draws one polyline per series in its colour, point k in the middle of column k, filled
+		/// down to the axis when FilledLine is set. The X values come from the first series.
+		/// </summary>
+		private void DrawLines(Graphics g, ArrayList alSeries, Rectangle rcChart, int iColumns, float fScaleMax, ref float fLabelRight)
+		{
+			float fColumnWidth = (float)rcChart.Width/iColumns;
+
+			foreach(Series s in alSeries)
+			{
+				int n = s.m_dpdValues.Count;
+				PointF[] pts = new PointF[n];
+				for(int k = 0; k < n; k++)
+					pts[k] = new PointF(rcChart.Left + (k + 0.5f)*fColumnWidth,
+										rcChart.Bottom - ((PointObject)s.m_dpdValues[k]).param * rcChart.Height / fScaleMax);
+
+				if(n > 1 && m_filled_line)
+				{
+					PointF[] area = new PointF[n + 2];
+					pts.CopyTo(area, 0);
+					area[n] = new PointF(pts[n-1].X, rcChart.Bottom);
+					area[n+1] = new PointF(pts[0].X, rcChart.Bottom);
+					g.FillPolygon(new SolidBrush(s.SeriesColor), area);
+				}
+				else if(n > 1)
+					g.DrawLines(new Pen(s.SeriesColor), pts);
+
+				foreach(PointF pt in pts)
+					g.FillRectangle(new SolidBrush(s.SeriesColor), pt.X - 1, pt.Y - 1, 3, 3);
+			}
+
+			int iPoint = 0;
+			foreach(PointObject p in ((Series)alSeries[0]).m_dpdValues)
+				DrawXValue(g, p.name, rcChart.Left + (iPoint++ + 0.5f)*fColumnWidth, rcChart.Bottom, ref fLabelRight);
+		}
+
+		/// <summary>
+		/// Centres an X value on fCentre, 5 px below the chart. It is left out when it would
+		/// overlap the value drawn before it, whose right edge is fLabelRight.
+		/// </summary>
+		private void DrawXValue(Graphics g, string name, float fCentre, int iChartBottom, ref float fLabelRight)
+		{
+			float fWidth = g.MeasureString(name, Font).Width;
+
+			if(fCentre - fWidth/2 < fLabelRight)
+				return;
+			g.DrawString(name, Font, new SolidBrush(Color.Black), fCentre - fWidth/2, iChartBottom+5);
+			fLabelRight = fCentre + fWidth/2;
+		}
+
+		/// <summary>
+		/// Lays out the legend: a swatch and the label of each series that has a label, in rows
+		/// across the width from top. Draws it only when bDraw is set, and returns its height.
+		/// </summary>
+		private int DrawLegend(Graphics g, int top, bool bDraw)
+		{
+			int iRow = (int)g.MeasureString("0", Font).Height;
+			int x = 0, y = top;
+			bool bAny = false;
+
+			foreach(Series s in m_alSeries)
+			{
+				if(String.IsNullOrEmpty(s.SeriesLabel))
+					continue;
+				int w = iRow + (int)g.MeasureString(s.SeriesLabel, Font).Width + 4;
+				if(x > 0 && x + w > Width)
+				{
+					x = 0;
+					y += iRow;
+				}
+				if(bDraw)
+				{
+					g.FillRectangle(new SolidBrush(s.SeriesColor), x + 2, y + 2, iRow - 4, iRow - 4);
+					g.DrawString(s.SeriesLabel, Font, new SolidBrush(Color.Black), x + iRow, y);
+				}
+				x += w;
+				bAny = true;
+			}
+			return bAny ? y + iRow - top : 0;
 		}
 
 		protected override void OnPaint(PaintEventArgs e)
