@@ -23,7 +23,7 @@ Public Class frmSplash
         ProgressBar1.Value = (ProgressBar1.Value + 1) Mod (ProgressBar1.Maximum + 1)
         If Not BriveNor.BriveNorData.DataManager.StartInProgress Then
             myTimer.Enabled = False
-            Close()
+            Dispose()
         End If
     End Sub
 
