@@ -846,13 +846,11 @@ Public Class BriveNorData
                     OpenFileMonth = 12
                     FileYear = Today.Year - 1
                 Case Else
-                    OpenFileMonth = Today.Month - 2 ' this is minus 2 because the load function assumes you are passing in the month
-                    'BEFORE the file you want to open.
+                    OpenFileMonth = Today.Month - 1 ' as in RunArchive, the month AFTER the newest month file
                     FileYear = Today.Year
             End Select
-            'we assume that the last file was last year
+            ' The walk starts at the newest month RunArchive writes, two months before today.
             tmpArchiveCycle = GetPreviousMonth(OpenFileMonth, FileYear)
-            tmpArchiveCycle = GetPreviousMonth(tmpArchiveCycle.FirstDay.Month, tmpArchiveCycle.FirstDay.Year)
             ' MonthsFilesToOpen is the most month files merged; the default 0 loads none. The walk
             ' goes backwards and stops at the first month with no loadable file.
             For iMonth = 1 To Settings.MonthsFilesToOpen
@@ -1059,8 +1057,9 @@ Public Class BriveNorData
             'see if we have job data - if not - bail
             If dsJobData.Tables("Jobs").Rows.Count = 0 Then Exit Sub
 
-            ' StartTimeDate is read from Rows(0) and sets how far back the loop below goes.
-            Dim StartTimeDate As Date = fromSQLDate(dsJobData.Tables("Jobs").Rows(0)("starttime"))
+            ' StartTimeDate is the earliest start in the sorted view and sets how far back the loop
+            ' below goes.
+            Dim StartTimeDate As Date = fromSQLDate(dsJobData.Tables("Jobs").DefaultView(0)("starttime"))
             Dim EndTimeDate As Date = fromSQLDate(dsJobData.Tables("Jobs").Rows(dsJobData.Tables("Jobs").Rows.Count - 1)("starttime"))
             'get the previous month to today
             'if today is a month before the first month - process - otherwise - exit
@@ -2358,14 +2357,14 @@ Public Class BriveNorData
         End Select
         ' When the block size divides 60, rounding up can only reach exactly 60 minutes, and that
         ' is carried into the hour. With block 15 Forwards, 23:55 reaches hour 24, which becomes
-        ' hour 0 with the date replaced below.
+        ' hour 0 of the next day.
         If varMin = 60 Then
             varMin = 0
             varHour += 1
             If varHour = 24 Then
                 varHour = 0
                 'There has to be an override to the orginal date - as if we are rounding we can rounding both hour and date
-                shortDate = DateAdd(DateInterval.Day, 1, Date.Today)
+                shortDate = DateAdd(DateInterval.Day, 1, shortDate)
             End If
         End If
         Dim roundedData As RoundedDateTime
