@@ -52,12 +52,12 @@ Imports System.IO
         End If
         If Not appPath Is Nothing Then
             If arg Is Nothing Then
-                Process.Start(String.Format("""{0}""", appPath))
+                Process.Start(appPath)
             Else
                 ' The setup file path is quoted so that a path with spaces reaches the app manager
                 ' as one argument. Process.Start does not wait, so the installer carries on while
                 ' the app manager runs.
-                Dim ceAppMgr As Process = Process.Start(String.Format("""{0}""", appPath), String.Format("""{0}""", arg))
+                Dim ceAppMgr As Process = Process.Start(appPath, String.Format("""{0}""", arg))
             End If
         Else
             System.Windows.Forms.MessageBox.Show("Could not find app manager")
