@@ -63,11 +63,12 @@ Partial Public Class frmMain
         'Set the time and duration boxes
         If DataManager.Settings.EntryMethod = TimeEntryMode.FullTimer Then
             Me.tbStartTime.Time = New TimeBoxControl.Time(JobDetails.StartTime.Hour, JobDetails.StartTime.Minute)
-            ' Only stopped or paused jobs have an end time worth showing.
+            ' Only stopped or paused jobs have an end time worth showing. A running job's end box
+            ' shows the current time, as Stop and Pause read it.
             If JobDetails.JobStatus = JobStatus.Completed Or JobDetails.JobStatus = JobStatus.Paused Then
                 Me.tbEndTime.Time = New TimeBoxControl.Time(JobDetails.EndTime.Hour, JobDetails.EndTime.Minute)
             Else
-                Me.tbStartTime.Time = New TimeBoxControl.Time(JobDetails.StartTime.Hour, JobDetails.StartTime.Minute)
+                Me.tbEndTime.Time = New TimeBoxControl.Time(Now.Hour, Now.Minute)
             End If
 
             Me.txtRestTime.Text = FormatDuration(JobDetails.Rest).FormatedDuration
@@ -471,6 +472,7 @@ Partial Public Class frmMain
                     pgbMain.Value += 1
                     tv.ImageIndex = 6
                     tv.SelectedImageIndex = 4
+                    tv.Tag = tmpDetails
 
                     'set the focus to a running task which as just been added.
                     tvClients.SelectedNode = tv
@@ -478,7 +480,6 @@ Partial Public Class frmMain
                     'Set all the parent icons to running
                     SetParentIcons(tv.Parent, False, 0)
 
-                    tv.Tag = tmpDetails
                     pgbMain.Value += 1
 
                     'Add the job to the list of running jobs
