@@ -533,7 +533,9 @@ Partial Public Class frmMain
     Private Sub frmMain_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Dim splash As New frmSplash
         splash.Show()
-        DataMan.InitializeSettings()
+        ' Loading starts once the window's handle is made: the loaders' events are then passed to
+        ' this thread (Mono reports no InvokeRequired while Load runs inside the handle's creation).
+        BeginInvoke(New MethodInvoker(AddressOf DataMan.InitializeSettings))
 
         If tvClients.Nodes.Count = 0 Then
         End If
