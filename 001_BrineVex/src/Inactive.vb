@@ -29,13 +29,13 @@ Public Class Inactive
     Private Sub Inactive_Resize(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Resize
         ' The list sits under the 52-pixel label and leaves 26 pixels for the buttons. At width
         ' 240 the list is 232 wide.
-        Me.lsvArchivedItems.Bounds = New Rectangle(4, 52, Me.Width - 8, Me.Height - 78)
+        Me.lsvArchivedItems.Bounds = New Rectangle(4, 52, Me.ClientSize.Width - 8, Me.ClientSize.Height - 78)
         ' Close is right-aligned to the list. Reactivate sits 74 pixels left of it, which is its
         ' 70-pixel width plus a 4-pixel gap.
         Me.cmdClose.Bounds = New Rectangle(Me.lsvArchivedItems.Right - 70, Me.lsvArchivedItems.Bottom + 2, 70, 20)
         Me.cmdUnarchive.Bounds = New Rectangle(Me.cmdClose.Left - 74, Me.lsvArchivedItems.Bottom + 2, 70, 20)
 
-        Me.Label2.Bounds = New Rectangle(4, 0, Me.Width - 8, 52)
+        Me.Label2.Bounds = New Rectangle(4, 0, Me.ClientSize.Width - 8, 52)
     End Sub
 
 #End Region

@@ -44,6 +44,8 @@ Partial Public Class frmMain
 
         mnuCopyItem.Enabled = False
         mnuCopyItem2.Enabled = False
+        ' The context menu's popup may have turned the Edit menu's Copy off for a client.
+        mnuSubCopy2.Enabled = True
 
         mnuCut.Enabled = False
         mnuCut2.Enabled = False
@@ -233,8 +235,8 @@ Partial Public Class frmMain
     End Sub
 
     ''' <summary>
-    ''' Deletes the data first and writes the matching file (projects for clients, projects and
-    ''' tasks; jobs for jobs). The tree node is removed last, so if a delete or write throws, the
+    ''' Deletes the data first and writes the matching files (both for clients, projects and
+    ''' tasks, whose jobs go too; jobs for jobs). The tree node is removed last, so if a delete or write throws, the
     ''' node stays.
     ''' </summary>
     Private Sub DeleteSelectedItem()
@@ -262,14 +264,17 @@ Partial Public Class frmMain
                 Case ObjectType.Client
                     BClass.DeleteClient(treeinfo.ItemID)
                     DataManager.WriteProjectFile()
+                    DataManager.WriteJobFile()
 
                 Case ObjectType.Project
                     BClass.DeleteProject(treeinfo.ItemID)
                     DataManager.WriteProjectFile()
+                    DataManager.WriteJobFile()
 
                 Case ObjectType.Task
                     BClass.DeleteTask(treeinfo.ItemID)
                     DataManager.WriteProjectFile()
+                    DataManager.WriteJobFile()
 
                 Case Else
                     Dim jobid As Guid

@@ -396,7 +396,6 @@ Partial Public Class frmMain
                 NewNode = tvClients.SelectedNode.Nodes.Add(BClass.GenerateJobString(Copy_JobDetails, Copy_JobDetails.Duration, Copy_JobDetails.Rest))
                 NewNode.ImageIndex = 3
                 NewNode.SelectedImageIndex = 4
-                NewNode.Tag = Copy_JobDetails
                 ' A cut keeps the JobID and only re-parents the existing record. A copy below gets
                 ' a new JobID but keeps the source job's times, duration and rest.
                 If CopyObject.copyAction = CopyActionEnum.Cut Then
@@ -413,6 +412,8 @@ Partial Public Class frmMain
                     Copy_JobDetails.JobID = PocketGuid.NewGuid
                     BClass.AddJob(Copy_JobDetails)
                 End If
+                ' Tagged after the copy gets its new JobID, so the node is the copy and not the source.
+                NewNode.Tag = Copy_JobDetails
             Case ObjectType.Task
                 Dim Target_ProjectDetails As ProjectDetails
                 '

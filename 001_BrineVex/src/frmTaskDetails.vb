@@ -68,6 +68,7 @@ Public Class frmTaskDetails
                     ' a pending change in the row state.
                     dr.AcceptChanges()
                 Next
+                BriveNorData.DataManager.WriteJobFile()
                 System.Windows.Forms.Cursor.Current = Cursors.Default
             End If
 

@@ -3403,6 +3403,12 @@ Public Class BriveNorData
             DeleteTask(guIDConversion)
         Next
         DataManager.dsProjects.Tables("Tasks").AcceptChanges()
+        ' Jobs booked to the project itself go too.
+        tmpRow = DataManager.dsJobData.Tables("Jobs").Select("parentid='" & ProjectID.ToString & "'")
+        For i = 0 To UBound(tmpRow)
+            tmpRow(i).Delete()
+        Next
+        DataManager.dsJobData.Tables("Jobs").AcceptChanges()
         tmpRow = DataManager.dsProjects.Tables("Projects").Select("Projectid='" & ProjectID.ToString & "'")
         For i = 0 To UBound(tmpRow)
             tmpRow(i).Delete()
