@@ -16,6 +16,9 @@ Partial Public Class frmMain
     Public Sub New()
         MyBase.New()
         InitializeComponent()
+        ' Under Mono the form's Load runs while its window is being made, before InvokeRequired can
+        ' tell the loaders' threads from this one; made here, the window marshals their events.
+        CreateHandle()
         ' The tree's images, in the index order the other forms use.
         Me.ImageList1.Images.Add(New Icon(System.Reflection.Assembly.GetExecutingAssembly.GetManifestResourceStream("BrineVex.client16.ico"), 16, 16))
         Me.ImageList1.Images.Add(New Icon(System.Reflection.Assembly.GetExecutingAssembly.GetManifestResourceStream("BrineVex.project16.ico"), 16, 16))
@@ -48,7 +51,7 @@ Partial Public Class frmMain
     ''' </summary>
     Private TreeLeft, LabelLeft, ControlLeft, Row1Top, Row2Top, Row3Top, Row4Top, Row5Top As Integer
     ''' <summary>
-    ''' Last working-area size laid out, compared by ResizeScreen to skip repeat layouts.
+    ''' Last client-area size laid out, compared by ResizeScreen to skip repeat layouts.
     ''' </summary>
     Private LastWidth, LastHeight As Integer
 #End Region
@@ -203,16 +206,17 @@ Partial Public Class frmMain
     End Sub
 
     Private Sub ResizeScreen(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Resize
-        ' On the first call both values are zero, so layout always runs unless the working area
-        ' has not changed since the last call.
-        If LastWidth = Screen.PrimaryScreen.WorkingArea.Width And LastHeight = Screen.PrimaryScreen.WorkingArea.Height Then
+        ' On the device the window filled the screen's working area; here the layout reads the
+        ' window's client area, so it follows the window's size. On the first call both values
+        ' are zero, so layout always runs unless the size has not changed since the last call.
+        If LastWidth = ClientRectangle.Width And LastHeight = ClientRectangle.Height Then
             'nothing has changed - no need to act
             Exit Sub
         End If
         ' The size is recorded even when SetOrientation skips layout for lack of settings data, so
         ' another call at the same size does nothing.
-        LastWidth = Screen.PrimaryScreen.WorkingArea.Width
-        LastHeight = Screen.PrimaryScreen.WorkingArea.Height
+        LastWidth = ClientRectangle.Width
+        LastHeight = ClientRectangle.Height
         SetOrientation()
 
 
@@ -223,7 +227,7 @@ Partial Public Class frmMain
         'if condition added post first sync
         If IsNothing(DataManager.dsSettings) = True OrElse DataManager.dsSettings.Tables.Count = 0 Then
         Else
-            If Screen.PrimaryScreen.WorkingArea.Width > Screen.PrimaryScreen.WorkingArea.Height Then
+            If ClientRectangle.Width > ClientRectangle.Height Then
                 'width more than height then landscape
                 'left most pixel for tree and labels
                 TreeLeft = 2
@@ -235,11 +239,11 @@ Partial Public Class frmMain
                 Row4Top = 102
                 Row5Top = 123
                 ' Major version 4 with minor 20 or less keeps all but one pixel of the
-                ' working-area height. Any other version leaves 28 pixels below the tab control.
+                ' client-area height. Any other version leaves 28 pixels below the tab control.
                 If System.Environment.OSVersion.Version.Major = 4 And System.Environment.OSVersion.Version.Minor <= 20 Then
-                    tabFunction.Bounds = New Rectangle(0, 0, Screen.PrimaryScreen.WorkingArea.Width, Screen.PrimaryScreen.WorkingArea.Height - 1)
+                    tabFunction.Bounds = New Rectangle(0, 0, ClientRectangle.Width, ClientRectangle.Height - 1)
                 Else
-                    tabFunction.Bounds = New Rectangle(0, 0, Screen.PrimaryScreen.WorkingArea.Width, Screen.PrimaryScreen.WorkingArea.Height - 28)
+                    tabFunction.Bounds = New Rectangle(0, 0, ClientRectangle.Width, ClientRectangle.Height - 28)
                 End If
 
                 ' Width LabelLeft - 4 = 174 puts the tree's right edge at 176, two pixels short of
@@ -260,7 +264,7 @@ Partial Public Class frmMain
 
 
                 ' Portrait gives the tab control a fixed height of 265 at full width.
-                tabFunction.Bounds = New Rectangle(0, 0, Screen.PrimaryScreen.WorkingArea.Width, 265)
+                tabFunction.Bounds = New Rectangle(0, 0, ClientRectangle.Width, 265)
                 tabEntry.Controls.Add(tvClients)
                 ' The tree covers rows 2 to 126, so portrait Row1Top starts at 127, just below it.
                 tvClients.Bounds = New Rectangle(2, 2, tabEntry.Width - 4, 124)
@@ -317,7 +321,7 @@ Partial Public Class frmMain
         lblComments.Font = f
         ' In landscape each label sits above its control in the right-hand column. In portrait the
         ' label is on the left and the control starts at ControlLeft on the same row.
-        If Screen.PrimaryScreen.WorkingArea.Width > Screen.PrimaryScreen.WorkingArea.Height Then
+        If ClientRectangle.Width > ClientRectangle.Height Then
             rt = lblComments.Bottom + 1
             loc = LabelLeft
             ' The description spans the rest of the page. A 320-pixel landscape page gives 320 -
@@ -375,7 +379,7 @@ Partial Public Class frmMain
         tbStartTime.MinuteIncrement = DataManager.Settings.DefaultTimeBlockSize
         tbStartTime.Font = f
 
-        If Screen.PrimaryScreen.WorkingArea.Width > Screen.PrimaryScreen.WorkingArea.Height Then
+        If ClientRectangle.Width > ClientRectangle.Height Then
             rt = tbStartTime.Bottom + 1
             loc = LabelLeft
         Else
@@ -389,7 +393,7 @@ Partial Public Class frmMain
         lblEnd.Bounds = New Rectangle(loc, rt, 28, 20)
         lblEnd.Text = "End"
         lblEnd.Font = f
-        If Screen.PrimaryScreen.WorkingArea.Width > Screen.PrimaryScreen.WorkingArea.Height Then
+        If ClientRectangle.Width > ClientRectangle.Height Then
             rt = tbStartTime.Bottom + 1
             loc = ControlLeft
         Else
@@ -418,7 +422,7 @@ Partial Public Class frmMain
         txtRestTime.Text = ""
         txtRestTime.Font = f
 
-        If Screen.PrimaryScreen.WorkingArea.Width > Screen.PrimaryScreen.WorkingArea.Height Then
+        If ClientRectangle.Width > ClientRectangle.Height Then
             rt = Row5Top
             loc = ControlLeft
         Else
@@ -434,7 +438,7 @@ Partial Public Class frmMain
         cmdStartStop.Bounds = New Rectangle(loc, rt, 36, 19)
         cmdStartStop.Text = "Start"
         cmdStartStop.Font = f
-        If Screen.PrimaryScreen.WorkingArea.Width > Screen.PrimaryScreen.WorkingArea.Height Then
+        If ClientRectangle.Width > ClientRectangle.Height Then
             rt = Row5Top
             loc = ControlLeft + 38
         Else
@@ -466,7 +470,7 @@ Partial Public Class frmMain
         m_JobDatePicker.Value = New Date(DateAndTime.Year(Now), DateAndTime.Month(Now), DateAndTime.Day(Now))
 
         m_JobDatePicker.Font = f
-        If Screen.PrimaryScreen.WorkingArea.Width > Screen.PrimaryScreen.WorkingArea.Height Then
+        If ClientRectangle.Width > ClientRectangle.Height Then
             rt = txtRestTime.Bottom + 1
             loc = ControlLeft + 38
         Else
@@ -474,7 +478,7 @@ Partial Public Class frmMain
             loc = ControlLeft
         End If
         lblSummary.Font = New Font("Tahoma", 7, FontStyle.Regular)
-        If Screen.PrimaryScreen.WorkingArea.Width > Screen.PrimaryScreen.WorkingArea.Height Then
+        If ClientRectangle.Width > ClientRectangle.Height Then
             ' The summary ends 4 pixels short of the form's right edge. It goes below the buttons
             ' in landscape and below the date picker in portrait.
             lblSummary.Bounds = New Rectangle(txtComments.Left, cmdStartStop.Bottom + 2, Me.Width - (txtComments.Left + 4), 16)

@@ -40,7 +40,7 @@ Partial Public Class frmMain
             .Font = sFont
         End With
 
-        If Screen.PrimaryScreen.WorkingArea.Width > Screen.PrimaryScreen.WorkingArea.Height Then
+        If ClientRectangle.Width > ClientRectangle.Height Then
             ctlTop = lblComments.Bottom + 1
             ctlLeft = LabelLeft
             ' Landscape stacks each control under its label. Width spans the tab minus margins;
@@ -97,7 +97,7 @@ Partial Public Class frmMain
             .Font = sFont
         End With
 
-        If Screen.PrimaryScreen.WorkingArea.Width > Screen.PrimaryScreen.WorkingArea.Height Then
+        If ClientRectangle.Width > ClientRectangle.Height Then
             ctlTop = txtDuration.Bottom + 2
             ctlLeft = ControlLeft
             ctlWidth = tabEntry.Width - (ControlLeft + TreeLeft)
@@ -129,7 +129,7 @@ Partial Public Class frmMain
             .Font = sFont
         End With
 
-        If Screen.PrimaryScreen.WorkingArea.Width > Screen.PrimaryScreen.WorkingArea.Height Then
+        If ClientRectangle.Width > ClientRectangle.Height Then
             ctlTop = m_JobDatePicker.Bottom + 2
             ctlLeft = ControlLeft
             ctlWidth = tabEntry.Width - (ControlLeft + TreeLeft)
@@ -265,7 +265,7 @@ Partial Public Class frmMain
             .LegendWidth = 100
         End With
 
-        If Screen.PrimaryScreen.WorkingArea.Width > Screen.PrimaryScreen.WorkingArea.Height Then
+        If ClientRectangle.Width > ClientRectangle.Height Then
             lblSummaryOf.Bounds = New Rectangle(2, 2, 116, 16)
             cmbSummaryOf.Bounds = New Rectangle(120, 2, 90, 19)
             lblSummaryPeriod.Bounds = New Rectangle(2, cmbSummaryOf.Bottom + 2, 116, 16)
