@@ -40,14 +40,15 @@ Public Class frmExport
     End Sub
 
     ''' <summary>
-    ''' When the working area is wider than it is tall, the list fills the height left after 92
+    ''' The window filled the device's screen; here its client area stands for the screen's working
+    ''' area. When that is wider than it is tall, the list fills the height left after 92
     ''' pixels at the top and 33 at the bottom. The buttons and total move to the right of the end
     ''' date picker. Otherwise the list is a fixed 120 pixels high, with the buttons below it at y
     ''' 216.
     ''' </summary>
     Private Sub SetOrientation(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Resize
         'Make the list view show quite a big more information.
-        If Screen.PrimaryScreen.WorkingArea.Width > Screen.PrimaryScreen.WorkingArea.Height Then
+        If ClientRectangle.Width > ClientRectangle.Height Then
 
             Me.lblDateRange.Bounds = New Rectangle(4, 4, 64, 16)
             Me.m_StartPicker.Bounds = New Rectangle(71, 4, 70, 18)
@@ -59,7 +60,7 @@ Public Class frmExport
             Me.lblTaskDropDown.Bounds = New Rectangle(4, 68, 64, 16)
             Me.cmbTaskList.Bounds = New Rectangle(71, 68, 166, 20)
 
-            Me.lsvJobReport.Bounds = New Rectangle(4, 92, Screen.PrimaryScreen.WorkingArea.Width - 8, Screen.PrimaryScreen.WorkingArea.Height - 125)
+            Me.lsvJobReport.Bounds = New Rectangle(4, 92, ClientRectangle.Width - 8, ClientRectangle.Height - 125)
             Me.cmdGetJobs.Bounds = New Rectangle(Me.m_EndPicker.Right + 2, Me.m_EndPicker.Top, 60, 20)
             Me.cmdExport.Bounds = New Rectangle(Me.m_EndPicker.Right + 2, Me.cmdGetJobs.Bottom + 2, 60, 20)
 
@@ -76,7 +77,7 @@ Public Class frmExport
             Me.lblTaskDropDown.Bounds = New Rectangle(4, 68, 64, 16)
             Me.cmbTaskList.Bounds = New Rectangle(71, 68, 166, 20)
 
-            Me.lsvJobReport.Bounds = New Rectangle(4, 92, Screen.PrimaryScreen.WorkingArea.Width - 8, 120)
+            Me.lsvJobReport.Bounds = New Rectangle(4, 92, ClientRectangle.Width - 8, 120)
             Me.cmdGetJobs.Bounds = New Rectangle(4, 216, 60, 20)
             Me.cmdExport.Bounds = New Rectangle(67, 216, 60, 20)
 
