@@ -616,12 +616,13 @@ Partial Public Class frmMain
             Close()
         End Try
 
+        ' StartInProgress is cleared once the job file has loaded, so that the assignment below
+        ' saves the settings: the files loaded are the ones opened at the next start.
+        BriveNor.BriveNorData.DataManager.StartInProgress = False
         ' The job file name is derived from the project file name: "work.bpf" becomes "work.bjf".
         ' Replace changes every occurrence of ".bpf", not just the extension.
         BriveNor.BriveNorData.DataManager.Settings.JobFile = Replace(DataMan.ProjectFile, ".bpf", ".bjf")
         DataMan.GetArchivedJobs()
-        ' StartInProgress is cleared only once the job file has finished loading.
-        BriveNor.BriveNorData.DataManager.StartInProgress = False
         System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.Default
     End Sub
 

@@ -570,6 +570,10 @@ Public Class BriveNorData
                 ' The ProjectFile setter of UserPreferences does not save the settings. The
                 ' JobFile assignment below does, through ClassSave, unless saving is held back.
                 Settings.ProjectFile = Value
+                ' The job file name follows the project file, for an opened and a new one alike, and
+                ' before either loader starts: "\My Documents\BriveNor.bpf" gives
+                ' "\My Documents\BriveNor.bjf". This setter does not open the job file.
+                Settings.JobFile = Replace(Value, ".bpf", ".bjf")
 
                 ' ValidateFilePath throws for files over 550 KB, so this setter throws before any
                 ' thread starts.
@@ -583,9 +587,6 @@ Public Class BriveNorData
                     ' controls must switch to the UI thread.
                     thread = New Threading.Thread(AddressOf openProjectFile)
                     thread.Start()
-                    ' The job file name follows the project file: "\My Documents\BriveNor.bpf"
-                    ' gives "\My Documents\BriveNor.bjf". This setter does not open the job file.
-                    Settings.JobFile = Replace(Value, ".bpf", ".bjf")
 
                 Else
                     'Create a project data file
