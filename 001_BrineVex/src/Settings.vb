@@ -91,8 +91,10 @@ Public Class settings
                 BriveNorData.DataManager.Settings.DaysToDisplay = 120
             End If
         Else
-            ' A non-numeric entry exits here. Every setting after this point, the SuspendWrite
-            ' reset and the Close call are skipped on this path.
+            ' A non-numeric entry exits here. Every setting after this point and the Close call
+            ' are skipped on this path; writes are let through again first, so the settings made
+            ' so far and this default reach the file.
+            BriveNorData.DataManager.Settings.SuspendWrite = False
             BriveNorData.DataManager.Settings.DaysToDisplay = 7
             MsgBox("Invalid setting (Number of days tasks to display in treeview), please correct and try again", MsgBoxStyle.Exclamation, "Invalid Setting")
             Exit Sub
