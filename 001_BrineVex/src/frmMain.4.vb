@@ -266,9 +266,9 @@ Partial Public Class frmMain
 
         Cursor.Current = System.Windows.Forms.Cursors.WaitCursor
 
-        ' This compares the text box with the stored number, so any change of days to view forces
-        ' a tree rebuild even if the settings form did not ask for one.
-        If frmSettings.nmdSettingsDaysToView.Text <> BClass.DataManager.Settings.DaysToDisplay Then frmSettings.RebuildTreeView = True
+        ' This compares the text box with the stored number as text, so any change of days to view
+        ' (an emptied box too) forces a tree rebuild even if the settings form did not ask for one.
+        If frmSettings.nmdSettingsDaysToView.Text <> BClass.DataManager.Settings.DaysToDisplay.ToString Then frmSettings.RebuildTreeView = True
         ApplySettings()
         SetOrientation()
 

@@ -171,6 +171,7 @@ Public Class FileToolsTests
             opts.nmdSettingsDaysToView.Text = ""
             opts.Close()
             Assert.Contains("Invalid Setting", Messages)
+            Assert.False(main.IsDisposed)
             Assert.Equal("3", Saved("DurationFormat"))
         Finally
             main.Close()
