@@ -16,9 +16,6 @@ Partial Public Class frmMain
     Public Sub New()
         MyBase.New()
         InitializeComponent()
-        ' Under Mono the form's Load runs while its window is being made, before InvokeRequired can
-        ' tell the loaders' threads from this one; made here, the window marshals their events.
-        CreateHandle()
         ' The tree's images, in the index order the other forms use.
         Me.ImageList1.Images.Add(New Icon(System.Reflection.Assembly.GetExecutingAssembly.GetManifestResourceStream("BrineVex.client16.ico"), 16, 16))
         Me.ImageList1.Images.Add(New Icon(System.Reflection.Assembly.GetExecutingAssembly.GetManifestResourceStream("BrineVex.project16.ico"), 16, 16))
