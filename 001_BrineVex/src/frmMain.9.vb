@@ -206,8 +206,8 @@ Partial Public Class frmMain
         With cmbSummaryOf
             ' If this changes the selection, cmbSummarizeBy_Changed runs right away. It saves
             ' SummarizeBy and rebuilds the summary before the pie chart below exists, which is why
-            ' that handler checks pcPieChart for Nothing.
-            .SelectedItem = "Targets"
+            ' that handler checks pcPieChart for Nothing. The choice saved in SummarizeBy is shown.
+            .SelectedItem = DataManager.Settings.SummarizeBy
             .Font = sFont
         End With
 
@@ -257,7 +257,7 @@ Partial Public Class frmMain
 
         With pcPieChart
             ' Headings read the combos' Text after the selections above have been applied, so they
-            ' show "Targets" and "Today".
+            ' show the saved choice and "Today".
             .Heading = "Summary by " & cmbSummaryOf.Text
             .SubHeading = "Data from " & cmbSummaryPeriod.Text
 
@@ -337,7 +337,7 @@ Partial Public Class frmMain
         ' A new report form each time covers the last seven days through today. The main form is
         ' hidden while it is open; frmReports_Closed shows and focuses it again.
         frmReports = New frmReports
-        frmReports.Report = "Hours worked per day"
+        frmReports.Report = "Hours per day"
         frmReports.DateFrom = DateAdd(Microsoft.VisualBasic.DateInterval.Day, -7, Date.Today)
         frmReports.DateTo = Date.Today()
         frmReports.Show()

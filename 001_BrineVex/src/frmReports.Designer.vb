@@ -62,6 +62,7 @@ Partial Class frmReports
     Me.lblDateRange.Font = New System.Drawing.Font("Tahoma", 7.0!, System.Drawing.FontStyle.Regular)
     Me.lblToDate.Text = "To"
     Me.lblToDate.Font = New System.Drawing.Font("Tahoma", 7.0!, System.Drawing.FontStyle.Regular)
+    Me.ClientSize = New System.Drawing.Size(240, 268)
   End Sub
 
 End Class

@@ -297,7 +297,7 @@ Public Class frmReports
       cmbProjects = New ComboBox
       Me.Controls.Add(cmbProjects)
       cmbProjects.Font = New System.Drawing.Font("Tahoma", 7.0!, System.Drawing.FontStyle.Regular)
-      cmbProjects.Bounds = New Rectangle(4, cmbReport.Bottom + 2, Me.Width - 8, 20)
+      cmbProjects.Bounds = New Rectangle(4, cmbReport.Bottom + 2, Me.ClientSize.Width - 8, 20)
     End If
     cmbProjects.Items.Add("<Select a project>")
     Dim dv As DataView
@@ -350,7 +350,7 @@ Public Class frmReports
     ' are added.
     bChart.ClearAll()
     ' Fills the form from graphTop down, leaving 4 pixels on each side and 8 at the bottom.
-    bChart.Bounds = New Rectangle(4, graphTop, Me.Width - 8, Me.Height - (graphTop + 8))
+    bChart.Bounds = New Rectangle(4, graphTop, Me.ClientSize.Width - 8, Me.ClientSize.Height - (graphTop + 8))
     bChart.Type = ChartControl.ChartType.Bars
     bChart.FilledLine = True
     bChart.Text = Title
@@ -376,7 +376,7 @@ Public Class frmReports
     End If
     lchart.Visible = True
     lchart.ClearAll()
-    lchart.Bounds = New Rectangle(4, graphTop, Me.Width - 8, Me.Height - (graphTop + 8))
+    lchart.Bounds = New Rectangle(4, graphTop, Me.ClientSize.Width - 8, Me.ClientSize.Height - (graphTop + 8))
     lchart.Type = ChartControl.ChartType.Line
     lchart.FilledLine = False
     lchart.Text = Title
@@ -1028,7 +1028,7 @@ Public Class frmReports
     pcPie.PieResolution = 20
     pcPie.LegendBackColor = SystemColors.Window
     Me.Controls.Add(pcPie)
-    pcPie.Bounds = New Rectangle(4, cmbReport.Bottom + 2, Me.Width - 8, Me.Height - cmbReport.Bottom - 4)
+    pcPie.Bounds = New Rectangle(4, cmbReport.Bottom + 2, Me.ClientSize.Width - 8, Me.ClientSize.Height - cmbReport.Bottom - 4)
     pcPie.Heading = "Project Budget vs Used"
     pcPie.SubHeading = ""
     s.AddXY(projectTotal, "Hours (" & FormatNumber(projectTotal / 60, 2) & ")", Color.Blue)
@@ -1268,7 +1268,7 @@ Public Class frmReports
         pcPie.LegendWidth = 110
         pcPie.PieResolution = 20
         pcPie.LegendBackColor = SystemColors.Window
-        pcPie.Bounds = New Rectangle(4, cmbReport.Bottom + 2, Me.Width - 8, Me.Height - cmbReport.Bottom - 4)
+        pcPie.Bounds = New Rectangle(4, cmbReport.Bottom + 2, Me.ClientSize.Width - 8, Me.ClientSize.Height - cmbReport.Bottom - 4)
         pcPie.Heading = "Time by Client"
         pcPie.ClearAll()
 
@@ -1591,7 +1591,7 @@ Public Class frmReports
       MsgBox("There is no data to export", MsgBoxStyle.Information, "Nothing to export")
       Exit Sub
     End If
-    ExportItems = InitHTMLReport() & "<table border=0 width=800><tr><td colspan=2>% Utilization (chargable and pre-sales hours) per day</td></tr><tr><td width=50>Period</td><td> " & dpStartDate.Value.ToShortDateString & " to " & dpEndDate.Value.ToShortDateString & "</td></tr></table>" & vbCrLf
+    ExportItems = InitHTMLReport() & "<table border=0 width=800><tr><td colspan=2>Hours by client</td></tr><tr><td width=50>Period</td><td> " & dpStartDate.Value.ToShortDateString & " to " & dpEndDate.Value.ToShortDateString & "</td></tr></table>" & vbCrLf
     ExportItems = ExportItems & "<table border=""0"" width=""800""><tr><th>Date</th><th>Client</th><th>Customer Hours</th></tr>" & vbCrLf
     lv.Sort = "date,client"
     Dim CurrentDate As DateTime = CDate(dpStartDate.Value.ToShortDateString)

@@ -69,6 +69,7 @@ Partial Public Class frmSummaries
         Me.MaximizeBox = False
         Me.MinimizeBox = False
         Me.Text = "Agenda"
+        Me.ClientSize = New System.Drawing.Size(240, 268)
     End Sub
 
 End Class
