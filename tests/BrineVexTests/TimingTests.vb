@@ -173,7 +173,7 @@ Public Class TimingTests
 
             ' The timer brings the running jobs' time up to now.
             main.Timer1.Interval = 50
-            PumpUntil(Function() Job(drawing).Duration > 0, 5)
+            PumpUntil(Function() Job(drawing).Duration > 0 AndAlso main.lblSummary.Text.StartsWith("Job in progress for"), 5)
             Assert.InRange(Job(drawing).Duration, CInt(DateDiff(DateInterval.Minute, RunningJob.StartTime, Now)) - 1, 24 * 60)
             Assert.StartsWith("Job in progress for", main.lblSummary.Text)
         Finally
