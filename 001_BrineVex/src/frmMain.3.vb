@@ -443,6 +443,11 @@ Partial Public Class frmMain
                                     cmdPause.Enabled = False 'no need to pause things not running
                                 End If
                         End Select
+                    Case ObjectType.Client
+                        If DataManager.Settings.EntryMethod = TimeEntryMode.FullTimer Then
+                            cmdStartStop.Enabled = False
+                            cmdPause.Enabled = False
+                        End If
                     ' In timed mode a new job can be started on a task or project only below the
                     ' concurrency limit. Data-entry mode leaves the buttons unchanged.
                     Case ObjectType.Task, ObjectType.Project

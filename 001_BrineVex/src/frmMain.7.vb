@@ -657,9 +657,9 @@ Partial Public Class frmMain
 
                 For Each lookingInto In tvClients.Nodes
                     tni = CType(lookingInto.Tag, TreeParentInfo)
-                    If tni.ItemID.Equals(client.ClientID) Then
+                    If tni.ItemID.Equals(client.ClientID) AndAlso lookingInto.Nodes.Count = 0 Then
                         ' A running job whose parent is a project only causes its client's project
-                        ' nodes to be built. Nothing below the project is loaded for it.
+                        ' nodes to be built, once. Nothing below the project is loaded for it.
                         BuildProjectNodes(lookingInto)
                     End If
 
@@ -672,11 +672,9 @@ Partial Public Class frmMain
                                     If BClass.GetObjectType(Tn1.Tag) = BriveNorData.ObjectType.Job Then Continue For
                                     tni1 = CType(Tn1.Tag, TreeParentInfo)
                                     If tni1.ItemID.Equals(jd.ParentID) Then
-                                        'We found our job!!
-                                        GetChildJobs(jd.ParentID, jd.ParentType, Tn1)
-                                        ' This ends the whole method at the first matching task,
-                                        ' so later rows in dRows are not visited.
-                                        Exit Sub
+                                        'We found our job!! Each task's jobs are loaded once.
+                                        If Tn1.Nodes.Count = 0 Then GetChildJobs(jd.ParentID, jd.ParentType, Tn1)
+                                        Exit For
 
                                     End If
                                 Next

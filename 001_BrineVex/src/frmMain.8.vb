@@ -446,6 +446,7 @@ Partial Public Class frmMain
         If IsNothing(cmdPause) Then
             cmdPause = New Button
         End If
+        cmdPause.Enabled = False
         cmdPause.Bounds = New Rectangle(loc, rt, 36, 19)
         cmdPause.Text = "Pause"
         cmdPause.Font = f

@@ -38,9 +38,9 @@ Public Module MainWindow
 
     ''' <summary>
     ''' Writes a settings file naming name.bpf/.bjf with two clients, one with a project, a task
-    ''' and a job running since this morning.
+    ''' and a job running since this morning; more, if given, then changes them.
     ''' </summary>
-    Public Sub WriteFiles(name As String)
+    Public Sub WriteFiles(name As String, Optional more As Action(Of BriveNorData) = Nothing)
         For Each f In Directory.GetFiles(Docs, name & "*").Concat({Docs & "BriveNorSettings.xml"})
             File.Delete(f)
         Next
@@ -63,13 +63,14 @@ Public Module MainWindow
         bc.AddTask(Task)
         RunningJob = New BriveNorData.JobDetails With {.JobID = Guid.NewGuid, .ParentID = Task.TaskID, .ParentType = BriveNorData.ObjectType.Task, .Description = "Drawing", .StartTime = Today.AddHours(Now.Hour \ 2), .JobStatus = BriveNorData.JobStatus.InProgress}
         bc.AddJob(RunningJob)
+        If more IsNot Nothing Then more(bc)
         BriveNorData.DataManager.StartInProgress = False
         BriveNorData.DataManager.SaveSettings()
     End Sub
 
     ''' <summary>Starts the main window on the files of WriteFiles and waits until they have loaded.</summary>
-    Public Function Start(name As String) As BrineVex.frmMain
-        WriteFiles(name)
+    Public Function Start(name As String, Optional more As Action(Of BriveNorData) = Nothing) As BrineVex.frmMain
+        WriteFiles(name, more)
         BriveNorData.DataManager.StartInProgress = True
         BriveNorData.ClearRunningJobList()
         BriveNorData.RunningNodes.Clear()

@@ -219,4 +219,51 @@ Public Class TimingTests
             main.Close()
         End Try
     End Sub
+
+    <Fact>
+    Public Sub EveryRunningJobIsFoundAtStart()
+        Dim build As New BriveNorData.TaskDetails With {.TaskID = Guid.NewGuid, .TaskName = "Build"}
+        Dim main = MainWindow.Start("tmTwoRun", Sub(bc)
+                                                    build.ProjectID = Project.ProjectID
+                                                    bc.AddTask(build)
+                                                    bc.AddTask(New BriveNorData.TaskDetails With {.TaskID = Guid.NewGuid, .ProjectID = Project.ProjectID, .TaskName = "Review"})
+                                                    bc.AddJob(New BriveNorData.JobDetails With {.JobID = Guid.NewGuid, .ParentID = build.TaskID, .ParentType = BriveNorData.ObjectType.Task, .Description = "Coding", .StartTime = RunningJob.StartTime, .JobStatus = BriveNorData.JobStatus.InProgress})
+                                                End Sub)
+        Try
+            Dim site = main.tvClients.Nodes(0).Nodes(0)
+            main.tvClients.SelectedNode = site.Nodes.Cast(Of TreeNode).Single(Function(n) n.Text = "Review")
+            Assert.False(main.cmdStartStop.Enabled)
+            main.tvClients.SelectedNode = site.Nodes.Cast(Of TreeNode).Single(Function(n) n.Text = "Build")
+            Assert.Equal(2, BriveNorData.RunningJobs.Count)
+        Finally
+            main.Close()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub PauseIsDisabledWithNothingSelected()
+        Dim main = MainWindow.Start("tmNoSel", Sub(bc)
+                                                   bc.DeleteJob(RunningJob.JobID)
+                                                   BriveNorData.DataManager.WriteJobFile()
+                                               End Sub)
+        Try
+            Assert.Null(main.tvClients.SelectedNode)
+            Assert.False(main.cmdPause.Enabled)
+        Finally
+            main.Close()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub StopAndPauseAreDisabledOnAClientWhileAJobRuns()
+        Dim main = MainWindow.Start("tmClient")
+        Try
+            Assert.True(main.cmdPause.Enabled)
+            main.tvClients.SelectedNode = main.tvClients.Nodes(0)
+            Assert.False(main.cmdStartStop.Enabled)
+            Assert.False(main.cmdPause.Enabled)
+        Finally
+            main.Close()
+        End Try
+    End Sub
 End Class
