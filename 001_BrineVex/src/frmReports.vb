@@ -499,6 +499,7 @@ Public Class frmReports
     Dim ChargableReportDate As DateTime
     CurrentDate = dpEndDate.Value
     cumulateInd = 0
+    dv.RowFilter = selectstr
     If dv.Count = 0 Then
       Cursor.Current = Cursors.Default
       ShowNoData()
@@ -546,6 +547,7 @@ Public Class frmReports
     Dim ChargableReportDate As DateTime
     CurrentDate = dpEndDate.Value
     cumulateInd = 0
+    dv.RowFilter = selectstr
     If dv.Count = 0 Then
       Cursor.Current = Cursors.Default
       ShowNoData()
@@ -1098,14 +1100,6 @@ Public Class frmReports
         Next
 
 
-        ' ds is only replaced past this point, so with no jobs it keeps whatever an earlier run
-        ' left in it.
-        If projectIDs.Count = 0 Then
-            Cursor.Current = Cursors.Default
-            ShowNoData()
-            Exit Sub
-        End If
-
         ' A new DataSet is made on each run, so ReportView always starts empty.
         ds = New DataSet
         If Not ds.Tables.Count = 0 Then
@@ -1126,6 +1120,12 @@ Public Class frmReports
                     dr.Columns.Add(CurrentText)
             End Select
         Next
+        ' With no jobs the exports find this ReportView empty.
+        If projectIDs.Count = 0 Then
+            Cursor.Current = Cursors.Default
+            ShowNoData()
+            Exit Sub
+        End If
         Dim NewReportRow() As Object
 
 

@@ -183,4 +183,46 @@ Public Class SummaryReportTests
             main.Close()
         End Try
     End Sub
+
+    ''' <summary>Opens Tools > Reports and picks the days from and to, as the picker's calendar does.</summary>
+    Private Shared Function Reports(main As BrineVex.frmMain, from As Integer, upTo As Integer) As BrineVex.frmReports
+        main.mnuReports.PerformClick()
+        Dim rep = Application.OpenForms.OfType(Of BrineVex.frmReports).Single
+        rep.dpStartDate.Value = Today.AddDays(from)
+        rep.dpEndDate.Value = Today.AddDays(upTo)
+        Tap(rep.dpEndDate, "DropDownMonthCalendar", GetType(DateTimePicker))
+        Tap(rep.dpEndDate, "HideMonthCalendar", GetType(DateTimePicker))
+        Return rep
+    End Function
+
+    <Fact>
+    Public Sub HoursPerDayExportListsTheRangeWhoseLastDayHasNoJob()
+        Dim main = MainWindow.Start("sumrep")
+        Try
+            AddJob(Task.TaskID, ObjectType.Task, -7, 60, 0, ChargableType.Chargable)
+            Dim rep = Reports(main, -7, -6)
+            Dim text = Export(rep, rep.mnuTextExport, "sumrepDays.txt")
+            Assert.Contains("1:00" & vbTab & FormatDateTime(Today.AddDays(-7), DateFormat.ShortDate), text)
+            Assert.Contains("1:00 hours total", text)
+            rep.Close()
+        Finally
+            main.Close()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub TimesheetExportOfARangeWithNoJobsHasNothingToExport()
+        Dim main = MainWindow.Start("sumrep")
+        Try
+            Dim rep = Reports(main, 1, 2)
+            rep.cmbReport.SelectedItem = "Timesheet report"
+            IO.File.Delete(Docs & "TimesheetExport.txt")
+            rep.mnuTextExport.PerformClick()
+            Assert.Equal("Nothing to export", Messages.Last)
+            Assert.False(IO.File.Exists(Docs & "TimesheetExport.txt"))
+            rep.Close()
+        Finally
+            main.Close()
+        End Try
+    End Sub
 End Class
