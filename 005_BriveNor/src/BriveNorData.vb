@@ -1204,6 +1204,7 @@ Public Class BriveNorData
             Dim reader As XmlTextReader
             Dim lChargability As ChargableType 'for data conversion
             'Try to load the file we selected as a temp dataset - if not - Abort
+            dsProjects.AcceptChanges()
             Try
                 stream = New FileStream(Value, FileMode.Open)
                 reader = New XmlTextReader(stream)
@@ -1267,8 +1268,8 @@ Public Class BriveNorData
             Catch ex As Exception
                 'If something goes down here - then exit
                 MsgBox("Unable to import clients & projects from " & Value & "." & vbCrLf & ex.Message, MsgBoxStyle.Exclamation, "Cannot Import")
-                ' RejectChanges undoes every change in dsProjects since its last AcceptChanges,
-                ' not only the rows from this import.
+                ' RejectChanges undoes every change in dsProjects since the AcceptChanges above,
+                ' that is, only the rows from this import.
                 dsProjects.RejectChanges()
                 Exit Sub
             End Try

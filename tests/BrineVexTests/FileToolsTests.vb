@@ -116,6 +116,9 @@ Public Class FileToolsTests
             Assert.Equal({"Acme", "Bolt"}, Names(main))
             Assert.Empty(DataManager.dsProjects.Tables("Clients").Select("ClientName='Cobalt'"))
             Assert.DoesNotContain("Cobalt", File.ReadAllText(Docs & "ftRefused.bpf"))
+            ' The clients loaded at start stay in the file written when a client is added next.
+            BrineVex.frmMain.BClass.updateClient(New ClientDetails With {.ClientID = Guid.NewGuid, .ClientName = "Dune", .ClientAddress = "", .ClientCountry = ""}, True)
+            Assert.All({"Acme", "Bolt", "Dune"}, Sub(n) Assert.Contains(n, File.ReadAllText(Docs & "ftRefused.bpf")))
         Finally
             main.Close()
         End Try
