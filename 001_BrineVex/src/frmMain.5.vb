@@ -174,12 +174,14 @@ Partial Public Class frmMain
                 BClass.updateClient(newClientDetails, boolNewItem)
 
         End Select
-        ' An update changes only the node text. The node's tag and position stay as they were.
+        ' An update changes the node text and the name in its tag. The node's position stays as it was.
         If AddForm.chkUpdateOnly.Checked Then
             '
             ' Updating the text black
             '
             tvClients.SelectedNode.Text = newName
+            ParentDetails.Description = newName
+            tvClients.SelectedNode.Tag = ParentDetails
         Else
 
             ' Projects and tasks go under the selected node, while clients are added at the root

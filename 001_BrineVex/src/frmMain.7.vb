@@ -225,7 +225,7 @@ Partial Public Class frmMain
             ' The label is regenerated from Duration and Rest so it matches the saved job.
             tvClients.SelectedNode.Text = BClass.GenerateJobString(j, j.Duration, j.Rest)
 
-            ManageButtons()
+            CheckSelectedTask()
         End If
         ' The cursor reset and the Show run whether or not anything changed.
         System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.Default
@@ -488,6 +488,7 @@ Partial Public Class frmMain
 
             If frmTaskDetails.chkUpdateOnly.Checked Then
                 tvClients.SelectedNode.Text = TaskName
+                tvClients.SelectedNode.Tag = details
                 ' The task's job nodes are reloaded so they reflect the new chargeable status.
                 If chargableStatusHasChanged Then
                     tvClients.SelectedNode.Nodes.Clear()

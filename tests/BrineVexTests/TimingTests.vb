@@ -199,6 +199,9 @@ Public Class TimingTests
             Assert.Equal("Plans", saved.Description)
             Assert.Equal(BriveNorData.JobStatus.Completed, saved.JobStatus)
             Assert.Equal(3, drawing.ImageIndex)
+            ' Update on the Full Timer tab keeps what the job's Properties saved.
+            main.cmdStartStop.PerformClick()
+            Assert.Equal("Plans", BrineVex.frmMain.BClass.GetJobDetails(RunningJob.JobID).Description)
 
             ' With two jobs running, a third cannot be set in progress.
             Dim task = drawing.Parent

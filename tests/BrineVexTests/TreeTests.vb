@@ -94,15 +94,24 @@ Public Class TreeTests
             main.tvClients.SelectedNode = design
             Popup()
             main.mnuEditItem2.PerformClick()
+            Opened(Of BrineVex.frmTaskDetails).txtName.Text = "UX Design"
             Opened(Of BrineVex.frmTaskDetails).cmbChargable.Text = "Operational"
             Opened(Of BrineVex.frmTaskDetails).cmdAdd.PerformClick()
             Assert.Contains("Change Jobs?", Messages)
             Assert.Equal(3, CInt(Rows("trProps.bpf", "Tasks").Single()!NonChargable))
             Assert.Equal(3, CInt(Rows("trProps.bjf", "Jobs").Single()!NonChargable))
+            ' Properties opened again and updated unchanged keep the new name.
+            main.tvClients.SelectedNode = design
+            main.mnuEditItem.PerformClick()
+            Opened(Of BrineVex.frmTaskDetails).cmdAdd.PerformClick()
+            Assert.Equal("UX Design", design.Text)
+            Assert.Equal("UX Design", Rows("trProps.bpf", "Tasks").Single()!TaskName)
 
             main.tvClients.SelectedNode = Root("Bolt")
             main.mnuEditItem.PerformClick()
             Opened(Of BrineVex.frmAddItem).txtName.Text = "Bolts"
+            Opened(Of BrineVex.frmAddItem).cmdAdd.PerformClick()
+            main.mnuEditItem.PerformClick()
             Opened(Of BrineVex.frmAddItem).cmdAdd.PerformClick()
             Assert.Equal("Bolts", main.tvClients.SelectedNode.Text)
             Assert.Equal({"Acme", "Bolts"}, Rows("trProps.bpf", "Clients").Select(Function(r) CStr(r!ClientName)).OrderBy(Function(n) n))
@@ -230,6 +239,20 @@ Public Class TreeTests
             main.mnuRebuildTree.PerformClick()
             Assert.Equal({"Acme", "Bolt"}, main.tvClients.Nodes.Cast(Of TreeNode).Select(Function(n) n.Text))
             Assert.Empty(Root("Acme").Nodes)
+        Finally
+            main.Close()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ARightPressSelectsTheNodeItOpensTheContextMenuOn()
+        main = MainWindow.Start("trRight")
+        Try
+            main.tvClients.SelectedNode = Root("Acme").Nodes(0)
+            Dim bolt = Root("Bolt")
+            Dim press As New MouseEventArgs(MouseButtons.Right, 1, bolt.Bounds.X + 2, bolt.Bounds.Y + 2, 0)
+            GetType(Control).GetMethod("OnMouseDown", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(main.tvClients, {press})
+            Assert.Same(bolt, main.tvClients.SelectedNode)
         Finally
             main.Close()
         End Try
