@@ -133,7 +133,8 @@ Partial Public Class frmMain
 
     ' A right press selects the node under it before the context menu opens, as the stylus's tap-and-hold does.
     Private Sub tvClients_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles tvClients.MouseDown
-        If e.Button = MouseButtons.Right AndAlso Not IsNothing(tvClients.GetNodeAt(e.X, e.Y)) Then tvClients.SelectedNode = tvClients.GetNodeAt(e.X, e.Y)
+        Dim pressed As TreeNode = tvClients.GetNodeAt(e.X, e.Y)
+        If e.Button = MouseButtons.Right AndAlso Not IsNothing(pressed) Then tvClients.SelectedNode = pressed
     End Sub
 
     Private Sub mnuImport_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuImport.Click

@@ -170,12 +170,7 @@ Public Class SummaryReportTests
             main.cmbSummaryOf.SelectedItem = "Categories"
             main.cmbSummaryPeriod.SelectedItem = "Yesterday"
             Assert.Equal({"No Data"}, Slices(main.pcPieChart))
-            main.mnuReports.PerformClick()
-            Dim rep = Application.OpenForms.OfType(Of BrineVex.frmReports).Single
-            rep.dpStartDate.Value = Today.AddDays(1)
-            rep.dpEndDate.Value = Today.AddDays(2)
-            Tap(rep.dpEndDate, "DropDownMonthCalendar", GetType(DateTimePicker))
-            Tap(rep.dpEndDate, "HideMonthCalendar", GetType(DateTimePicker))
+            Dim rep = Reports(main, 1, 2)
             Assert.False(rep.bChart.Visible)
             Assert.Equal("No Data", rep.lblNoData.Text)
             rep.Close()
