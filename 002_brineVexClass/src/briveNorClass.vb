@@ -119,6 +119,7 @@ Public Class briveNorClass
             While sqlRdr.Read
                 ClientID = sqlRdr.Item(0)
             End While
+            sqlRdr.Close()
         End If
         AddClient = ClientID
 
@@ -145,6 +146,7 @@ Public Class briveNorClass
             While sqlRdr.Read
                 ProjectID = sqlRdr.Item(0)
             End While
+            sqlRdr.Close()
         End If
         AddProject = ProjectID
     End Function
@@ -169,6 +171,7 @@ Public Class briveNorClass
             While sqlRdr.Read
                 TaskID = sqlRdr.Item(0)
             End While
+            sqlRdr.Close()
         End If
         AddTask = TaskID
     End Function
@@ -243,16 +246,20 @@ Public Class briveNorClass
 
     'creates a running job record for the database using the TaskID passed from the recording form, task ID can be used to find the project record by which a rate can be determined
     Public Sub AddJob(ByVal TaskID As Integer, ByVal comment As String, ByVal StartTime As DateTime)
-        sqlCmd.CommandText = "insert into jobs (taskid,comment,starttime) values (" & TaskID & ",'" & Replace(comment, "'", "") & "','" & toSQLDate(StartTime) & "')"
+        sqlCmd.CommandText = "insert into jobs (taskid,comment,starttime) values (" & TaskID & ",@comment,'" & toSQLDate(StartTime) & "')"
+        sqlCmd.Parameters.AddWithValue("@comment", comment)
         sqlCmd.ExecuteNonQuery()
+        sqlCmd.Parameters.Clear()
 
     End Sub
 
     Public Function AddDurationJob(ByVal TaskID As Integer, ByVal comment As String, ByVal starttime As DateTime, ByVal duration As Integer) As Integer
         'create a closed job for a specific period of time (based on a start time plus minutes)
         sqlCmd.CommandText = "Insert into jobs (taskid, comment, starttime,endtime,duration) " & _
-            "values (" & TaskID & ",'" & Replace(comment, "'", "") & "','" & toSQLDate(starttime) & "',dateadd(n," & duration & ",'" & toSQLDate(starttime) & "')," & duration & ")"
+            "values (" & TaskID & ",@comment,'" & toSQLDate(starttime) & "',dateadd(n," & duration & ",'" & toSQLDate(starttime) & "')," & duration & ")"
+        sqlCmd.Parameters.AddWithValue("@comment", comment)
         sqlCmd.ExecuteNonQuery()
+        sqlCmd.Parameters.Clear()
         sqlCmd.CommandText = "select max(jobid) jobid from jobs"
         Dim NewJobID As Integer
         Dim sqlRdr As SqlServerCe.SqlCeDataReader
@@ -273,8 +280,10 @@ Public Class briveNorClass
 
     'edits an existing job to allow modification of a previously started job
     Public Sub UpdateJob(ByVal Jobid As Integer, ByVal StartTime As DateTime, ByVal EndTime As DateTime, ByVal szComment As String, ByVal minDuration As Integer)
-        sqlCmd.CommandText = "update jobs set starttime='" & toSQLDate(StartTime) & "', endtime='" & toSQLDate(EndTime) & "', comment='" & Replace(szComment, "'", "") & "', duration=" & minDuration & " where jobid=" & Jobid
+        sqlCmd.CommandText = "update jobs set starttime='" & toSQLDate(StartTime) & "', endtime='" & toSQLDate(EndTime) & "', comment=@comment, duration=" & minDuration & " where jobid=" & Jobid
+        sqlCmd.Parameters.AddWithValue("@comment", szComment)
         sqlCmd.ExecuteNonQuery()
+        sqlCmd.Parameters.Clear()
     End Sub
 
     'gets the most recent unfinished job's jobid (used to halt timers on load)
@@ -290,6 +299,7 @@ Public Class briveNorClass
                 RunningJobID = 0
             End If
         End While
+        sqlRdr.Close()
         GetRunningJobID = RunningJobID
     End Function
 
@@ -368,9 +378,15 @@ Public Class briveNorClass
         sqlCmd.CommandText = "select jobid from jobs where taskid=" & taskid
         Dim sqlRdr As SqlServerCe.SqlCeDataReader
         sqlRdr = sqlCmd.ExecuteReader()
+        'the keys are read first, so the deletes below have the command to themselves
+        Dim ids As New ArrayList
         While sqlRdr.Read
-            DeleteJob(sqlRdr.Item(0))
+            ids.Add(sqlRdr.Item(0))
         End While
+        sqlRdr.Close()
+        For Each id As Object In ids
+            DeleteJob(id)
+        Next
         sqlCmd.CommandText = "delete from tasks where taskid=" & taskid
         sqlCmd.ExecuteNonQuery()
     End Sub
@@ -384,9 +400,14 @@ Public Class briveNorClass
         sqlCmd.CommandText = "select taskid from tasks where projid=" & ProjectID
         Dim sqlRdr As SqlServerCe.SqlCeDataReader
         sqlRdr = sqlCmd.ExecuteReader()
+        Dim ids As New ArrayList
         While sqlRdr.Read
-            DeleteTask(sqlRdr.Item(0))
+            ids.Add(sqlRdr.Item(0))
         End While
+        sqlRdr.Close()
+        For Each id As Object In ids
+            DeleteTask(id)
+        Next
         sqlCmd.CommandText = "delete from projects where projid=" & ProjectID
         sqlCmd.ExecuteNonQuery()
     End Sub
@@ -395,9 +416,14 @@ Public Class briveNorClass
         sqlCmd.CommandText = "select projid from projects where clientid=" & ClientID
         Dim sqlRdr As SqlServerCe.SqlCeDataReader
         sqlRdr = sqlCmd.ExecuteReader()
+        Dim ids As New ArrayList
         While sqlRdr.Read
-            DeleteProject(sqlRdr.Item(0))
+            ids.Add(sqlRdr.Item(0))
         End While
+        sqlRdr.Close()
+        For Each id As Object In ids
+            DeleteProject(id)
+        Next
         sqlCmd.CommandText = "delete from clients where clientid=" & ClientID
         sqlCmd.ExecuteNonQuery()
     End Sub
@@ -444,7 +470,7 @@ Public Class briveNorClass
     End Function
 
     'Archive a project or client, removing them from the default list.  Retains historical data.
-    Public Function ArchiveItem(ByVal Itemtype As String, ByVal Itemname As String) As Object
+    Public Function ArchiveItem(ByVal Itemtype As String, ByVal Itemname As String, Optional ByVal ClientName As String = "") As Object
         Dim ItemField As String
         If Itemtype = "Clients" Then
             ItemField = "clientname"
@@ -452,11 +478,17 @@ Public Class briveNorClass
             ItemField = "projname"
         End If
         sqlCmd.CommandText = "update " & Itemtype & " set archived=1 where " & ItemField & "='" & EscapeSql(Itemname) & "'"
+        'a project name is unique only within its client
+        If ClientName <> "" Then
+            sqlCmd.CommandText = sqlCmd.CommandText & " and clientid=(select clientid from clients where clientname=@ClientName)"
+            sqlCmd.Parameters.AddWithValue("@ClientName", ClientName)
+        End If
         sqlCmd.ExecuteNonQuery()
+        sqlCmd.Parameters.Clear()
 
     End Function
 
-    Public Function UnArchiveItem(ByVal Itemtype As String, ByVal Itemname As String) As Object
+    Public Function UnArchiveItem(ByVal Itemtype As String, ByVal Itemname As String, Optional ByVal ClientName As String = "") As Object
         'here for completeness - not used often
         Dim ItemField As String
         If Itemtype = "Clients" Then
@@ -465,7 +497,13 @@ Public Class briveNorClass
             ItemField = "projname"
         End If
         sqlCmd.CommandText = "update " & Itemtype & " set archived=0 where " & ItemField & "='" & EscapeSql(Itemname) & "'"
+        'a project name is unique only within its client
+        If ClientName <> "" Then
+            sqlCmd.CommandText = sqlCmd.CommandText & " and clientid=(select clientid from clients where clientname=@ClientName)"
+            sqlCmd.Parameters.AddWithValue("@ClientName", ClientName)
+        End If
         sqlCmd.ExecuteNonQuery()
+        sqlCmd.Parameters.Clear()
     End Function
     'get a list of archived projects and clients
     Public Function ListArchivedItems() As SqlServerCe.SqlCeDataReader
@@ -492,22 +530,22 @@ Public Class briveNorClass
         For i = 0 To UBound(Tables)
             sqlCmd.CommandText = "select * from " & Tables(i)
             sqlRdr = sqlCmd.ExecuteReader
+            'The ID fields are returned too, so that the IDs the other tables hold still match after an import.
+            StartField = 0
+            If Tables(i) <> "Settings" Then szExport = szExport & "set identity_insert " & Tables(i) & " on" & vbCrLf
             While sqlRdr.Read
                 ReDim FieldVals(sqlRdr.FieldCount)
                 szSQL = "insert into " & Tables(i) & " ("
-                If Tables(i) <> "Settings" Then 'Don't return an ID field, let SQL set it via ident.
-                    StartField = 1
-                Else
-                    StartField = 0
-                End If
                 For j = StartField To sqlRdr.FieldCount - 1
                     szSQL = szSQL & sqlRdr.GetName(j) & ","
                 Next
                 szSQL = Left(szSQL, Len(szSQL) - 1) & ") values ("
                 For j = StartField To sqlRdr.FieldCount - 1
-                    If IsNumeric(sqlRdr.Item(j)) Then
-                        szSQL = szSQL & CInt(sqlRdr.Item(j)) & ","
-                    ElseIf IsDate(sqlRdr.Item(j)) Then
+                    If IsDBNull(sqlRdr.Item(j)) Then
+                        szSQL = szSQL & "null,"
+                    ElseIf IsNumeric(sqlRdr.Item(j)) AndAlso Not TypeOf sqlRdr.Item(j) Is String Then
+                        szSQL = szSQL & Convert.ToDecimal(sqlRdr.Item(j)).ToString(Globalization.CultureInfo.InvariantCulture) & ","
+                    ElseIf TypeOf sqlRdr.Item(j) Is Date Then
                         szSQL = szSQL & "'" & toSQLDate(sqlRdr.Item(j)) & "',"
                     Else
                         szSQL = szSQL & "'" & EscapeSql(sqlRdr.Item(j)) & "',"
@@ -517,6 +555,8 @@ Public Class briveNorClass
                 szSQL = Left(szSQL, Len(szSQL) - 1) & ")"
                 szExport = szExport & szSQL & vbCrLf
             End While
+            sqlRdr.Close()
+            If Tables(i) <> "Settings" Then szExport = szExport & "set identity_insert " & Tables(i) & " off" & vbCrLf
         Next
         ExportDatabase = szExport
     End Function
@@ -535,6 +575,7 @@ Public Class briveNorClass
             If linecount = 0 Then
                 If InStr(szLine, " ") <= 0 Then
                     MsgBox("The specified file does not appear to be a valid export", MsgBoxStyle.Exclamation, "Invalid File")
+                    objStreamReader.Close()
                     Exit Sub
                 End If
                 If Left(szLine, InStr(szLine, " ") - 1) = "briveNorDataExport" Then
@@ -550,6 +591,7 @@ Public Class briveNorClass
 
                 Else
                     MsgBox("The specified file does not appear to be a valid export", MsgBoxStyle.Exclamation, "Invalid File")
+                    objStreamReader.Close()
                     Exit Sub
                 End If
             Else
@@ -557,6 +599,7 @@ Public Class briveNorClass
                 Try
                     sqlCmd.ExecuteNonQuery()
                 Catch ex As Exception
+                    objStreamReader.Close()
                     Err.Raise(60001, "ImportDatabase", "Error in data import line.  Import not completed")
                     Exit Do
                 End Try

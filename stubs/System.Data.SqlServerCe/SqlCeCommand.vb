@@ -1,13 +1,17 @@
-' Stand-in for System.Data.SqlServerCe.SqlCeCommand (SQL Server CE). Runs the command on SQLite after translating
-' the SQL Server CE forms that SQLite writes otherwise: identity(1,1) keys, getdate() and dateadd(n|d, ...).
+' Stand-in for System.Data.SqlServerCe.SqlCeCommand (SQL Server CE). Runs the command on SQLite with its named
+' parameters, after translating the SQL Server CE forms that SQLite writes otherwise: identity(1,1) keys, getdate()
+' and dateadd(n|d, ...).
 Imports System.Text.RegularExpressions
 Imports Mono.Data.Sqlite
 
 Public Class SqlCeCommand
     Public Property Connection As SqlCeConnection
     Public Property CommandText As String
+    Public ReadOnly Property Parameters As New SqlCeParameterCollection
 
     Public Function ExecuteNonQuery() As Integer
+        ' SQLite takes given values for its rowid keys at all times, so SET IDENTITY_INSERT has nothing to switch.
+        If Regex.IsMatch(CommandText, "^\s*set\s+identity_insert\s", RegexOptions.IgnoreCase) Then Return -1
         Using cmd As SqliteCommand = Prepare()
             Return cmd.ExecuteNonQuery()
         End Using
@@ -28,7 +32,11 @@ Public Class SqlCeCommand
     End Function
 
     Private Function Prepare() As SqliteCommand
-        Return New SqliteCommand(Translate(CommandText), Connection.Sqlite)
+        Dim cmd As New SqliteCommand(Translate(CommandText), Connection.Sqlite)
+        For Each p As KeyValuePair(Of String, Object) In Parameters.Items
+            cmd.Parameters.AddWithValue(p.Key, p.Value)
+        Next
+        Return cmd
     End Function
 
     ' Translates outside the quoted literals only, which Split keeps at the odd places.
