@@ -41,6 +41,8 @@ namespace ChartControl
 		private int					iFontLabelHeight;
 		private float				fMaxValue;
 		private SizeF				sizeHeading;
+		// The bar brushes of MultiColoredBars, made at the first paint and shared by every chart.
+		private static SolidBrush[]	brc;
 
 		public void Clear()
 		{
@@ -261,7 +263,8 @@ namespace ChartControl
         /// </summary>
         public void DrawColumnChart(Graphics g)
         {
-            SolidBrush[] brc = new SolidBrush[]
+            if(brc == null)
+                brc = new SolidBrush[]
 			{
 				new SolidBrush(Color.Red),
 				new SolidBrush(Color.Blue),
@@ -548,9 +551,10 @@ namespace ChartControl
 						   + (cntColor+1) * m_column_margin + cntColor * columnwidth - 1;
 				rcColumn.Height = currcolumn;
 				
-				// Bar n takes the nth brush of brc, so colours follow insertion order.
+				// Bar n takes the nth brush of brc, so colours follow insertion order and start
+				// again after the last brush.
 				if(m_multi_color)
-					g.FillRectangle(brc[cntColor], rcColumn);
+					g.FillRectangle(brc[cntColor % brc.Length], rcColumn);
 				else
 					g.FillRectangle(new SolidBrush(s.SeriesColor), rcColumn);
 

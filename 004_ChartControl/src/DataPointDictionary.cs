@@ -27,7 +27,7 @@ namespace ChartControl
 		public void Add(object oKey, object oValue )
 		{
 			p =  new PointObject();
-			p.index = this.Count - 1;
+			p.index = this.Count;
 			// Unboxing throws unless oValue is a boxed float, so an int or double must be
 			// converted first.
 			p.param = (float)oValue;
