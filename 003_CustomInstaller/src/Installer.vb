@@ -49,6 +49,7 @@ Imports System.IO
         regKey = Registry.LocalMachine.OpenSubKey("Software\Microsoft\Windows\CurrentVersion\App Paths\CEAppMgr.exe")
         If regKey IsNot Nothing Then
             appPath = CStr(regKey.GetValue(""))
+            regKey.Close()
         End If
         If Not appPath Is Nothing Then
             If arg Is Nothing Then
