@@ -303,13 +303,14 @@ Public Class BriveNorData
                             'we're good!
                             'We also trap various files that may be stored in other versions but not 3.
                             Try
-                                ' An exception from LoadUserSettings is swallowed, and
-                                ' SettingsFileLoaded is then not raised. Exit Sub still runs.
+                                ' A value that cannot be converted makes LoadUserSettings throw
+                                ' before it clears SuspendWrite. The defaults below then replace
+                                ' the partly loaded settings and SettingsFileLoaded is raised there.
                                 LoadUserSettings() 'we must load the user settings separate before we validate the data!
                                 RaiseEvent SettingsFileLoaded()
                             Catch ex As Exception
                             End Try
-                            Exit Sub
+                            If Not Settings.SuspendWrite Then Exit Sub
                         Else
                             'not version 3 - start anew
                             File.Delete(szSettingsPath)
@@ -1162,6 +1163,19 @@ Public Class BriveNorData
             Dim writer As XmlWriter
             Try
                 If File.Exists(lfilename) Then
+                    ' The month's file is merged: its jobs join the new rows, and a job in both
+                    ' keeps its new row.
+                    Dim lOldJobs As DataSet = dsJobData.Clone
+                    stream = New FileStream(lfilename, IO.FileMode.Open)
+                    Dim reader As New XmlTextReader(stream)
+                    reader.XmlResolver = Nothing
+                    lOldJobs.ReadXml(reader, XmlReadMode.IgnoreSchema)
+                    reader.Close()
+                    For Each tOldRow In lOldJobs.Tables("Jobs").Rows
+                        If ljobdatatable.Tables("Jobs").Select("jobid='" & tOldRow("JobID") & "'").Length = 0 Then
+                            ljobdatatable.Tables("Jobs").ImportRow(tOldRow)
+                        End If
+                    Next
                     File.Delete(lfilename)
                 End If
                 stream = New FileStream(lfilename, IO.FileMode.CreateNew)
@@ -1172,6 +1186,7 @@ Public Class BriveNorData
                 ' RunArchive then keeps the rows.
                 lReturnValue = True
             Catch ex As Exception
+                If Not IsNothing(stream) Then stream.Close()
             End Try
             Return lReturnValue
         End Function
@@ -1973,7 +1988,7 @@ Public Class BriveNorData
 
     Public Shared Function ClientFromRow(ByVal ClientRow As DataRow, Optional ByVal ActiveOnly As Boolean = True) As ClientDetails
 
-        If ActiveOnly = True And ClientRow("Archived") = 1 Then
+        If ActiveOnly = True And ClientRow("Archived") = True Then
             Return Nothing
         Else
             Dim tClient As New ClientDetails
@@ -1989,7 +2004,7 @@ Public Class BriveNorData
     End Function
     Public Shared Function ProjectFromRow(ByVal ProjectRow As DataRow, Optional ByVal ActiveOnly As Boolean = True) As ProjectDetails
 
-        If ActiveOnly = True And ProjectRow("Archived") = 1 Then
+        If ActiveOnly = True And ProjectRow("Archived") = True Then
             Return Nothing
         Else
             Dim tProject As New ProjectDetails
@@ -2152,15 +2167,16 @@ Public Class BriveNorData
             ' An empty string returns the first running job. With no running jobs the result is a
             ' default JobDetails.
             If JobIDGUIDString = "" Then
-                Exit For
+                Return RunningJob
             Else 'we are looking for a specific job
                 If RunningJob.JobID.ToString = JobIDGUIDString Then
-                    Exit For
+                    Return RunningJob
                 End If
             End If
 
         Next
-        Return RunningJob
+        ' An ID that is not running gives a default JobDetails too.
+        Return Nothing
     End Function
 
     ''' <summary>
@@ -3210,7 +3226,7 @@ Public Class BriveNorData
                     ' passed to the recursive calls.
                     szQuery = "clientid='" & ObjectID.ToString & "'"
                 Else
-                    szQuery = "archived=0 and  clientid='" & ObjectID.ToString & "'"
+                    szQuery = "archived=false and  clientid='" & ObjectID.ToString & "'"
                 End If
 
             Case ObjectType.Project
@@ -3558,7 +3574,9 @@ Public Class BriveNorData
             Case ObjectType.Project
                 tmpRow = DataManager.dsProjects.Tables("projects").Select("projectname='" & Replace(Itemname, "'", "''") & "'")
             Case Else
-                tmpRow = DataManager.dsProjects.Tables("tasks").Select("projectname='" & Replace(Itemname, "'", "''") & "'")
+                ' Tasks have no Archived column (only clients and projects are archived), so there
+                ' is no row to unarchive.
+                tmpRow = New DataRow() {}
         End Select
 
         'First, verify that the row is unique before updating (just to be on the safe side)
@@ -3732,11 +3750,12 @@ Public Class BriveNorData
     ''' <remarks></remarks>
     Public Function isObjectNonChargable(ByVal ObjectType As ObjectType, ByVal ObjectID As Guid) As BriveNorData.ChargableType
         Dim FieldName As String
-
+        ' Jobs live in the job dataset, projects and tasks in the project dataset.
+        Dim tDataSet As DataSet = DataManager.dsProjects
         Dim tDataTable As String
         'return FALSE if only a nonchargable method is passed - it is TRUE >0 or <0 if  we pass task <or> project type
         isObjectNonChargable = ChargableType.Chargable
-        ' Starts at Chargable and only changes when exactly one project or task row matches.
+        ' Starts at Chargable and only changes when exactly one project, task or job row matches.
         Select Case ObjectType
             Case ObjectType.Project
                 tDataTable = "projects"
@@ -3748,9 +3767,10 @@ Public Class BriveNorData
                 'pull from memory 
                 tDataTable = "jobs"
                 FieldName = "JobID"
+                tDataSet = DataManager.dsJobData
 
         End Select
-        Dim ChargeRow() As DataRow = DataManager.dsProjects.Tables(tDataTable).Select(FieldName & "='" & ObjectID.ToString & "'")
+        Dim ChargeRow() As DataRow = tDataSet.Tables(tDataTable).Select(FieldName & "='" & ObjectID.ToString & "'")
         If ChargeRow.Length = 1 Then
             isObjectNonChargable = CType(ChargeRow(0).Item("NonChargable"), Integer)
         End If

@@ -98,6 +98,20 @@ Public Class BriveNorDataTests
     End Sub
 
     <Fact>
+    Public Sub Settings_ValueThatCannotConvert_DefaultsUsedAndLoadedRaised()
+        Dim rows = BriveNorData.DataManager.dsSettings.Tables("Settings")
+        rows.Select("SettingName='JobDisplay'")(0)("SettingValue") = "7"
+        rows.Select("SettingName='DefaultTimeBlockSize'")(0)("SettingValue") = "a quarter"
+        BriveNorData.DataManager.dsSettings.WriteXml(Docs & "BriveNorSettings.xml", XmlWriteMode.WriteSchema)
+        Dim raised = 0
+        AddHandler DataMan.SettingsFileLoaded, Sub() raised += 1
+        DataMan.InitializeSettings()
+        Assert.Equal(1, raised)
+        Assert.False(Settings.SuspendWrite)
+        Assert.Equal({6, 15}, {Settings.JobDisplay, Settings.DefaultTimeBlockSize})
+    End Sub
+
+    <Fact>
     Public Sub ProjectFile_NewFileIsWritten_WrittenFileReadsBack()
         OpenNew("dtProj")
         Assert.True(File.Exists(Docs & "dtProj.bpf"))
@@ -154,6 +168,43 @@ Public Class BriveNorDataTests
     End Sub
 
     <Fact>
+    Public Sub Chargability_OfAJob_ReadFromTheJobFile()
+        OpenNew("dtCharge")
+        Dim j As New BriveNorData.JobDetails With {.JobID = Guid.NewGuid, .ParentID = Guid.NewGuid, .Description = "Demo", .StartTime = Now, .nonChargable = BriveNorData.ChargableType.PreSales}
+        BClass.AddJob(j)
+        Assert.Equal(BriveNorData.ChargableType.PreSales, BClass.isObjectNonChargable(BriveNorData.ObjectType.Job, j.JobID))
+    End Sub
+
+    <Fact>
+    Public Sub RunningJobDetails_FoundByID_UnknownIDGivesNoJob()
+        BriveNorData.ClearRunningJobList()
+        Dim a As New BriveNorData.JobDetails With {.JobID = Guid.NewGuid, .Description = "A"}
+        Dim b As New BriveNorData.JobDetails With {.JobID = Guid.NewGuid, .Description = "B"}
+        BClass.AddToRunningJobList(a)
+        BClass.AddToRunningJobList(b)
+        Assert.Equal("A", BClass.GetRunningJobDetails(a.JobID.ToString).Description)
+        Assert.Equal(Guid.Empty, BClass.GetRunningJobDetails(Guid.NewGuid.ToString).JobID)
+        BriveNorData.ClearRunningJobList()
+    End Sub
+
+    <Fact>
+    Public Sub ArchivedItems_LeftOutWhenActiveOnly_UnarchivingATaskChangesNothing()
+        OpenNew("dtInactive")
+        AddTree()
+        BClass.ArchiveItem("Clients", "Acme")
+        BClass.ArchiveItem("Projects", "Site")
+        Dim clientRow = BriveNorData.DataManager.dsProjects.Tables("Clients").Rows(0)
+        Dim projectRow = BriveNorData.DataManager.dsProjects.Tables("Projects").Rows(0)
+        Assert.Null(BriveNorData.ClientFromRow(clientRow))
+        Assert.Null(BriveNorData.ProjectFromRow(projectRow))
+        Assert.True(BriveNorData.ClientFromRow(clientRow, False).Archived)
+        ' Tasks are never archived, so there is nothing to unarchive.
+        BClass.UnArchiveItem(BriveNorData.ObjectType.Task, "Design")
+        BClass.UnArchiveItem(BriveNorData.ObjectType.Project, "Site")
+        Assert.Equal("Site", BriveNorData.ProjectFromRow(projectRow).ProjectName)
+    End Sub
+
+    <Fact>
     Public Sub Durations_ParsedAndFormatted()
         Settings.AssumeDurationHours = False
         Assert.Equal({90, 90, 90, 0}, {BriveNorData.DurationToMins("90"), BriveNorData.DurationToMins("1.5"), BriveNorData.DurationToMins("1:30"), BriveNorData.DurationToMins("")})
@@ -172,7 +223,7 @@ Public Class BriveNorDataTests
     End Sub
 
     <Fact>
-    Public Sub Archive_OldMonthsMoveToMonthFiles_AndComeBack()
+    Public Sub Archive_OldMonthsMoveToMonthFiles_JoinTheirFiles_AndComeBack()
         OpenNew("dtArc")
         Dim m = Today.AddMonths(-2)
         Dim monthFile = Docs & "dtArc" & m.ToString("yyyyMM") & ".bjf"
@@ -186,10 +237,15 @@ Public Class BriveNorDataTests
         Dim left = BClass.GetJobList("")
         Assert.Equal(1, left.Count)
         Assert.Equal("Today", CType(left(1), BriveNorData.JobDetails).Description)
+        ' A later job of that month, as an import brings it, joins the jobs already in its file.
+        Dim later = AddJob(New Date(m.Year, m.Month, 20, 9, 0, 0), Guid.NewGuid, "Imported")
+        BriveNorData.DataManager.dsJobData.WriteXml(Docs & "dtArc.bjf", XmlWriteMode.WriteSchema)
+        Open("dtArc")
         Settings.MonthsFilesToOpen = 3
         DataMan.GetArchivedJobs()
         Assert.Equal("Old", BClass.GetJobDetails(old).Description)
-        Assert.Equal(2, BClass.GetJobList("").Count)
+        Assert.Equal("Imported", BClass.GetJobDetails(later).Description)
+        Assert.Equal(3, BClass.GetJobList("").Count)
     End Sub
 
     <Fact>
