@@ -531,7 +531,7 @@ Public Class BriveNorData
             'now save the file
             Dim stream As FileStream
             Dim writer As XmlWriter
-            ' Any exception while writing is caught and ignored, and no message is shown.
+            ' A failed write shows a message; the settings stay in memory.
             Try
                 'Write the settings out to file - I may add resilliant handlers here
                 If File.Exists(szSettingsPath) Then
@@ -544,7 +544,8 @@ Public Class BriveNorData
                 dsSettings.WriteXml(writer, XmlWriteMode.WriteSchema)
                 stream.Close()
             Catch ex As System.Exception
-
+                If Not IsNothing(stream) Then stream.Close()
+                MsgBox("Could not write settings to file " & szSettingsPath & ".  " & ex.Message, MsgBoxStyle.Critical, "Data access error")
             End Try
         End Sub
 #End Region
@@ -646,10 +647,13 @@ Public Class BriveNorData
                 stream.Close()
                 Exit Sub
             Catch ex As Exception
-                ' The first failure is retried once after half a second. A second failure shows a
-                ' message and returns without assigning Settings.ProjectFile.
+                ' The first failure is retried once after half a second, on a closed stream and
+                ' with the part-written file deleted. A second failure shows a message and returns
+                ' without assigning Settings.ProjectFile.
+                If Not IsNothing(stream) Then stream.Close()
                 Threading.Thread.Sleep(500)
                 Try
+                    If File.Exists(tmpProjectFile) Then File.Delete(tmpProjectFile)
                     stream = New FileStream(tmpProjectFile, IO.FileMode.CreateNew)
                     writer = New XmlTextWriter(stream, System.Text.Encoding.Unicode)
                     dsProjects.WriteXml(writer, XmlWriteMode.WriteSchema)
@@ -813,6 +817,8 @@ Public Class BriveNorData
                 dsJobData.ReadXml(reader, XmlReadMode.ReadSchema)
                 reader.Close()
             Catch ex As Exception
+                ' The file is closed first, so that CreateJobFile can replace it.
+                If Not IsNothing(stream) Then stream.Close()
                 MsgBox("Unable to open job file." & vbCrLf & ex.Message, MsgBoxStyle.Critical, "Cannot open Jobs")
                 ' On a read error an empty job dataset is built and written to Settings.JobFile,
                 ' and JobFileLoaded is raised without archiving.
@@ -970,10 +976,13 @@ Public Class BriveNorData
                 dsArchiveTable.WriteXml(writer, XmlWriteMode.WriteSchema)
                 stream.Close()
             Catch ex As Exception
-                ' A failed first write is retried once after one second. A second failure shows a
-                ' message and returns before Settings.JobFile is assigned.
+                ' A failed first write is retried once after one second, on a closed stream and
+                ' with the part-written file deleted. A second failure shows a message and returns
+                ' before Settings.JobFile is assigned.
+                If Not IsNothing(stream) Then stream.Close()
                 System.Threading.Thread.Sleep(1000)
                 Try
+                    If File.Exists(lfilename) Then File.Delete(lfilename)
                     stream = New FileStream(lfilename, IO.FileMode.CreateNew)
                     writer = New XmlTextWriter(stream, System.Text.Encoding.Unicode)
                     dsArchiveTable.WriteXml(writer, XmlWriteMode.WriteSchema)
@@ -2595,6 +2604,7 @@ Public Class BriveNorData
             End If
             tProfileList.Add(tProfile)
         Next
+        If tProfileList.Count > 0 Then Return tProfileList
     End Function
 
     ''' <summary>
