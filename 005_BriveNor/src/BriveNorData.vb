@@ -3236,7 +3236,7 @@ Public Class BriveNorData
                     ' passed to the recursive calls.
                     szQuery = "clientid='" & ObjectID.ToString & "'"
                 Else
-                    szQuery = "archived=false and  clientid='" & ObjectID.ToString & "'"
+                    szQuery = "archived=0 and  clientid='" & ObjectID.ToString & "'"
                 End If
 
             Case ObjectType.Project
@@ -3584,9 +3584,7 @@ Public Class BriveNorData
             Case ObjectType.Project
                 tmpRow = DataManager.dsProjects.Tables("projects").Select("projectname='" & Replace(Itemname, "'", "''") & "'")
             Case Else
-                ' Tasks have no Archived column (only clients and projects are archived), so there
-                ' is no row to unarchive.
-                tmpRow = New DataRow() {}
+                tmpRow = DataManager.dsProjects.Tables("tasks").Select("projectname='" & Replace(Itemname, "'", "''") & "'")
         End Select
 
         'First, verify that the row is unique before updating (just to be on the safe side)

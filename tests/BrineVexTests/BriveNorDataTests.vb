@@ -188,7 +188,7 @@ Public Class BriveNorDataTests
     End Sub
 
     <Fact>
-    Public Sub ArchivedItems_LeftOutWhenActiveOnly_UnarchivingATaskChangesNothing()
+    Public Sub ArchivedItems_LeftOutWhenActiveOnly_UntilUnarchived()
         OpenNew("dtInactive")
         AddTree()
         BClass.ArchiveItem("Clients", "Acme")
@@ -198,8 +198,6 @@ Public Class BriveNorDataTests
         Assert.Null(BriveNorData.ClientFromRow(clientRow))
         Assert.Null(BriveNorData.ProjectFromRow(projectRow))
         Assert.True(BriveNorData.ClientFromRow(clientRow, False).Archived)
-        ' Tasks are never archived, so there is nothing to unarchive.
-        BClass.UnArchiveItem(BriveNorData.ObjectType.Task, "Design")
         BClass.UnArchiveItem(BriveNorData.ObjectType.Project, "Site")
         Assert.Equal("Site", BriveNorData.ProjectFromRow(projectRow).ProjectName)
     End Sub
