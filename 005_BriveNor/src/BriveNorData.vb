@@ -303,13 +303,14 @@ Public Class BriveNorData
                             'we're good!
                             'We also trap various files that may be stored in other versions but not 3.
                             Try
-                                ' An exception from LoadUserSettings is swallowed, and
-                                ' SettingsFileLoaded is then not raised. Exit Sub still runs.
+                                ' A value that cannot be converted makes LoadUserSettings throw
+                                ' before it clears SuspendWrite. The defaults below then replace
+                                ' the partly loaded settings and SettingsFileLoaded is raised there.
                                 LoadUserSettings() 'we must load the user settings separate before we validate the data!
                                 RaiseEvent SettingsFileLoaded()
                             Catch ex As Exception
                             End Try
-                            Exit Sub
+                            If Not Settings.SuspendWrite Then Exit Sub
                         Else
                             'not version 3 - start anew
                             File.Delete(szSettingsPath)
@@ -530,7 +531,7 @@ Public Class BriveNorData
             'now save the file
             Dim stream As FileStream
             Dim writer As XmlWriter
-            ' Any exception while writing is caught and ignored, and no message is shown.
+            ' A failed write shows a message; the settings stay in memory.
             Try
                 'Write the settings out to file - I may add resilliant handlers here
                 If File.Exists(szSettingsPath) Then
@@ -543,7 +544,8 @@ Public Class BriveNorData
                 dsSettings.WriteXml(writer, XmlWriteMode.WriteSchema)
                 stream.Close()
             Catch ex As System.Exception
-
+                If Not IsNothing(stream) Then stream.Close()
+                MsgBox("Could not write settings to file " & szSettingsPath & ".  " & ex.Message, MsgBoxStyle.Critical, "Data access error")
             End Try
         End Sub
 #End Region
@@ -645,10 +647,13 @@ Public Class BriveNorData
                 stream.Close()
                 Exit Sub
             Catch ex As Exception
-                ' The first failure is retried once after half a second. A second failure shows a
-                ' message and returns without assigning Settings.ProjectFile.
+                ' The first failure is retried once after half a second, on a closed stream and
+                ' with the part-written file deleted. A second failure shows a message and returns
+                ' without assigning Settings.ProjectFile.
+                If Not IsNothing(stream) Then stream.Close()
                 Threading.Thread.Sleep(500)
                 Try
+                    If File.Exists(tmpProjectFile) Then File.Delete(tmpProjectFile)
                     stream = New FileStream(tmpProjectFile, IO.FileMode.CreateNew)
                     writer = New XmlTextWriter(stream, System.Text.Encoding.Unicode)
                     dsProjects.WriteXml(writer, XmlWriteMode.WriteSchema)
@@ -812,6 +817,8 @@ Public Class BriveNorData
                 dsJobData.ReadXml(reader, XmlReadMode.ReadSchema)
                 reader.Close()
             Catch ex As Exception
+                ' The file is closed first, so that CreateJobFile can replace it.
+                If Not IsNothing(stream) Then stream.Close()
                 MsgBox("Unable to open job file." & vbCrLf & ex.Message, MsgBoxStyle.Critical, "Cannot open Jobs")
                 ' On a read error an empty job dataset is built and written to Settings.JobFile,
                 ' and JobFileLoaded is raised without archiving.
@@ -969,10 +976,13 @@ Public Class BriveNorData
                 dsArchiveTable.WriteXml(writer, XmlWriteMode.WriteSchema)
                 stream.Close()
             Catch ex As Exception
-                ' A failed first write is retried once after one second. A second failure shows a
-                ' message and returns before Settings.JobFile is assigned.
+                ' A failed first write is retried once after one second, on a closed stream and
+                ' with the part-written file deleted. A second failure shows a message and returns
+                ' before Settings.JobFile is assigned.
+                If Not IsNothing(stream) Then stream.Close()
                 System.Threading.Thread.Sleep(1000)
                 Try
+                    If File.Exists(lfilename) Then File.Delete(lfilename)
                     stream = New FileStream(lfilename, IO.FileMode.CreateNew)
                     writer = New XmlTextWriter(stream, System.Text.Encoding.Unicode)
                     dsArchiveTable.WriteXml(writer, XmlWriteMode.WriteSchema)
@@ -1162,6 +1172,19 @@ Public Class BriveNorData
             Dim writer As XmlWriter
             Try
                 If File.Exists(lfilename) Then
+                    ' The month's file is merged: its jobs join the new rows, and a job in both
+                    ' keeps its new row.
+                    Dim lOldJobs As DataSet = dsJobData.Clone
+                    stream = New FileStream(lfilename, IO.FileMode.Open)
+                    Dim reader As New XmlTextReader(stream)
+                    reader.XmlResolver = Nothing
+                    lOldJobs.ReadXml(reader, XmlReadMode.IgnoreSchema)
+                    reader.Close()
+                    For Each tOldRow In lOldJobs.Tables("Jobs").Rows
+                        If ljobdatatable.Tables("Jobs").Select("jobid='" & tOldRow("JobID") & "'").Length = 0 Then
+                            ljobdatatable.Tables("Jobs").ImportRow(tOldRow)
+                        End If
+                    Next
                     File.Delete(lfilename)
                 End If
                 stream = New FileStream(lfilename, IO.FileMode.CreateNew)
@@ -1172,6 +1195,7 @@ Public Class BriveNorData
                 ' RunArchive then keeps the rows.
                 lReturnValue = True
             Catch ex As Exception
+                If Not IsNothing(stream) Then stream.Close()
             End Try
             Return lReturnValue
         End Function
@@ -1973,7 +1997,7 @@ Public Class BriveNorData
 
     Public Shared Function ClientFromRow(ByVal ClientRow As DataRow, Optional ByVal ActiveOnly As Boolean = True) As ClientDetails
 
-        If ActiveOnly = True And ClientRow("Archived") = 1 Then
+        If ActiveOnly = True And ClientRow("Archived") = True Then
             Return Nothing
         Else
             Dim tClient As New ClientDetails
@@ -1989,7 +2013,7 @@ Public Class BriveNorData
     End Function
     Public Shared Function ProjectFromRow(ByVal ProjectRow As DataRow, Optional ByVal ActiveOnly As Boolean = True) As ProjectDetails
 
-        If ActiveOnly = True And ProjectRow("Archived") = 1 Then
+        If ActiveOnly = True And ProjectRow("Archived") = True Then
             Return Nothing
         Else
             Dim tProject As New ProjectDetails
@@ -2152,15 +2176,16 @@ Public Class BriveNorData
             ' An empty string returns the first running job. With no running jobs the result is a
             ' default JobDetails.
             If JobIDGUIDString = "" Then
-                Exit For
+                Return RunningJob
             Else 'we are looking for a specific job
                 If RunningJob.JobID.ToString = JobIDGUIDString Then
-                    Exit For
+                    Return RunningJob
                 End If
             End If
 
         Next
-        Return RunningJob
+        ' An ID that is not running gives a default JobDetails too.
+        Return Nothing
     End Function
 
     ''' <summary>
@@ -2579,6 +2604,7 @@ Public Class BriveNorData
             End If
             tProfileList.Add(tProfile)
         Next
+        If tProfileList.Count > 0 Then Return tProfileList
     End Function
 
     ''' <summary>
@@ -3732,11 +3758,12 @@ Public Class BriveNorData
     ''' <remarks></remarks>
     Public Function isObjectNonChargable(ByVal ObjectType As ObjectType, ByVal ObjectID As Guid) As BriveNorData.ChargableType
         Dim FieldName As String
-
+        ' Jobs live in the job dataset, projects and tasks in the project dataset.
+        Dim tDataSet As DataSet = DataManager.dsProjects
         Dim tDataTable As String
         'return FALSE if only a nonchargable method is passed - it is TRUE >0 or <0 if  we pass task <or> project type
         isObjectNonChargable = ChargableType.Chargable
-        ' Starts at Chargable and only changes when exactly one project or task row matches.
+        ' Starts at Chargable and only changes when exactly one project, task or job row matches.
         Select Case ObjectType
             Case ObjectType.Project
                 tDataTable = "projects"
@@ -3748,9 +3775,10 @@ Public Class BriveNorData
                 'pull from memory 
                 tDataTable = "jobs"
                 FieldName = "JobID"
+                tDataSet = DataManager.dsJobData
 
         End Select
-        Dim ChargeRow() As DataRow = DataManager.dsProjects.Tables(tDataTable).Select(FieldName & "='" & ObjectID.ToString & "'")
+        Dim ChargeRow() As DataRow = tDataSet.Tables(tDataTable).Select(FieldName & "='" & ObjectID.ToString & "'")
         If ChargeRow.Length = 1 Then
             isObjectNonChargable = CType(ChargeRow(0).Item("NonChargable"), Integer)
         End If
