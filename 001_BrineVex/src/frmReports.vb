@@ -173,9 +173,9 @@ Public Class frmReports
     ' and Sort. Clearing the filter here keeps the last report's day or project filter from
     ' carrying into the next one.
     BriveNorData.DataManager.dsJobData.Tables("Jobs").DefaultView.RowFilter = ""
-    ' The pie is only hidden, not removed. GetProjectTotal and BuildClientPercentGraph create a
-    ' new one when they need it.
-    If Not IsNothing(pcPie) Then pcPie.Visible = False
+    ' The pie is disposed, which takes it off the form. GetProjectTotal and BuildClientPercentGraph
+    ' create a new one when they need it.
+    If Not IsNothing(pcPie) Then pcPie.Dispose()
     If Not IsNothing(cmbProjects) Then
       ' Setting the WithEvents field to Nothing detaches its handler. AddProjectComboBox builds a
       ' fresh combo, so items are never added twice.
@@ -435,9 +435,9 @@ Public Class frmReports
   Private Sub GetDayHoursReport()
     Cursor.Current = Cursors.WaitCursor
     Dim dv As DataView = BriveNorData.DataManager.dsJobData.Tables("Jobs").DefaultView
-    ' The range runs from the start picker to midnight after the end date, so the end date is
-    ' included. This first filter only tests whether any job falls in the range.
-    Dim selectstr As String = "starttime >= '" & BriveNorData.toSQLDate(dpStartDate.Value) & "' and endtime < '" & BriveNorData.toSQLDate(DateAdd(DateInterval.Day, 1, dpEndDate.Value)) & "'"
+    ' The range runs from midnight of the start date to midnight after the end date, so the end
+    ' date is included. This first filter only tests whether any job falls in the range.
+    Dim selectstr As String = "starttime >= '" & BriveNorData.toSQLDate(CDate(dpStartDate.Value.ToShortDateString)) & "' and endtime < '" & BriveNorData.toSQLDate(DateAdd(DateInterval.Day, 1, dpEndDate.Value)) & "'"
     Dim ind As Integer = 0
     Dim CurrentDate As DateTime
     Dim dr As System.Data.DataRowView
@@ -489,7 +489,7 @@ Public Class frmReports
   Private Sub GetDayHoursExport()
     Cursor.Current = Cursors.WaitCursor
     Dim dv As DataView = BriveNorData.DataManager.dsJobData.Tables("Jobs").DefaultView
-    Dim selectstr As String = "starttime >= '" & BriveNorData.toSQLDate(dpStartDate.Value) & "' and endtime < '" & BriveNorData.toSQLDate(DateAdd(DateInterval.Day, 1, dpEndDate.Value)) & "'"
+    Dim selectstr As String = "starttime >= '" & BriveNorData.toSQLDate(CDate(dpStartDate.Value.ToShortDateString)) & "' and endtime < '" & BriveNorData.toSQLDate(DateAdd(DateInterval.Day, 1, dpEndDate.Value)) & "'"
     Dim dr As System.Data.DataRowView
     Dim value As Integer
     Dim CurrentDate As DateTime
@@ -523,9 +523,8 @@ Public Class frmReports
             ind = 0
             ChargableReportDate = DateAdd(DateInterval.Day, 1, ChargableReportDate)
         Loop
-        ' DateDiff counts day boundaries between the two picker values, so the 1st to the 3rd
-        ' reads as 2.
-        ExportData = ExportData & vbCrLf & vbCrLf & BriveNorData.FormatDuration(cumulateInd).FormatedDuration & " hours total for this " & DateDiff(DateInterval.Day, dpStartDate.Value, dpEndDate.Value) & " day period"
+        ' Adding 1 counts both ends, so the 1st to the 3rd reads as a 3 day period.
+        ExportData = ExportData & vbCrLf & vbCrLf & BriveNorData.FormatDuration(cumulateInd).FormatedDuration & " hours total for this " & DateDiff(DateInterval.Day, dpStartDate.Value, dpEndDate.Value) + 1 & " day period"
         ExportData = ExportData & vbCrLf & vbCrLf & "BriveNor © 2003-2005 LormeVan Limited, all rights reserved"
     Cursor.Current = Cursors.Default
     WriteTextFile("DayHoursExport", ExportData)
@@ -538,7 +537,7 @@ Public Class frmReports
   Private Sub GetDayHoursHTML()
     Cursor.Current = Cursors.WaitCursor
     Dim dv As DataView = BriveNorData.DataManager.dsJobData.Tables("Jobs").DefaultView
-    Dim selectstr As String = "starttime >= '" & BriveNorData.toSQLDate(dpStartDate.Value) & "' and endtime < '" & BriveNorData.toSQLDate(DateAdd(DateInterval.Day, 1, dpEndDate.Value)) & "'"
+    Dim selectstr As String = "starttime >= '" & BriveNorData.toSQLDate(CDate(dpStartDate.Value.ToShortDateString)) & "' and endtime < '" & BriveNorData.toSQLDate(DateAdd(DateInterval.Day, 1, dpEndDate.Value)) & "'"
     Dim dr As System.Data.DataRowView
     Dim CurrentDate As DateTime
     Dim ind As Integer = 0
@@ -591,7 +590,7 @@ Public Class frmReports
     Dim sPreSales As New ChartControl.Series
     Dim dr As System.Data.DataRowView
     Dim dv As DataView = BriveNorData.DataManager.dsJobData.Tables("Jobs").DefaultView
-    Dim selectstr As String = "starttime >= '" & BriveNorData.toSQLDate(dpStartDate.Value) & "' and endtime < '" & BriveNorData.toSQLDate(DateAdd(DateInterval.Day, 1, dpEndDate.Value)) & "'"
+    Dim selectstr As String = "starttime >= '" & BriveNorData.toSQLDate(CDate(dpStartDate.Value.ToShortDateString)) & "' and endtime < '" & BriveNorData.toSQLDate(DateAdd(DateInterval.Day, 1, dpEndDate.Value)) & "'"
     dv.Sort = "starttime"
     dv.RowFilter = selectstr
     If dv.Count = 0 Then
@@ -666,7 +665,7 @@ Public Class frmReports
     Dim EndDate As DateTime = dpEndDate.Value
     Dim dr As System.Data.DataRowView
     Dim dv As DataView = BriveNorData.DataManager.dsJobData.Tables("Jobs").DefaultView
-    Dim selectstr As String = "starttime >= '" & BriveNorData.toSQLDate(dpStartDate.Value) & "' and endtime < '" & BriveNorData.toSQLDate(DateAdd(DateInterval.Day, 1, dpEndDate.Value)) & "'"
+    Dim selectstr As String = "starttime >= '" & BriveNorData.toSQLDate(CDate(dpStartDate.Value.ToShortDateString)) & "' and endtime < '" & BriveNorData.toSQLDate(DateAdd(DateInterval.Day, 1, dpEndDate.Value)) & "'"
     dv.Sort = "starttime"
     dv.RowFilter = selectstr
     If dv.Count = 0 Then
@@ -728,7 +727,7 @@ Public Class frmReports
       ChargableReportDate = DateAdd(DateInterval.Day, 1, ChargableReportDate)
     Loop
     ExportData = ExportData & "Totals" & vbTab & BriveNorData.FormatDuration(cncTotal).FormatedDuration & vbTab & BriveNorData.FormatDuration(OcTotal2).FormatedDuration & vbTab & BriveNorData.FormatDuration(ptotal2).FormatedDuration & vbTab & BriveNorData.FormatDuration(TotalUC).FormatedDuration & vbTab & BriveNorData.FormatDuration(totalUtilized).FormatedDuration & vbCrLf
-    ExportData = ExportData & vbCrLf & vbCrLf & BriveNorData.FormatDuration(totalUtilized).FormatedDuration & " hours total for this " & DateDiff(DateInterval.Day, dpStartDate.Value, dpEndDate.Value) & " day period"
+    ExportData = ExportData & vbCrLf & vbCrLf & BriveNorData.FormatDuration(totalUtilized).FormatedDuration & " hours total for this " & DateDiff(DateInterval.Day, dpStartDate.Value, dpEndDate.Value) + 1 & " day period"
     ExportData = ExportData & vbCrLf & vbCrLf & "BriveNor © 2003-2005 LormeVan Limited, all rights reserved"
     WriteTextFile("DayHoursTypeExport", ExportData)
   End Sub
@@ -749,7 +748,7 @@ Public Class frmReports
     Dim EndDate As DateTime = dpEndDate.Value
     Dim dr As System.Data.DataRowView
     Dim dv As DataView = BriveNorData.DataManager.dsJobData.Tables("Jobs").DefaultView
-    Dim selectstr As String = "starttime >= '" & BriveNorData.toSQLDate(dpStartDate.Value) & "' and endtime < '" & BriveNorData.toSQLDate(DateAdd(DateInterval.Day, 1, dpEndDate.Value)) & "'"
+    Dim selectstr As String = "starttime >= '" & BriveNorData.toSQLDate(CDate(dpStartDate.Value.ToShortDateString)) & "' and endtime < '" & BriveNorData.toSQLDate(DateAdd(DateInterval.Day, 1, dpEndDate.Value)) & "'"
     dv.Sort = "starttime"
     dv.RowFilter = selectstr
     If dv.Count = 0 Then
@@ -820,7 +819,7 @@ Public Class frmReports
   Private Sub UtilizationReport()
     Cursor.Current = Cursors.WaitCursor
     Dim dv As DataView = BriveNorData.DataManager.dsJobData.Tables("Jobs").DefaultView
-    Dim selectstr As String = "starttime >= '" & BriveNorData.toSQLDate(dpStartDate.Value) & "' and endtime < '" & BriveNorData.toSQLDate(DateAdd(DateInterval.Day, 1, dpEndDate.Value)) & "'"
+    Dim selectstr As String = "starttime >= '" & BriveNorData.toSQLDate(CDate(dpStartDate.Value.ToShortDateString)) & "' and endtime < '" & BriveNorData.toSQLDate(DateAdd(DateInterval.Day, 1, dpEndDate.Value)) & "'"
     Dim dr As System.Data.DataRowView
     Dim ChargableReportDate As DateTime
     Dim pcount As Integer = 0
@@ -870,7 +869,7 @@ Public Class frmReports
     Dim pcount As Integer = 0
     Dim dr As System.Data.DataRowView
     Dim dv As DataView = BriveNorData.DataManager.dsJobData.Tables("Jobs").DefaultView
-    Dim selectstr As String = "starttime >= '" & BriveNorData.toSQLDate(dpStartDate.Value) & "' and endtime < '" & BriveNorData.toSQLDate(DateAdd(DateInterval.Day, 1, dpEndDate.Value)) & "'"
+    Dim selectstr As String = "starttime >= '" & BriveNorData.toSQLDate(CDate(dpStartDate.Value.ToShortDateString)) & "' and endtime < '" & BriveNorData.toSQLDate(DateAdd(DateInterval.Day, 1, dpEndDate.Value)) & "'"
     Dim ExportData As String
     Dim thisDate As DateTime
     Dim PresalesUtilized As Integer = 0
@@ -922,7 +921,7 @@ Public Class frmReports
     ExportData = ExportData & "Totals" & vbTab & FormatNumber(ChargableReportHours / TotalUtilized * 100) & "% average" & vbTab
     ExportData = ExportData & BriveNorData.FormatDuration(ChargableReportHours).FormatedDuration & vbTab
     ExportData = ExportData & BriveNorData.FormatDuration(TotalUtilized).FormatedDuration & vbCrLf
-    ExportData = ExportData & vbCrLf & vbCrLf & BriveNorData.FormatDuration(TotalUtilized).FormatedDuration & " hours total for this " & DateDiff(DateInterval.Day, dpStartDate.Value, dpEndDate.Value) & " day period"
+    ExportData = ExportData & vbCrLf & vbCrLf & BriveNorData.FormatDuration(TotalUtilized).FormatedDuration & " hours total for this " & DateDiff(DateInterval.Day, dpStartDate.Value, dpEndDate.Value) + 1 & " day period"
     ExportData = ExportData & vbCrLf & vbCrLf & "BriveNor © 2003-2005 LormeVan Limited, all rights reserved"
     WriteTextFile("UtilizationExport", ExportData)
   End Sub
@@ -934,7 +933,7 @@ Public Class frmReports
     Dim pcount As Integer = 0
     Dim dr As System.Data.DataRowView
     Dim dv As DataView = BriveNorData.DataManager.dsJobData.Tables("Jobs").DefaultView
-    Dim selectstr As String = "starttime >= '" & BriveNorData.toSQLDate(dpStartDate.Value) & "' and endtime < '" & BriveNorData.toSQLDate(DateAdd(DateInterval.Day, 1, dpEndDate.Value)) & "'"
+    Dim selectstr As String = "starttime >= '" & BriveNorData.toSQLDate(CDate(dpStartDate.Value.ToShortDateString)) & "' and endtime < '" & BriveNorData.toSQLDate(DateAdd(DateInterval.Day, 1, dpEndDate.Value)) & "'"
     Dim ExportData As String
     Dim thisDate As DateTime
     Dim PresalesUtilized As Integer = 0
@@ -994,7 +993,7 @@ Public Class frmReports
     Dim dv As DataView = BriveNorData.DataManager.dsJobData.Tables("Jobs").DefaultView
     ' The open parenthesis here is closed when the filter is applied, after one "or parentid="
     ' term per task is appended. That way the date tests apply to every parent id.
-    Dim selectstr As String = "starttime >= '" & BriveNorData.toSQLDate(dpStartDate.Value) & "' and endtime < '" & BriveNorData.toSQLDate(DateAdd(DateInterval.Day, 1, dpEndDate.Value)) & "' and (parentid='" & Me.ProjectDetail.ProjectID.ToString & "' "
+    Dim selectstr As String = "starttime >= '" & BriveNorData.toSQLDate(CDate(dpStartDate.Value.ToShortDateString)) & "' and endtime < '" & BriveNorData.toSQLDate(DateAdd(DateInterval.Day, 1, dpEndDate.Value)) & "' and (parentid='" & Me.ProjectDetail.ProjectID.ToString & "' "
     Dim s As New PieControl.Series
     Dim drv As DataRowView
     Dim projectTotal As Integer
@@ -1024,7 +1023,7 @@ Public Class frmReports
       lblNoData.Height = 40
       Exit Sub
     End If
-    ' A new pie is created on each run; SelectReport only hides the old one.
+    ' A new pie is created on each run; SelectReport disposes of the old one.
     pcPie = New PieControl.Pie
     pcPie.LegendWidth = 100
     pcPie.PieResolution = 20
@@ -1092,7 +1091,7 @@ Public Class frmReports
         For Each clientdr In BriveNorData.DataManager.dsProjects.Tables("Clients").Rows
             startfield = clientdr("clientid")
             ' The end argument is midnight after the end date, so the end date is included.
-            For Each JobDets In BClass.GetJobList(BriveNorData.ObjectType.Client, New Guid(startfield), dpStartDate.Value, DateAdd(DateInterval.Day, 1, dpEndDate.Value), True, True)
+            For Each JobDets In BClass.GetJobList(BriveNorData.ObjectType.Client, New Guid(startfield), CDate(dpStartDate.Value.ToShortDateString), DateAdd(DateInterval.Day, 1, dpEndDate.Value), True, True)
                 ' Keyed by job id. Collection.Add raises if the same job id comes back twice, and
                 ' nothing here catches it.
                 projectIDs.Add(JobDets, JobDets.JobID.ToString)
@@ -1561,7 +1560,7 @@ Public Class frmReports
     End If
     Next
     ExportItems = ExportItems & vbCrLf & vbCrLf
-    ExportItems = ExportItems & BriveNorData.FormatDuration(TotalDuration).FormatedDuration & " hours total for this " & DateDiff(DateInterval.Day, dpStartDate.Value, dpEndDate.Value) & " day period"
+    ExportItems = ExportItems & BriveNorData.FormatDuration(TotalDuration).FormatedDuration & " hours total for this " & DateDiff(DateInterval.Day, dpStartDate.Value, dpEndDate.Value) + 1 & " day period"
     ExportItems = ExportItems & vbCrLf & vbCrLf & "BriveNor © 2003-2005 LormeVan Limited, all rights reserved"
 
     Cursor.Current = Cursors.Default
@@ -1638,7 +1637,7 @@ Public Class frmReports
     Next
     TotalDuration = TotalDuration + OtherClients
     ExportItems = ExportItems & vbCrLf & vbCrLf & "<tr><td colspan=3>"
-    ExportItems = ExportItems & BriveNorData.FormatDuration(TotalDuration).FormatedDuration & " hours total for this " & DateDiff(DateInterval.Day, dpStartDate.Value, dpEndDate.Value) & " day period</td></tr>" & vbCrLf
+    ExportItems = ExportItems & BriveNorData.FormatDuration(TotalDuration).FormatedDuration & " hours total for this " & DateDiff(DateInterval.Day, dpStartDate.Value, dpEndDate.Value) + 1 & " day period</td></tr>" & vbCrLf
     ExportItems = ExportItems & "</table>" & vbCrLf
     ExportItems = ExportItems & "<table border=""0"" width=""800""><tr><td colspan=""2"" valign=""center"" style=""color:silver"">" & "BriveNor © 2003-2005 LormeVan Limited, all rights reserved" & "</td></tr></table>"
     ExportItems = ExportItems & FinalizeHTMLReport()
@@ -1663,7 +1662,7 @@ Public Class frmReports
     Dim ncheck As Integer
         Dim ChargableReportDate As DateTime
     Dim EndDate As DateTime = dpEndDate.Value
-    Dim selectstr As String = "starttime >= '" & BriveNorData.toSQLDate(dpStartDate.Value) & "' and endtime < '" & BriveNorData.toSQLDate(DateAdd(DateInterval.Day, 1, dpEndDate.Value)) & "'"
+    Dim selectstr As String = "starttime >= '" & BriveNorData.toSQLDate(CDate(dpStartDate.Value.ToShortDateString)) & "' and endtime < '" & BriveNorData.toSQLDate(DateAdd(DateInterval.Day, 1, dpEndDate.Value)) & "'"
     dv.Sort = "starttime"
     dv.RowFilter = selectstr
     If dv.Count = 0 Then
@@ -1719,7 +1718,7 @@ Public Class frmReports
         Dim ChargableReportDate As DateTime
     Dim ChargableReportHours As Integer = 0
     Dim EndDate As DateTime = dpEndDate.Value
-    Dim selectstr As String = "starttime >= '" & BriveNorData.toSQLDate(dpStartDate.Value) & "' and endtime < '" & BriveNorData.toSQLDate(DateAdd(DateInterval.Day, 1, dpEndDate.Value)) & "'"
+    Dim selectstr As String = "starttime >= '" & BriveNorData.toSQLDate(CDate(dpStartDate.Value.ToShortDateString)) & "' and endtime < '" & BriveNorData.toSQLDate(DateAdd(DateInterval.Day, 1, dpEndDate.Value)) & "'"
     dv.Sort = "starttime"
     dv.RowFilter = selectstr
     If dv.Count = 0 Then
@@ -1764,7 +1763,7 @@ Public Class frmReports
     ExportData = ExportData & "Totals" & vbTab & FormatNumber(TotalChargable / Total * 100, 2) & "% average" & vbTab
     ExportData = ExportData & BriveNorData.FormatDuration(TotalChargable).FormatedDuration & vbTab
     ExportData = ExportData & BriveNorData.FormatDuration(Total).FormatedDuration & vbCrLf
-    ExportData = ExportData & vbCrLf & vbCrLf & BriveNorData.FormatDuration(Total).FormatedDuration & " hours total for this " & DateDiff(DateInterval.Day, dpStartDate.Value, dpEndDate.Value) & " day period"
+    ExportData = ExportData & vbCrLf & vbCrLf & BriveNorData.FormatDuration(Total).FormatedDuration & " hours total for this " & DateDiff(DateInterval.Day, dpStartDate.Value, dpEndDate.Value) + 1 & " day period"
     ExportData = ExportData & vbCrLf & vbCrLf & "BriveNor © 2003-2005 LormeVan Limited, all rights reserved"
     Cursor.Current = Cursors.Default
     WriteTextFile("ChargabilityReport", ExportData)
@@ -1785,7 +1784,7 @@ Public Class frmReports
         Dim ChargableReportDate As DateTime
     Dim ChargableReportHours As Integer = 0
     Dim EndDate As DateTime = dpEndDate.Value
-    Dim selectstr As String = "starttime >= '" & BriveNorData.toSQLDate(dpStartDate.Value) & "' and endtime < '" & BriveNorData.toSQLDate(DateAdd(DateInterval.Day, 1, dpEndDate.Value)) & "'"
+    Dim selectstr As String = "starttime >= '" & BriveNorData.toSQLDate(CDate(dpStartDate.Value.ToShortDateString)) & "' and endtime < '" & BriveNorData.toSQLDate(DateAdd(DateInterval.Day, 1, dpEndDate.Value)) & "'"
     dv.Sort = "starttime"
     dv.RowFilter = selectstr
     If dv.Count = 0 Then
@@ -1882,9 +1881,8 @@ Public Class frmReports
     PlaceBarChart("Hours per day by project", 1)
     dv = BriveNorData.DataManager.dsJobData.Tables("Jobs").DefaultView
     dv.Sort = "starttime"
-    ' Unlike the other reports, the day windows here start at the start picker's value as set,
-    ' including its time of day.
-    Dim ChargableReportDate As Date = dpStartDate.Value
+    ' As in the other reports, the day windows start at midnight of the start date.
+    Dim ChargableReportDate As Date = CDate(dpStartDate.Value.ToShortDateString)
     Dim total, budget As Integer
     budget = pd.BudgetHours * 60
     Do While ChargableReportDate < DateAdd(DateInterval.Day, 1, dpEndDate.Value)
@@ -1945,7 +1943,7 @@ Public Class frmReports
     ExportData = ExportData & "Date" & vbTab & "% day" & vbTab & "Project Hours" & vbTab & "Day Total" & vbCrLf
     dv = BriveNorData.DataManager.dsJobData.Tables("Jobs").DefaultView
     dv.Sort = "starttime"
-    Dim ChargableReportDate As Date = dpStartDate.Value
+    Dim ChargableReportDate As Date = CDate(dpStartDate.Value.ToShortDateString)
     budget = pd.BudgetHours * 60
     Do While ChargableReportDate < DateAdd(DateInterval.Day, 1, dpEndDate.Value)
       searchstr = "starttime >= '" & BriveNorData.toSQLDate(ChargableReportDate) & "' and endtime < '" & BriveNorData.toSQLDate(DateAdd(DateInterval.Day, 1, ChargableReportDate)) & "' and " & FilterStr
@@ -1961,7 +1959,7 @@ Public Class frmReports
         alltotal = alltotal + dr("duration") - dr("rest")
       Next
       ExportData = ExportData & FormatDateTime(ChargableReportDate, DateFormat.ShortDate) & vbTab
-      ExportData = ExportData & FormatNumber((filterhours / hours) * 100, 2) & vbTab
+      ExportData = ExportData & FormatNumber(If(hours = 0, 0, filterhours / hours * 100), 2) & vbTab
       ExportData = ExportData & BriveNorData.FormatDuration(filterhours).FormatedDuration & vbTab
       ExportData = ExportData & BriveNorData.FormatDuration(hours).FormatedDuration & vbCrLf
       filterhours = 0
@@ -1969,7 +1967,7 @@ Public Class frmReports
       ChargableReportDate = DateAdd(DateInterval.Day, 1, ChargableReportDate)
     Loop
     ' The Totals percentage is project minutes over all minutes in the range.
-    ExportData = ExportData & "Totals" & vbTab & FormatNumber(total / alltotal * 100, 2) & "% average" & vbTab
+    ExportData = ExportData & "Totals" & vbTab & FormatNumber(If(alltotal = 0, 0, total / alltotal * 100), 2) & "% average" & vbTab
     ExportData = ExportData & BriveNorData.FormatDuration(total).FormatedDuration & vbTab
     ExportData = ExportData & BriveNorData.FormatDuration(alltotal).FormatedDuration & vbCrLf
     ExportData = ExportData & vbCrLf & vbCrLf & "BriveNor © 2003-2005 LormeVan Limited, all rights reserved"
@@ -2014,7 +2012,7 @@ Public Class frmReports
     ExportData = ExportData & "<table width=800><tr><td>Date</td><td>% day</td><td>Project Hours</td><td>Day Total</td></tr>" & vbCrLf
     dv = BriveNorData.DataManager.dsJobData.Tables("Jobs").DefaultView
     dv.Sort = "starttime"
-    Dim ChargableReportDate As Date = dpStartDate.Value
+    Dim ChargableReportDate As Date = CDate(dpStartDate.Value.ToShortDateString)
     budget = pd.BudgetHours * 60
     Do While ChargableReportDate < DateAdd(DateInterval.Day, 1, dpEndDate.Value)
       searchstr = "starttime >= '" & BriveNorData.toSQLDate(ChargableReportDate) & "' and endtime < '" & BriveNorData.toSQLDate(DateAdd(DateInterval.Day, 1, ChargableReportDate)) & "' and " & FilterStr
@@ -2030,14 +2028,14 @@ Public Class frmReports
         alltotal = alltotal + dr("duration") - dr("rest")
       Next
       ExportData = ExportData & "<tr><td>" & FormatDateTime(ChargableReportDate, DateFormat.ShortDate) & "</td><td>"
-      ExportData = ExportData & FormatNumber((filterhours / hours) * 100, 2) & "</td><td>"
+      ExportData = ExportData & FormatNumber(If(hours = 0, 0, filterhours / hours * 100), 2) & "</td><td>"
       ExportData = ExportData & BriveNorData.FormatDuration(filterhours).FormatedDuration & "</td><td>"
       ExportData = ExportData & BriveNorData.FormatDuration(hours).FormatedDuration & "</td></tr>" & vbCrLf
       filterhours = 0
       hours = 0
       ChargableReportDate = DateAdd(DateInterval.Day, 1, ChargableReportDate)
     Loop
-    ExportData = ExportData & "<tr><th>Totals</th><td>" & FormatNumber(total / alltotal * 100, 2) & "% average</td><td>"
+    ExportData = ExportData & "<tr><th>Totals</th><td>" & FormatNumber(If(alltotal = 0, 0, total / alltotal * 100), 2) & "% average</td><td>"
     ExportData = ExportData & BriveNorData.FormatDuration(total).FormatedDuration & "</td><td>"
     ExportData = ExportData & BriveNorData.FormatDuration(alltotal).FormatedDuration & "</td></tr></table>" & vbCrLf
     ExportData = ExportData & "<table border=""0"" width=""800""><tr><td colspan=""2"" valign=""center"" style=""color:silver"">" & "BriveNor © 2003-2005 LormeVan Limited, all rights reserved" & "</td></tr></table>"
@@ -2057,6 +2055,7 @@ Public Class frmReports
         If System.IO.File.Exists(filename) = True Then
             tr = System.IO.File.OpenText(filename)
             ExportData = tr.ReadToEnd
+            tr.Close()
         End If
         InitHTMLReport = ExportData
     End Function
@@ -2073,6 +2072,7 @@ Public Class frmReports
         If System.IO.File.Exists(filename) = True Then
             tr = System.IO.File.OpenText(filename)
             ExportData = tr.ReadToEnd
+            tr.Close()
         End If
         FinalizeHTMLReport = ExportData
     End Function

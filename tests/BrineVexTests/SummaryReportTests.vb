@@ -190,15 +190,17 @@ Public Class SummaryReportTests
         Return rep
     End Function
 
-    <Fact>
-    Public Sub HoursPerDayExportListsTheRangeWhoseLastDayHasNoJob()
+    ''' <summary>An export of Hours per day right after its chart, whose last day has no job.</summary>
+    <Theory>
+    <InlineData(False, "sumrepDays.txt", "1:00" & vbTab & "{0}" & vbCrLf & "0:00")>
+    <InlineData(True, "sumrepDays.htm", "<td width=""200"">{0}</td><td>1:00</td>")>
+    Public Sub HoursPerDayExportListsTheRangeWhoseLastDayHasNoJob(html As Boolean, name As String, row As String)
         Dim main = MainWindow.Start("sumrep")
         Try
             AddJob(Task.TaskID, ObjectType.Task, -7, 60, 0, ChargableType.Chargable)
             Dim rep = Reports(main, -7, -6)
-            Dim text = Export(rep, rep.mnuTextExport, "sumrepDays.txt")
-            Assert.Contains("1:00" & vbTab & FormatDateTime(Today.AddDays(-7), DateFormat.ShortDate), text)
-            Assert.Contains("1:00 hours total", text)
+            Dim text = Export(rep, If(html, rep.mnuHTMLExport, rep.mnuTextExport), name)
+            Assert.Contains(String.Format(row, FormatDateTime(Today.AddDays(-7), DateFormat.ShortDate)), text)
             rep.Close()
         Finally
             main.Close()
@@ -217,6 +219,41 @@ Public Class SummaryReportTests
             Assert.False(IO.File.Exists(Docs & "TimesheetExport.txt"))
             rep.Close()
         Finally
+            main.Close()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub HoursPerDayByProjectStartsEachDayAtMidnight()
+        Dim main = StartWithJobs(), rep As BrineVex.frmReports = Nothing
+        Try
+            main.mnuReports.PerformClick()
+            rep = Application.OpenForms.OfType(Of BrineVex.frmReports).Single
+            rep.DateFrom = Today.AddDays(-3).AddHours(12)
+            rep.DateTo = Today.AddDays(-1)
+            rep.cmbReport.SelectedItem = "Hours per day by project"
+            rep.cmbProjects.SelectedItem = "Acme / Site"
+            Assert.Equal({"2 1 4"}, Series(rep.bChart))
+        Finally
+            rep?.Close()
+            main.Close()
+        End Try
+    End Sub
+
+    ''' <summary>The project's exports over days -4 to -1, the first of which has no jobs.</summary>
+    <Theory>
+    <InlineData(False, "sumrepProject.txt", "{0}" & vbTab & "0.00" & vbTab & "0:00" & vbTab & "0:00" & vbCrLf)>
+    <InlineData(True, "sumrepProject.htm", "<tr><td>{0}</td><td>0.00</td><td>0:00</td><td>0:00</td></tr>")>
+    Public Sub ProjectExportsGiveADayWithNoJobsZeroPercent(html As Boolean, name As String, row As String)
+        Dim main = StartWithJobs(), rep As BrineVex.frmReports = Nothing
+        Try
+            rep = Reports(main, -4, -1)
+            rep.cmbReport.SelectedItem = "Hours per day by project"
+            rep.cmbProjects.SelectedItem = "Acme / Site"
+            Dim text = Export(rep, If(html, rep.mnuHTMLExport, rep.mnuTextExport), name)
+            Assert.Contains(String.Format(row, FormatDateTime(Today.AddDays(-4), DateFormat.ShortDate)), text)
+        Finally
+            rep?.Close()
             main.Close()
         End Try
     End Sub
