@@ -96,6 +96,7 @@ Public Class frmJobDetails
 
   Catch myExc As Exception
    MsgBox(myExc.Message & vbCrLf & "The changes will not be saved.", MsgBoxStyle.OkOnly + MsgBoxStyle.Exclamation, "Invalid Times")
+   Cursor.Current = Cursors.Default
    Exit Sub
   End Try
   jobDetails.Description = Me.txtDescription.Text

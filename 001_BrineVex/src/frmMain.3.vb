@@ -391,6 +391,9 @@ Partial Public Class frmMain
             ' From here on at least one job is running, so starting another is limited by
             ' MaxConcurrentTimedJobs.
             mnuFindRunningJob.Enabled = True
+            If IsNothing(mnuProjectReport.Parent) = False Then
+                ctxTasks.MenuItems.Remove(mnuProjectReport)
+            End If
             'if nothing selected, or favourites, no timer or standard
             If IsNothing(tvClients.SelectedNode) And DataManager.Settings.EntryMethod = TimeEntryMode.FullTimer Then
                 cmdStartStop.Enabled = False

@@ -633,7 +633,7 @@ Partial Public Class frmMain
                 If SetStopped Then
                     ' Stopping a task re-checks one level up, so the project and then its client
                     ' are only reset when nothing beneath them is running.
-                    SetParentIcons(ParentNode.Parent, SetStopped, RunningChildItems)
+                    If collAllStoppedNodes.Count = 0 Then SetParentIcons(ParentNode.Parent, SetStopped, RunningChildItems)
                 Else
                     ParentNode.ImageIndex = 7
                     ParentNode.Parent.ImageIndex = 7

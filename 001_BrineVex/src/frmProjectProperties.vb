@@ -108,7 +108,7 @@ Public Class frmProjectProperties
             ' The columns are untyped strings. Tasks get an empty date, so they come before dated
             ' jobs in an ascending Date sort.
             newRow(1) = ""
-            newRow(2) = Tasks(i).Item("taskname")
+            newRow(2) = Tasks(i).Item("taskid")
             ' Type 0 marks a task and -1 a job. CreateChildListView maps 0 to image 0 and anything
             ' else to image 1.
             newRow(3) = 0
