@@ -91,11 +91,12 @@ Public Class settings
                 BriveNorData.DataManager.Settings.DaysToDisplay = 120
             End If
         Else
-            ' A non-numeric entry exits here. Every setting after this point and the Close call
-            ' are skipped on this path; writes are let through again first, so the settings made
-            ' so far and this default reach the file.
+            ' A non-numeric entry exits here and settings_Closing keeps the form open to correct
+            ' it; every setting after this point is saved on the next close. Writes are let
+            ' through again first, so the settings made so far and this default reach the file.
             BriveNorData.DataManager.Settings.SuspendWrite = False
             BriveNorData.DataManager.Settings.DaysToDisplay = 7
+            pgbSettings.Visible = False
             MsgBox("Invalid setting (Number of days tasks to display in treeview), please correct and try again", MsgBoxStyle.Exclamation, "Invalid Setting")
             Exit Sub
         End If
@@ -195,15 +196,15 @@ Public Class settings
 
         pgbSettings.Visible = False
 
-        Me.Close()
-
     End Sub
     ''' <summary>
-    ''' Settings are saved on every close of this form.
+    ''' Settings are saved on every close of this form. A refused days-to-view entry cancels the
+    ''' close, so it can be corrected.
     ''' </summary>
     Private Sub settings_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles MyBase.Closing
 
         SaveAndExit()
+        e.Cancel = Not IsNumeric(nmdSettingsDaysToView.Text)
 
     End Sub
 
