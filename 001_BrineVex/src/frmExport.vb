@@ -23,8 +23,7 @@ Public Class frmExport
 
         lsvJobReport.Font = New Font("Tahoma", 8, FontStyle.Regular)
 
-        Dim GetClients As New Threading.Thread(AddressOf populateClientDropDown)
-        GetClients.Start()
+        populateClientDropDown()
 
         ' The order of these Add calls fixes each image's index. The list items rely on index 3
         ' being the job icon.
@@ -417,16 +416,24 @@ Public Class frmExport
             ' Rows are read from the list view, so the file keeps the current sort order. Each
             ' line has one value per list column, joined by commas.
             For Each SubItem As ListViewItem In Me.lsvJobReport.Items
-                sw.Write(SubItem.Text)
+                sw.Write(CsvField(SubItem.Text))
                 Dim cnt As Integer
                 For cnt = 1 To Me.lsvJobReport.Columns.Count - 1
-                    sw.Write("," & SubItem.SubItems(cnt).Text)
+                    sw.Write("," & CsvField(SubItem.SubItems(cnt).Text))
                 Next
                 sw.Write(vbCrLf)
             Next
             sw.Close()
         End If
     End Sub
+
+    ''' <summary>
+    ''' A value holding a comma, a quote or a line break is written in quotes, its quotes doubled.
+    ''' </summary>
+    Private Shared Function CsvField(ByVal Value As String) As String
+        If Value.IndexOfAny(New Char() {","c, """"c, ControlChars.Cr, ControlChars.Lf}) < 0 Then Return Value
+        Return """" & Value.Replace("""", """""") & """"
+    End Function
 
     Private Sub cmbClientList_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmbClientList.SelectedIndexChanged
         CheckClientProjectPopulation()
