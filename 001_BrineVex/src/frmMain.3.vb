@@ -220,6 +220,7 @@ Partial Public Class frmMain
                     ' Anything that isn't a client, project or task is handled as a job here, so
                     ' its tag is cast to JobDetails.
                     jobinfo = CType(tvClients.SelectedNode.Tag, JobDetails)
+                    jobid = jobinfo.JobID
 
                     PopJobDetails(jobinfo)
                     mnuCut2.Enabled = True
@@ -395,7 +396,7 @@ Partial Public Class frmMain
             If IsNothing(tvClients.SelectedNode) And DataManager.Settings.EntryMethod = TimeEntryMode.FullTimer Then
                 cmdStartStop.Enabled = False
                 cmdPause.Enabled = False
-            Else
+            ElseIf Not IsNothing(tvClients.SelectedNode) Then
                 Select Case BClass.GetObjectType(tvClients.SelectedNode.Tag)
                     Case -1
                         Dim jobinfo As JobDetails

@@ -321,7 +321,7 @@ Partial Public Class frmMain
             ' lblJobID holds the running job's ID; it is empty while paused.
             lblJobID = ""
             j.JobStatus = BriveNor.BriveNorData.JobStatus.Paused
-            tvClients.SelectedNode.Text = BClass.GenerateJobString(j, j.Duration, BriveNor.BriveNorData.DurationToMins(Me.txtRestTime.Text))
+            tvClients.SelectedNode.Text = BClass.GenerateJobString(j, valid.Duration, BriveNor.BriveNorData.DurationToMins(Me.txtRestTime.Text))
             tvClients.SelectedNode.ImageIndex = 5
             ' A paused job moves from the running list to the paused list. Resuming does the
             ' reverse.

@@ -399,7 +399,10 @@ Partial Public Class frmMain
                 NewNode.ImageIndex = 3
                 NewNode.SelectedImageIndex = 4
                 ' A cut keeps the JobID and only re-parents the existing record. A copy below gets
-                ' a new JobID but keeps the source job's times, duration and rest.
+                ' a new JobID but keeps the source job's times, duration and rest. Both take the
+                ' new parent.
+                Copy_JobDetails.ParentID = ParentDetails.ItemID
+                Copy_JobDetails.ParentType = ParentDetails.ItemType
                 If CopyObject.copyAction = CopyActionEnum.Cut Then
                     '
                     ' We need to re-parent the job
@@ -409,8 +412,6 @@ Partial Public Class frmMain
                     '
                     ' This is a copy job
                     '
-                    Copy_JobDetails.ParentID = ParentDetails.ItemID
-                    Copy_JobDetails.ParentType = ParentDetails.ItemType
                     Copy_JobDetails.JobID = PocketGuid.NewGuid
                     BClass.AddJob(Copy_JobDetails)
                 End If

@@ -348,8 +348,10 @@ Partial Public Class frmMain
         End If
         cmbDescription.Font = f
 
+        ' The entry boxes start empty when made; a new layout keeps what was typed in them.
         If IsNothing(txtComments) Then
             txtComments = New TextBox
+            txtComments.Text = ""
         End If
         txtComments.Bounds = New Rectangle(loc, rt, wd, 20)
         txtComments.MaxLength = 255
@@ -359,7 +361,6 @@ Partial Public Class frmMain
         'default value for MSFT SQL when you select design view, double click the field name
         'and look at the length.
 
-        txtComments.Text = ""
         txtComments.Font = f
         If DataManager.Settings.DescriptionUseCombo = True Then
             'if we are not using the combo, then display the text box
@@ -420,9 +421,9 @@ Partial Public Class frmMain
         lblRest.Font = f
         If IsNothing(txtRestTime) Then
             txtRestTime = New TextBox
+            txtRestTime.Text = ""
         End If
         txtRestTime.Bounds = New Rectangle(ControlLeft, Row3Top, 36, 19)
-        txtRestTime.Text = ""
         txtRestTime.Font = f
 
         If ClientRectangle.Width > ClientRectangle.Height Then
@@ -465,13 +466,13 @@ Partial Public Class frmMain
         lbldate.Font = f
         If IsNothing(m_JobDatePicker) Then
             m_JobDatePicker = New DateTimePickerControl.DateTimePicker
+            ' Builds today's date from its parts, so the picker holds midnight with no time of day.
+            m_JobDatePicker.Value = New Date(DateAndTime.Year(Now), DateAndTime.Month(Now), DateAndTime.Day(Now))
         End If
         m_JobDatePicker.Bounds = New Rectangle(ControlLeft, Row4Top, 72, 19)
         m_JobDatePicker.BackColor = System.Drawing.SystemColors.Window
         m_JobDatePicker.ForeColor = System.Drawing.SystemColors.WindowText
         m_JobDatePicker.Format = DateTimePickerControl.DateTimePickerFormat.Short
-        ' Builds today's date from its parts, so the picker holds midnight with no time of day.
-        m_JobDatePicker.Value = New Date(DateAndTime.Year(Now), DateAndTime.Month(Now), DateAndTime.Day(Now))
 
         m_JobDatePicker.Font = f
         If ClientRectangle.Width > ClientRectangle.Height Then

@@ -68,12 +68,16 @@ Partial Public Class frmMain
             .Font = sFont
         End With
 
-        If IsNothing(txtComments) Then txtComments = New TextBox
+        ' The entry boxes start empty (the duration "0") when made; a new layout keeps what was
+        ' typed in them.
+        If IsNothing(txtComments) Then
+            txtComments = New TextBox
+            txtComments.Text = ""
+        End If
 
         With txtComments
             .Bounds = New Rectangle(ctlLeft, ctlTop, ctlWidth, 20)
             .MaxLength = 255
-            .Text = ""
             .Font = sFont
             If DataManager.Settings.DescriptionUseCombo Then
                 .Visible = False
@@ -89,11 +93,12 @@ Partial Public Class frmMain
             .Font = sFont
         End With
 
-        If IsNothing(txtDuration) Then txtDuration = New TextBox
+        If IsNothing(txtDuration) Then
+            txtDuration = New TextBox
+            txtDuration.Text = "0"
+        End If
         With txtDuration
             .Bounds = New Rectangle(ControlLeft, Row2Top, 36, 19)
-            ' Each rebuild clears the description and resets the duration to "0".
-            .Text = "0"
             .Font = sFont
         End With
 
@@ -116,16 +121,18 @@ Partial Public Class frmMain
             .Font = sFont
         End With
 
-        If IsNothing(m_JobDatePicker) Then m_JobDatePicker = New DateTimePickerControl.DateTimePicker
+        If IsNothing(m_JobDatePicker) Then
+            m_JobDatePicker = New DateTimePickerControl.DateTimePicker
+            ' Built from year, month and day only, so the picker holds today at midnight with no
+            ' time part.
+            m_JobDatePicker.Value = New Date(Year(Now()), Month(Now()), DateAndTime.Day(Now()))
+        End If
 
         With m_JobDatePicker
             .Bounds = New Rectangle(ControlLeft, ctlTop, 72, 19)
             .BackColor = SystemColors.Window
             .ForeColor = SystemColors.WindowText
             .Format = DateTimePickerControl.DateTimePickerFormat.[Short]
-            ' Built from year, month and day only, so the picker holds today at midnight with no
-            ' time part.
-            .Value = New Date(Year(Now()), Month(Now()), DateAndTime.Day(Now()))
             .Font = sFont
         End With
 
@@ -347,8 +354,9 @@ Partial Public Class frmMain
     Private Sub mnuProjectReport_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuProjectReport.Click
         Dim ProjectID As BriveNorData.ProjectDetails
         Dim ginfo As New BriveNorData.TreeParentInfo
-        ' Needs a selected tree node whose Tag is a TreeParentInfo. With no selection,
-        ' SelectedNode is Nothing and this line throws.
+        ' Needs a selected tree node whose Tag is a TreeParentInfo; with no selection there is no
+        ' project to report on.
+        If IsNothing(tvClients.SelectedNode) Then Exit Sub
         ginfo = CType(tvClients.SelectedNode.Tag, BriveNorData.TreeParentInfo)
 
         ProjectID = BriveNorData.GetProjectDetails(ginfo.ItemID)
@@ -419,7 +427,7 @@ Partial Public Class frmMain
         End If
 
         'Don't tempt Windows Mobile too much.
-        tbStartTime.Enabled = True
+        BeginInvoke(New MethodInvoker(Sub() tbStartTime.Enabled = True))
     End Sub
 
     Private Sub txtComments_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles txtComments.TextChanged

@@ -395,7 +395,7 @@ Partial Public Class frmMain
         Me.tvClients.ContextMenu = Me.ctxTasks
         Me.tvClients.ImageList = Me.ImageList1
         If System.Windows.Forms.Screen.PrimaryScreen.WorkingArea.Width > Screen.PrimaryScreen.WorkingArea.Height Then
-            Me.tvClients.Bounds = New System.Drawing.Rectangle(174, Me.tabEntry.Height - 8, 2, 2)
+            Me.tvClients.Bounds = New System.Drawing.Rectangle(2, 2, 174, Me.tabEntry.Height - 8)
         Else
             Me.tvClients.Bounds = New System.Drawing.Rectangle(2, 2, 236, 124)
         End If
@@ -559,7 +559,7 @@ Partial Public Class frmMain
                 .nonChargable = jobView.Item("nonChargable")
                 .JobStatus = jobView.Item("jobstatus")
                 .Rest = jobView.Item("rest")
-                If IsNothing(jobView.Item("endtime")) Then
+                If IsDBNull(jobView.Item("endtime")) Then
                     .EndTime = Nothing
                 Else
                     .EndTime = fromSQLDate(jobView.Item("EndTime"))

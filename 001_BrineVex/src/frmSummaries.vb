@@ -109,11 +109,11 @@ Public Class frmSummaries
             Next
         Next
 
-        ' The early branch leaves DS as it was, so column sorting still works on the last table
-        ' built.
+        ' The early branch clears the list's columns with its rows, so no header is left to sort
+        ' the last table built.
         If JobList.Count = 0 Then
             Cursor.Current = Cursors.Default
-            Me.lstJobs.Items.Clear()
+            Me.lstJobs.Clear()
             Me.lblTotal.Text = "No time recorded on " & FormatDateTime(dpAgendaDate.Value, DateFormat.LongDate)
 
         Else
