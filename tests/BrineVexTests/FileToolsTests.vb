@@ -126,19 +126,23 @@ Public Class FileToolsTests
 
     <Fact>
     Public Sub Export_ListsTheClientsJobsAsCsvAndClosingShowsTheMainWindow()
-        Dim main = MainWindow.Start("ftExport")
+        Dim main = MainWindow.Start("ftExport", Sub(bc) bc.AddJob(New JobDetails With {.JobID = Guid.NewGuid, .ParentID = Project.ProjectID, .ParentType = ObjectType.Project,
+            .Description = "Ink, ""wet""" & vbCrLf & "paper", .StartTime = Today, .EndTime = Today.AddHours(1), .Duration = 60}))
         Try
             main.mnuExport.PerformClick()
             Dim exp = Application.OpenForms.OfType(Of BrineVex.frmExport).Single()
             Assert.False(main.Visible)
             Assert.True(exp.ClientRectangle.Contains(exp.cmdExport.Bounds))
-            Assert.True(PumpUntil(Function() exp.cmbClientList.Items.Contains("Acme")))
+            Assert.Equal({"", "Acme", "Bolt"}, exp.cmbClientList.Items.Cast(Of String).OrderBy(Function(c) c))
             exp.cmbClientList.SelectedItem = "Acme"
             exp.cmdGetJobs.PerformClick()
-            Assert.Equal("Drawing", exp.lsvJobReport.Items.Cast(Of ListViewItem).Single().SubItems(3).Text)
+            Assert.Contains("Drawing", exp.lsvJobReport.Items.Cast(Of ListViewItem).Select(Function(i) i.SubItems(3).Text))
             File.Delete(Docs & "ftExport.csv")
             WithFile("/My Documents/ftExport.csv", AddressOf exp.cmdExport.PerformClick)
-            Assert.StartsWith("Acme,Site,Design,Drawing,", File.ReadAllText(Docs & "ftExport.csv"))
+            ' A value holding a comma, a quote or a line break is quoted, its quotes doubled.
+            Dim text = vbCrLf & File.ReadAllText(Docs & "ftExport.csv")
+            Assert.Contains(vbCrLf & "Acme,Site,,""Ink, """"wet""""" & vbCrLf & "paper"",", text)
+            Assert.Contains(vbCrLf & "Acme,Site,Design,Drawing,", text)
             exp.Close()
             Assert.True(main.Visible)
         Finally
@@ -171,11 +175,19 @@ Public Class FileToolsTests
 
             opts = OpenOptions(main)
             opts.cmbHoursFormat.Text = "Minutes (e.g. 90)"
+            opts.nmdMaxConcurrentTimedJobs.Text = "3"
             opts.nmdSettingsDaysToView.Text = ""
             opts.Close()
             Assert.Contains("Invalid Setting", Messages)
             Assert.False(main.IsDisposed)
             Assert.Equal("3", Saved("DurationFormat"))
+            ' The window stays for the value to be corrected; closed then, every setting is saved.
+            Assert.False(opts.IsDisposed)
+            opts.nmdSettingsDaysToView.Text = "5"
+            opts.Close()
+            Assert.True(opts.IsDisposed)
+            Assert.Equal("5", Saved("DaysToDisplay"))
+            Assert.Equal("3", Saved("MaxConcurrentTimedJobs"))
         Finally
             main.Close()
         End Try
@@ -227,12 +239,25 @@ Public Class FileToolsTests
     Public Sub Layout_FollowsTheWindowSize()
         Dim main = MainWindow.Start("ftLayout")
         Try
+            ' What was typed stays through a new layout, in both entry modes.
+            Dim picker = main.tabEntry.Controls.OfType(Of BrineVex.DateTimePickerControl.DateTimePicker).Single
+            main.cmdStartStop.PerformClick()
+            main.txtComments.Text = "Survey"
+            main.txtRestTime.Text = "0:15"
+            picker.Value = Today.AddDays(-1)
             main.ClientSize = New Drawing.Size(520, 300)
             Assert.Equal(520, main.tabFunction.Width)
             Assert.Equal(174, main.tvClients.Width)
+            Assert.Equal({"Survey", "0:15", Today.AddDays(-1).ToString}, {main.txtComments.Text, main.txtRestTime.Text, picker.Value.ToString})
             main.ClientSize = New Drawing.Size(248, 267)
             Assert.Equal(New Drawing.Rectangle(0, 0, 248, 265), main.tabFunction.Bounds)
             Assert.Equal(main.tabEntry.Width - 4, main.tvClients.Width)
+            main.mnuEntryDurations.PerformClick()
+            main.txtComments.Text = "Call"
+            main.txtDuration.Text = "1:30"
+            picker.Value = Today.AddDays(-2)
+            main.ClientSize = New Drawing.Size(520, 300)
+            Assert.Equal({"Call", "1:30", Today.AddDays(-2).ToString}, {main.txtComments.Text, main.txtDuration.Text, picker.Value.ToString})
         Finally
             main.Close()
         End Try

@@ -4,7 +4,11 @@ Imports Xunit
 Public Class StartTests
     <Fact>
     Public Sub StartLoadsTheFilesShowsTheClientsAndFindsTheRunningJob()
-        Dim main = MainWindow.Start("mwStart")
+        ' The running job's row has no end time, as a job still running may have.
+        Dim main = MainWindow.Start("mwStart", Sub(bc)
+                                                   BriveNorData.DataManager.dsJobData.Tables("Jobs").Rows(0)("EndTime") = DBNull.Value
+                                                   BriveNorData.DataManager.WriteJobFile()
+                                               End Sub)
         Try
             Assert.Contains("Trial in progress", Messages)
             Assert.False(BriveNorData.DataManager.StartInProgress)

@@ -107,6 +107,13 @@ Public Class SummaryReportTests
             Tap(agenda.lstJobs, "OnColumnClick", GetType(ListView), New ColumnClickEventArgs(3))
             Tap(agenda.lstJobs, "OnColumnClick", GetType(ListView), New ColumnClickEventArgs(3))
             Assert.StartsWith("Acme|Site||PreSales", rows()(0))
+            ' A day with no jobs leaves no list, and no header of an earlier day's to sort.
+            For d = 1 To 3
+                agenda.cmdAgendaPrev.PerformClick()
+            Next
+            Assert.Equal("No time recorded on " & FormatDateTime(Today.AddDays(-4), DateFormat.LongDate), agenda.lblTotal.Text)
+            Assert.Empty(agenda.lstJobs.Columns)
+            Assert.Empty(rows())
             agenda.Close()
             Assert.True(main.Visible)
         Finally
@@ -152,11 +159,24 @@ Public Class SummaryReportTests
     Public Sub ProjectReportSetsTheProjectsHoursAgainstItsBudget()
         Dim main = StartWithJobs()
         Try
-            main.tvClients.SelectedNode = main.tvClients.Nodes.Cast(Of TreeNode).Single(Function(n) n.Text = "Acme").Nodes.Cast(Of TreeNode).Single(Function(n) n.Text = "Site")
+            Dim site = main.tvClients.Nodes.Cast(Of TreeNode).Single(Function(n) n.Text = "Acme").Nodes.Cast(Of TreeNode).Single(Function(n) n.Text = "Site")
+            main.tvClients.SelectedNode = site
             main.mnuProjectReport.PerformClick()
             Dim rep = Application.OpenForms.OfType(Of BrineVex.frmReports).Single
             Assert.Equal({"Hours (7.00) Budget (10.00)"}, Slices(rep.pcPie))
             rep.Close()
+            ' With no job running, the item joins the tree's menu on a project and stays there
+            ' when the project, the last node, is deleted and nothing is selected.
+            main.mnuFindRunningJob.PerformClick()
+            main.cmdStartStop.PerformClick()
+            For Each n In {site.Parent.NextNode, site}
+                main.tvClients.SelectedNode = n
+                main.mnuDelete2.PerformClick()
+            Next
+            Assert.Null(main.tvClients.SelectedNode)
+            Assert.NotNull(main.mnuProjectReport.Parent)
+            main.mnuProjectReport.PerformClick()
+            Assert.Empty(Application.OpenForms.OfType(Of BrineVex.frmReports))
         Finally
             main.Close()
         End Try

@@ -81,7 +81,11 @@ Public Class TimingTests
             Dim node = main.tvClients.SelectedNode
             main.cmdPause.PerformClick()
             Assert.Equal(5, node.ImageIndex)
-            Assert.Equal(BriveNorData.JobStatus.Paused, BrineVex.frmMain.BClass.GetJobDetails(RunningJob.JobID).JobStatus)
+            Dim saved = BrineVex.frmMain.BClass.GetJobDetails(RunningJob.JobID)
+            Assert.Equal(BriveNorData.JobStatus.Paused, saved.JobStatus)
+            ' The node shows the duration saved at the pause.
+            Assert.True(saved.Duration > 0)
+            Assert.Equal(BrineVex.frmMain.BClass.GenerateJobString(saved, saved.Duration, saved.Rest), node.Text)
             Assert.Equal(0, BriveNorData.RunningJobs.Count)
             Assert.Equal("Restart", main.cmdPause.Text)
 
@@ -252,6 +256,36 @@ Public Class TimingTests
         Try
             Assert.Null(main.tvClients.SelectedNode)
             Assert.False(main.cmdPause.Enabled)
+        Finally
+            main.Close()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub DurationsModeWithAJobRunningAndNothingSelectedRefreshesTheButtons()
+        Dim main = MainWindow.Start("tmDurRun", Sub(bc) BriveNorData.DataManager.Settings.EntryMethod = BriveNorData.TimeEntryMode.Durations)
+        Try
+            Assert.Contains("Job in progress", Messages)
+            main.tvClients.SelectedNode = main.tvClients.Nodes.Cast(Of TreeNode).Single(Function(n) n.Text = "Bolt")
+            main.mnuRebuildTree.PerformClick()
+            Assert.Null(main.tvClients.SelectedNode)
+            ' Collapse All refreshes the buttons, here with no node to read, and does not throw.
+            main.mnuCollapse2.PerformClick()
+        Finally
+            main.Close()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub OneTouchTimerEnablesTheStartBoxOnTheWindowsThread()
+        Dim main = MainWindow.Start("tmOneTouch", Sub(bc) BriveNorData.DataManager.Settings.EntryMethod = BriveNorData.TimeEntryMode.OneTouchTimer)
+        Try
+            Dim ui = Threading.Thread.CurrentThread, changedOn As Threading.Thread = Nothing
+            AddHandler main.tbStartTime.EnabledChanged, Sub() If main.tbStartTime.Enabled Then changedOn = Threading.Thread.CurrentThread
+            main.txtComments.Text = "Survey"
+            Assert.False(main.tbStartTime.Enabled)
+            Assert.True(PumpUntil(Function() changedOn IsNot Nothing, 5))
+            Assert.Same(ui, changedOn)
         Finally
             main.Close()
         End Try

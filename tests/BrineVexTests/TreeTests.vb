@@ -204,8 +204,11 @@ Public Class TreeTests
             Dim job = Rows("trCopy.bjf", "Jobs").Single()
             Assert.Equal(copyID, job!ParentID)
             Assert.Equal(BriveNorData.ObjectType.Project, CType(CInt(job!ParentType), BriveNorData.ObjectType))
+            ' The moved job's node carries its new parent, as its Properties show it.
+            Dim moved = copy.Nodes.Cast(Of TreeNode).Single(Function(n) TypeOf n.Tag Is BriveNorData.JobDetails)
+            Assert.Equal(copyID, CType(moved.Tag, BriveNorData.JobDetails).ParentID.ToString)
 
-            main.tvClients.SelectedNode = copy.Nodes.Cast(Of TreeNode).Single(Function(n) TypeOf n.Tag Is BriveNorData.JobDetails)
+            main.tvClients.SelectedNode = moved
             Popup()
             main.mnuCopyItem.PerformClick()
             main.tvClients.SelectedNode = design
