@@ -108,9 +108,9 @@ Public Class Unarchive
             For Each lvi In Me.lsvArchivedItems.Items
                 If lvi.Checked Then
                     ' The Type column text picks the table. Projects are restored by project name
-                    ' and clients by client name.
+                    ' under their client, and clients by client name.
                     If lvi.SubItems.Item(2).Text = "Project" Then
-                        briveNor.UnArchiveItem("Projects", lvi.SubItems(1).Text)
+                        briveNor.UnArchiveItem("Projects", lvi.SubItems(1).Text, lvi.Text)
                     Else
                         briveNor.UnArchiveItem("Clients", lvi.Text)
                     End If
