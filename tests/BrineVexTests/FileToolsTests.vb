@@ -136,7 +136,7 @@ Public Class FileToolsTests
             Assert.Equal({"", "Acme", "Bolt"}, exp.cmbClientList.Items.Cast(Of String).OrderBy(Function(c) c))
             exp.cmbClientList.SelectedItem = "Acme"
             exp.cmdGetJobs.PerformClick()
-            Assert.Contains("Drawing", exp.lsvJobReport.Items.Cast(Of ListViewItem).Select(Function(i) i.SubItems(3).Text))
+            Assert.Equal({"Drawing", "Ink, ""wet""" & vbCrLf & "paper"}, exp.lsvJobReport.Items.Cast(Of ListViewItem).Select(Function(i) i.SubItems(3).Text).OrderBy(Function(t) t))
             File.Delete(Docs & "ftExport.csv")
             WithFile("/My Documents/ftExport.csv", AddressOf exp.cmdExport.PerformClick)
             ' A value holding a comma, a quote or a line break is quoted, its quotes doubled.

@@ -212,15 +212,16 @@ Public Class SummaryReportTests
 
     ''' <summary>An export of Hours per day right after its chart, whose last day has no job.</summary>
     <Theory>
-    <InlineData(False, "sumrepDays.txt", "1:00" & vbTab & "{0}" & vbCrLf & "0:00")>
-    <InlineData(True, "sumrepDays.htm", "<td width=""200"">{0}</td><td>1:00</td>")>
-    Public Sub HoursPerDayExportListsTheRangeWhoseLastDayHasNoJob(html As Boolean, name As String, row As String)
+    <InlineData(False, "sumrepDays.txt", "1:00" & vbTab & "{0}" & vbCrLf & "0:00", "1:00 hours total")>
+    <InlineData(True, "sumrepDays.htm", "<td width=""200"">{0}</td><td>1:00</td>", "<tr><th>Total</th><td>1:00</td></tr>")>
+    Public Sub HoursPerDayExportListsTheRangeWhoseLastDayHasNoJob(html As Boolean, name As String, row As String, total As String)
         Dim main = MainWindow.Start("sumrep")
         Try
             AddJob(Task.TaskID, ObjectType.Task, -7, 60, 0, ChargableType.Chargable)
             Dim rep = Reports(main, -7, -6)
             Dim text = Export(rep, If(html, rep.mnuHTMLExport, rep.mnuTextExport), name)
             Assert.Contains(String.Format(row, FormatDateTime(Today.AddDays(-7), DateFormat.ShortDate)), text)
+            Assert.Contains(total, text)
             rep.Close()
         Finally
             main.Close()
