@@ -518,7 +518,6 @@ Public Class briveNorClass
     'exports the current database into a string (sent as a text file)
     Public Function ExportDatabase() As String
         Dim szSQL, szExport As String
-        Dim FieldVals() As Object
         Dim i, j, StartField As Integer
         Dim sqlRdr As SqlServerCe.SqlCeDataReader
         'Return the version number, create sql insert statements for all tables, join fields and values.
@@ -534,7 +533,6 @@ Public Class briveNorClass
             StartField = 0
             If Tables(i) <> "Settings" Then szExport = szExport & "set identity_insert " & Tables(i) & " on" & vbCrLf
             While sqlRdr.Read
-                ReDim FieldVals(sqlRdr.FieldCount)
                 szSQL = "insert into " & Tables(i) & " ("
                 For j = StartField To sqlRdr.FieldCount - 1
                     szSQL = szSQL & sqlRdr.GetName(j) & ","
@@ -579,7 +577,6 @@ Public Class briveNorClass
                     Exit Sub
                 End If
                 If Left(szLine, InStr(szLine, " ") - 1) = "briveNorDataExport" Then
-                    Dim DecisionError As Boolean = True
                     'close existing db connection and delete the old file
                     sqlCon.Close()
                     If (System.IO.File.Exists(Replace(dbSource, "Data Source=", ""))) Then
