@@ -180,27 +180,21 @@ Public Class briveNorClass
     Public Function GetClientList() As SqlServerCe.SqlCeDataReader
 
         sqlCmd.CommandText = "select * from clients where archived = 0"
-        Dim sqlRdr As SqlServerCe.SqlCeDataReader
-        sqlRdr = sqlCmd.ExecuteReader(CommandBehavior.SingleResult)
-        GetClientList = sqlRdr
+        GetClientList = sqlCmd.ExecuteReader(CommandBehavior.SingleResult)
 
     End Function
 
     'returns a list of project records for a specified client id
     Public Function GetProjectList(ByVal ClientID As Integer) As SqlServerCe.SqlCeDataReader
         sqlCmd.CommandText = "select * from projects where clientid=" & ClientID & " and archived =0"
-        Dim sqlRdr As SqlServerCe.SqlCeDataReader
-        sqlRdr = sqlCmd.ExecuteReader(CommandBehavior.SingleResult)
-        GetProjectList = sqlRdr
+        GetProjectList = sqlCmd.ExecuteReader(CommandBehavior.SingleResult)
 
     End Function
 
     'returns a list of task records for the specified project id
     Public Function GetTaskList(ByVal ProjectID As Integer) As SqlServerCe.SqlCeDataReader
         sqlCmd.CommandText = "select * from tasks where projid=" & ProjectID
-        Dim sqlRdr As SqlServerCe.SqlCeDataReader
-        sqlRdr = sqlCmd.ExecuteReader(CommandBehavior.SingleResult)
-        GetTaskList = sqlRdr
+        GetTaskList = sqlCmd.ExecuteReader(CommandBehavior.SingleResult)
 
     End Function
 
@@ -510,9 +504,7 @@ Public Class briveNorClass
         sqlCmd.CommandText = "select clientname, projname from projects inner join clients on projects.clientid=clients.clientid where projects.archived=1 " & _
             "and clients.archived=0 " & _
             "     union select clientname,'' as projname from clients where archived=1"
-        Dim sqlRdr As SqlServerCe.SqlCeDataReader
-        sqlRdr = sqlCmd.ExecuteReader()
-        ListArchivedItems = sqlRdr
+        ListArchivedItems = sqlCmd.ExecuteReader()
 
     End Function
     'exports the current database into a string (sent as a text file)
