@@ -180,27 +180,21 @@ Public Class briveNorClass
     Public Function GetClientList() As SqlServerCe.SqlCeDataReader
 
         sqlCmd.CommandText = "select * from clients where archived = 0"
-        Dim sqlRdr As SqlServerCe.SqlCeDataReader
-        sqlRdr = sqlCmd.ExecuteReader(CommandBehavior.SingleResult)
-        GetClientList = sqlRdr
+        GetClientList = sqlCmd.ExecuteReader(CommandBehavior.SingleResult)
 
     End Function
 
     'returns a list of project records for a specified client id
     Public Function GetProjectList(ByVal ClientID As Integer) As SqlServerCe.SqlCeDataReader
         sqlCmd.CommandText = "select * from projects where clientid=" & ClientID & " and archived =0"
-        Dim sqlRdr As SqlServerCe.SqlCeDataReader
-        sqlRdr = sqlCmd.ExecuteReader(CommandBehavior.SingleResult)
-        GetProjectList = sqlRdr
+        GetProjectList = sqlCmd.ExecuteReader(CommandBehavior.SingleResult)
 
     End Function
 
     'returns a list of task records for the specified project id
     Public Function GetTaskList(ByVal ProjectID As Integer) As SqlServerCe.SqlCeDataReader
         sqlCmd.CommandText = "select * from tasks where projid=" & ProjectID
-        Dim sqlRdr As SqlServerCe.SqlCeDataReader
-        sqlRdr = sqlCmd.ExecuteReader(CommandBehavior.SingleResult)
-        GetTaskList = sqlRdr
+        GetTaskList = sqlCmd.ExecuteReader(CommandBehavior.SingleResult)
 
     End Function
 
@@ -510,15 +504,12 @@ Public Class briveNorClass
         sqlCmd.CommandText = "select clientname, projname from projects inner join clients on projects.clientid=clients.clientid where projects.archived=1 " & _
             "and clients.archived=0 " & _
             "     union select clientname,'' as projname from clients where archived=1"
-        Dim sqlRdr As SqlServerCe.SqlCeDataReader
-        sqlRdr = sqlCmd.ExecuteReader()
-        ListArchivedItems = sqlRdr
+        ListArchivedItems = sqlCmd.ExecuteReader()
 
     End Function
     'exports the current database into a string (sent as a text file)
     Public Function ExportDatabase() As String
         Dim szSQL, szExport As String
-        Dim FieldVals() As Object
         Dim i, j, StartField As Integer
         Dim sqlRdr As SqlServerCe.SqlCeDataReader
         'Return the version number, create sql insert statements for all tables, join fields and values.
@@ -534,7 +525,6 @@ Public Class briveNorClass
             StartField = 0
             If Tables(i) <> "Settings" Then szExport = szExport & "set identity_insert " & Tables(i) & " on" & vbCrLf
             While sqlRdr.Read
-                ReDim FieldVals(sqlRdr.FieldCount)
                 szSQL = "insert into " & Tables(i) & " ("
                 For j = StartField To sqlRdr.FieldCount - 1
                     szSQL = szSQL & sqlRdr.GetName(j) & ","
@@ -579,7 +569,6 @@ Public Class briveNorClass
                     Exit Sub
                 End If
                 If Left(szLine, InStr(szLine, " ") - 1) = "briveNorDataExport" Then
-                    Dim DecisionError As Boolean = True
                     'close existing db connection and delete the old file
                     sqlCon.Close()
                     If (System.IO.File.Exists(Replace(dbSource, "Data Source=", ""))) Then
