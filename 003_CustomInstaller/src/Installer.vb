@@ -58,7 +58,7 @@ Imports System.IO
                 ' The setup file path is quoted so that a path with spaces reaches the app manager
                 ' as one argument. Process.Start does not wait, so the installer carries on while
                 ' the app manager runs.
-                Dim ceAppMgr As Process = Process.Start(appPath, String.Format("""{0}""", arg))
+                Process.Start(appPath, String.Format("""{0}""", arg))
             End If
         Else
             System.Windows.Forms.MessageBox.Show("Could not find app manager")
