@@ -79,8 +79,7 @@ Imports System.IO
 
         If MsgBox("BriveNor requires that SQL Server CE is installed on your device." + vbCrLf + _
                   "Do you want to install SQL Server for Pocket PC now?", MsgBoxStyle.YesNo, "Install SQL Server CE?") = MsgBoxResult.Yes Then
-            Dim setupIni As String = Nothing
-            setupIni = Path.Combine(Path.GetDirectoryName(Assembly.GetExecutingAssembly().Location), "SQLCESetup.ini")
+            Dim setupIni As String = Path.Combine(Path.GetDirectoryName(Assembly.GetExecutingAssembly().Location), "SQLCESetup.ini")
             RunAppManager(setupIni)
         End If
     End Sub
