@@ -58,7 +58,7 @@ Imports System.IO
                 ' The setup file path is quoted so that a path with spaces reaches the app manager
                 ' as one argument. Process.Start does not wait, so the installer carries on while
                 ' the app manager runs.
-                Dim ceAppMgr As Process = Process.Start(appPath, String.Format("""{0}""", arg))
+                Process.Start(appPath, String.Format("""{0}""", arg))
             End If
         Else
             System.Windows.Forms.MessageBox.Show("Could not find app manager")
@@ -79,8 +79,7 @@ Imports System.IO
 
         If MsgBox("BriveNor requires that SQL Server CE is installed on your device." + vbCrLf + _
                   "Do you want to install SQL Server for Pocket PC now?", MsgBoxStyle.YesNo, "Install SQL Server CE?") = MsgBoxResult.Yes Then
-            Dim setupIni As String = Nothing
-            setupIni = Path.Combine(Path.GetDirectoryName(Assembly.GetExecutingAssembly().Location), "SQLCESetup.ini")
+            Dim setupIni As String = Path.Combine(Path.GetDirectoryName(Assembly.GetExecutingAssembly().Location), "SQLCESetup.ini")
             RunAppManager(setupIni)
         End If
     End Sub
