@@ -89,7 +89,7 @@ namespace ChartControl
 			foreach(Series s in DrawnSeries())
 			foreach(PointObject p in s.m_dpdValues)
 			{
-				currvalue = (float)p.param;
+				currvalue = p.param;
 
 				if( currvalue > max )
 					max = currvalue;
@@ -541,7 +541,7 @@ namespace ChartControl
 			{
 				// Column height is proportional to the top of the scale: with a chart height of 200
 				// and a scale to 50, a value of 25 gives a 100 px column.
-				currcolumn = (int)((float)p.param * (rcChart.Height / fScaleMax));
+				currcolumn = (int)(p.param * (rcChart.Height / fScaleMax));
 
 				rcColumn.Y = rcChart.Bottom - currcolumn;
 				// Half the leftover width is added to centre the group. Width 302 with four 75 px
