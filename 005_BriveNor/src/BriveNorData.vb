@@ -3484,7 +3484,7 @@ Public Class BriveNorData
 
         'Corrects the formation of the odbc string time format to allow SQL compatibility
         'Takes the odbc format of yyyy/m/d h:m:s and convert it to 
-        Dim yyyy, mm, dd, hh, ss As Integer
+        Dim yyyy, mm, dd, hh, mi As Integer
         Dim sqlformatteddate As String
         ' Builds "yyyy-mm-dd hh:mm" with month, day, hour and minute padded to two digits.
         ' Example: 5 Mar 2005 9:07:42 gives "2005-03-05 09:07". Seconds are dropped.
@@ -3509,14 +3509,13 @@ Public Class BriveNorData
             sqlformatteddate = sqlformatteddate & " " & CStr(hh)
         End If
 
-        ' Despite its name, ss holds the minutes. The year is not padded, so a default Date (year
-        ' 1) becomes "1-01-01 00:00".
-        ss = DatePart(DateInterval.Minute, dateString)
+        ' The year is not padded, so a default Date (year 1) becomes "1-01-01 00:00".
+        mi = DatePart(DateInterval.Minute, dateString)
 
-        If ss < 10 Then
-            sqlformatteddate = sqlformatteddate & ":0" & ss
+        If mi < 10 Then
+            sqlformatteddate = sqlformatteddate & ":0" & mi
         Else
-            sqlformatteddate = sqlformatteddate & ":" & ss
+            sqlformatteddate = sqlformatteddate & ":" & mi
         End If
 
         Return sqlformatteddate
