@@ -2511,7 +2511,6 @@ Public Class BriveNorData
 
         Dim tmpStr As String
         Dim Formatteddata As TimeFormat
-        Dim tmpdate As String = FormDate(FormatDateTime(JobDetails.StartTime, vbShortDate))
         ' we will alsways want the duration value from the full Duration
         ' - rest and must include the session pauses.
         If (Duration - RestTime) < 0 Then
@@ -2527,25 +2526,25 @@ Public Class BriveNorData
         If DataManager.Settings.JobDisplay = 0 Then
             tmpStr = tmpStr & FormDate(JobDetails.StartTime.ToString) & " " & Formatteddata.FormatedDuration & " " & Formatteddata.FormatString
         Else
-            If (DataManager.Settings.JobDisplay And 2) Then
+            If (DataManager.Settings.JobDisplay And JobTimes.StartTime) Then
                 tmpStr = FormDate(JobDetails.StartTime.ToString)
-                If DataManager.Settings.JobDisplay And 1 Then
+                If DataManager.Settings.JobDisplay And JobTimes.Description Then
                     tmpStr = tmpStr & " -"
                 End If
             End If
-            If (DataManager.Settings.JobDisplay And 1) Then
+            If (DataManager.Settings.JobDisplay And JobTimes.Description) Then
                 ' When description is the only bit set, the string is the bare description with no
                 ' leading space.
-                If DataManager.Settings.JobDisplay = 1 Then
+                If DataManager.Settings.JobDisplay = JobTimes.Description Then
                     tmpStr = JobDetails.Description
                 Else
                     tmpStr = tmpStr & " " & JobDetails.Description
                 End If
             End If
-            If (DataManager.Settings.JobDisplay And 4) Then
+            If (DataManager.Settings.JobDisplay And JobTimes.Duration) Then
                 ' When duration is the only bit set, it is shown without brackets, e.g. "1:30
                 ' hrs".
-                If DataManager.Settings.JobDisplay = 4 Then
+                If DataManager.Settings.JobDisplay = JobTimes.Duration Then
                     tmpStr = Formatteddata.FormatedDuration & " " & Formatteddata.FormatString
                 Else
                     tmpStr = tmpStr & " (" & Formatteddata.FormatedDuration & " " & Formatteddata.FormatString & ") "
