@@ -2044,8 +2044,7 @@ Public Class BriveNorData
     Public Shared Function GuidFromString(ByVal GUIDString As String) As Guid
         ' New Guid throws FormatException for text that is not a GUID and ArgumentNullException
         ' for Nothing.
-        Dim fromGUIDString As New Guid(GUIDString)
-        GuidFromString = fromGUIDString
+        Return New Guid(GUIDString)
     End Function
 
     ''' <summary>
@@ -3030,8 +3029,6 @@ Public Class BriveNorData
         'the client write function at the beginning/end of each day and we will have a working
         'client DB!!
 
-        Dim szJobID As String = Jobid.ToString
-
         ' ParentID, ParentType and NonChargable are left as they are.
         Dim tempRow() As DataRow = DataManager.dsJobData.Tables("Jobs").Select("jobid='" & Jobid.ToString & "'")
         If tempRow.Length = 1 Then
@@ -3207,7 +3204,6 @@ Public Class BriveNorData
         ' This was created for report generation.  Report generation requires either a +/- exact match
         ' So, summaries by week, by day, by project, by client and all descendents are serviced by this function.
         Dim lChildTable As String 'Get all the records from the table passed to this routine - but based on the objectid
-        Dim parentTable As String ' the column name in the child table that indicates the parent instance 
         Dim lChildFieldName As String ' the name of the unique field in the child table
         Dim ChildType As ObjectType 'The type of object in the child table
         Dim szQuery As String 'Query to execut against the child table
@@ -3221,7 +3217,6 @@ Public Class BriveNorData
         ' then the jobs parented on this object.
         Select Case sObjectType
             Case ObjectType.Client
-                parentTable = "Clients"
                 lChildTable = "Projects"
                 lChildFieldName = "ProjectID"
                 ChildType = ObjectType.Project
@@ -3240,14 +3235,12 @@ Public Class BriveNorData
 
             Case ObjectType.Project
                 '''This If/else loop is started because we were dealing with a vairable scope issue
-                parentTable = "projects"
                 lChildTable = "tasks"
                 lChildFieldName = "taskID"
                 ChildType = ObjectType.Task
                 szQuery = "projectid='" & ObjectID.ToString & "'"
 
             Case ObjectType.Task
-                parentTable = "tasks"
                 lChildTable = "jobs"
                 lChildFieldName = "parentid"
                 ChildType = ObjectType.Job
@@ -3607,11 +3600,10 @@ Public Class BriveNorData
         If tempRow.Length > 0 Then
             MsgBox("A report name with the specified row already exists", vbExclamation, "Invalid Name")
         Else
-            Dim nRow As DataRow
             With rptFormat
                 ' Values are positional: name, columns, profile name and template file must follow
                 ' the table's column order.
-                nRow = DataManager.dsSettings.Tables("ReportTemplates").Rows.Add(.Name, .Columns, .Profile.ProfileName, .TemplateFile)
+                DataManager.dsSettings.Tables("ReportTemplates").Rows.Add(.Name, .Columns, .Profile.ProfileName, .TemplateFile)
             End With
             DataManager.dsSettings.Tables("ReportTemplates").AcceptChanges()
         End If
@@ -3651,8 +3643,7 @@ Public Class BriveNorData
             If IsDBNull(column(0).Item("profile")) = False Then
                 GetReportFormat.Profile = GetProfile(column(0).Item("Profile"))
             Else
-                Dim RepProfile As New ProfileDetails
-                GetReportFormat.Profile = RepProfile
+                GetReportFormat.Profile = New ProfileDetails
             End If
             If IsDBNull(column(0).Item("InvoiceTemplate")) = False Then
                 GetReportFormat.TemplateFile = column(0).Item("InvoiceTemplate")
