@@ -490,7 +490,7 @@ Public Class BriveNorData
                     Case "GeneratorVersion"
                         ' Always 3.0, the only version InitializeSettings accepts on the next
                         ' start.
-                        dsSettings.Tables("Settings").Rows.Add(ver3_0Settings(i), 3.0) 'This will always be the current version number
+                        dsSettings.Tables("Settings").Rows.Add(ver3_0Settings(i), CurrentVersion)
                     Case "FirstDayOfWeek"
                         dsSettings.Tables("Settings").Rows.Add(ver3_0Settings(i), CType(Settings.FirstDayOfWeek, Integer))
                     Case "DefaultTimeBlockSize"
