@@ -2473,12 +2473,12 @@ Public Class BriveNorData
                 'Used to cibvert the duration back to decimal
                 tempDuration = System.Math.Abs(Duration) / 60
                 'used to convert the duration minus decimals back to str5ing minutes
-                Dim tempDuration1 As String = Replace(tempDuration, ",", ".")
+                Dim tHoursText As String = Replace(tempDuration, ",", ".")
                 ' The hours are the text of Abs(Duration)/60 cut just after the decimal point. 90
                 ' gives 1.5, which is cut to "1." and read as 1. A whole number of hours such as
                 ' 120 has no point, so the cut gives "" and tempDuration keeps 2. The Replace lets
                 ' the point search work where the decimal separator is a comma.
-                tDuration = Mid(System.Math.Abs(Duration) / 60, 1, InStr(tempDuration1, "."))
+                tDuration = Mid(System.Math.Abs(Duration) / 60, 1, InStr(tHoursText, "."))
                 If IsNumeric(tDuration) Then
                     tempDuration = CInt(tDuration)
                 End If
@@ -2566,7 +2566,7 @@ Public Class BriveNorData
     ''' the data in a collection. We the search this collection for the
     ''' current user.  
     ''' </remarks>
-    Public Function xGetProfileList() As Collection
+    Public Function GetProfileList() As Collection
 
         'Need to pull this information from the report template portion of the file
         'Returns null if the table has yet to be creted or 
@@ -3210,7 +3210,7 @@ Public Class BriveNorData
         Dim tmpCollection As New Collection ' declare the collection that will eventually hold the data
         Dim ChildCollection As New Collection
         Dim tmpJobDetail As JobDetails
-        Dim SubClientArray As DataRow()
+        Dim ChildRows As DataRow()
         Dim i As Integer
         ' Each level looks up its children and recurses. Client goes to its projects, project to
         ' its tasks, and task goes straight to jobs. Jobs from the children are collected first,
@@ -3248,14 +3248,14 @@ Public Class BriveNorData
         End Select
         If sObjectType <> ObjectType.Task Then ' exit the loop if it is a job
             'pull the array of descendent tasks into the array
-            SubClientArray = DataManager.dsProjects.Tables(lChildTable).Select(szQuery)
+            ChildRows = DataManager.dsProjects.Tables(lChildTable).Select(szQuery)
             Dim jObjectID As String
             'if this is anything other than a singular task - we get all the sub-objects and add
             'the specified job to the tmpCollection
-            For i = 0 To UBound(SubClientArray)
+            For i = 0 To UBound(ChildRows)
                 ' A child ID that is not valid GUID text makes New Guid throw and ends the whole
                 ' query.
-                jObjectID = SubClientArray(i)(lChildFieldName)
+                jObjectID = ChildRows(i)(lChildFieldName)
                 'We are now passing the original query's datespan to all the children
                 ChildCollection = GetJobList(ChildType, New Guid(jObjectID), startDate, endDate, getDescendents)
                 'add everything in the local cloection to the return cloection
@@ -3663,22 +3663,22 @@ Public Class BriveNorData
     ''' <remarks>NewTask string should be a string of TaskName.Length or less
     ''' </remarks>
     Public Sub RenameItem(ByVal ItemType As ObjectType, ByVal ItemID As Guid, ByVal NewName As String)
-        Dim tmpstr As String
+        Dim nameColumn As String
         Dim tempRow() As DataRow
         Select Case ItemType
             Case ObjectType.Project
                 tempRow = DataManager.dsProjects.Tables("Projects").Select("projectid='" & ItemID.ToString & "'")
-                tmpstr = "projectname"
+                nameColumn = "projectname"
             Case ObjectType.Task
                 tempRow = DataManager.dsProjects.Tables("Tasks").Select("taskid='" & ItemID.ToString & "'")
-                tmpstr = "taskname"
+                nameColumn = "taskname"
             ' Any type other than Project or Task, Job included, renames a client.
             Case Else
                 tempRow = DataManager.dsProjects.Tables("Clients").Select("clientid='" & ItemID.ToString & "'")
-                tmpstr = "clientname"
+                nameColumn = "clientname"
         End Select
         If tempRow.Length = 1 Then
-            tempRow(0)(tmpstr) = NewName
+            tempRow(0)(nameColumn) = NewName
             tempRow(0).AcceptChanges()
         End If
         DataManager.WriteProjectFile()
