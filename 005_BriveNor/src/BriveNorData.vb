@@ -490,7 +490,7 @@ Public Class BriveNorData
                     Case "GeneratorVersion"
                         ' Always 3.0, the only version InitializeSettings accepts on the next
                         ' start.
-                        dsSettings.Tables("Settings").Rows.Add(ver3_0Settings(i), 3.0) 'This will always be the current version number
+                        dsSettings.Tables("Settings").Rows.Add(ver3_0Settings(i), CurrentVersion)
                     Case "FirstDayOfWeek"
                         dsSettings.Tables("Settings").Rows.Add(ver3_0Settings(i), CType(Settings.FirstDayOfWeek, Integer))
                     Case "DefaultTimeBlockSize"
@@ -2044,8 +2044,7 @@ Public Class BriveNorData
     Public Shared Function GuidFromString(ByVal GUIDString As String) As Guid
         ' New Guid throws FormatException for text that is not a GUID and ArgumentNullException
         ' for Nothing.
-        Dim fromGUIDString As New Guid(GUIDString)
-        GuidFromString = fromGUIDString
+        Return New Guid(GUIDString)
     End Function
 
     ''' <summary>
@@ -2474,12 +2473,12 @@ Public Class BriveNorData
                 'Used to cibvert the duration back to decimal
                 tempDuration = System.Math.Abs(Duration) / 60
                 'used to convert the duration minus decimals back to str5ing minutes
-                Dim tempDuration1 As String = Replace(tempDuration, ",", ".")
+                Dim tHoursText As String = Replace(tempDuration, ",", ".")
                 ' The hours are the text of Abs(Duration)/60 cut just after the decimal point. 90
                 ' gives 1.5, which is cut to "1." and read as 1. A whole number of hours such as
                 ' 120 has no point, so the cut gives "" and tempDuration keeps 2. The Replace lets
                 ' the point search work where the decimal separator is a comma.
-                tDuration = Mid(System.Math.Abs(Duration) / 60, 1, InStr(tempDuration1, "."))
+                tDuration = Mid(System.Math.Abs(Duration) / 60, 1, InStr(tHoursText, "."))
                 If IsNumeric(tDuration) Then
                     tempDuration = CInt(tDuration)
                 End If
@@ -2511,7 +2510,6 @@ Public Class BriveNorData
 
         Dim tmpStr As String
         Dim Formatteddata As TimeFormat
-        Dim tmpdate As String = FormDate(FormatDateTime(JobDetails.StartTime, vbShortDate))
         ' we will alsways want the duration value from the full Duration
         ' - rest and must include the session pauses.
         If (Duration - RestTime) < 0 Then
@@ -2527,25 +2525,25 @@ Public Class BriveNorData
         If DataManager.Settings.JobDisplay = 0 Then
             tmpStr = tmpStr & FormDate(JobDetails.StartTime.ToString) & " " & Formatteddata.FormatedDuration & " " & Formatteddata.FormatString
         Else
-            If (DataManager.Settings.JobDisplay And 2) Then
+            If (DataManager.Settings.JobDisplay And JobTimes.StartTime) Then
                 tmpStr = FormDate(JobDetails.StartTime.ToString)
-                If DataManager.Settings.JobDisplay And 1 Then
+                If DataManager.Settings.JobDisplay And JobTimes.Description Then
                     tmpStr = tmpStr & " -"
                 End If
             End If
-            If (DataManager.Settings.JobDisplay And 1) Then
+            If (DataManager.Settings.JobDisplay And JobTimes.Description) Then
                 ' When description is the only bit set, the string is the bare description with no
                 ' leading space.
-                If DataManager.Settings.JobDisplay = 1 Then
+                If DataManager.Settings.JobDisplay = JobTimes.Description Then
                     tmpStr = JobDetails.Description
                 Else
                     tmpStr = tmpStr & " " & JobDetails.Description
                 End If
             End If
-            If (DataManager.Settings.JobDisplay And 4) Then
+            If (DataManager.Settings.JobDisplay And JobTimes.Duration) Then
                 ' When duration is the only bit set, it is shown without brackets, e.g. "1:30
                 ' hrs".
-                If DataManager.Settings.JobDisplay = 4 Then
+                If DataManager.Settings.JobDisplay = JobTimes.Duration Then
                     tmpStr = Formatteddata.FormatedDuration & " " & Formatteddata.FormatString
                 Else
                     tmpStr = tmpStr & " (" & Formatteddata.FormatedDuration & " " & Formatteddata.FormatString & ") "
@@ -2568,7 +2566,7 @@ Public Class BriveNorData
     ''' the data in a collection. We the search this collection for the
     ''' current user.  
     ''' </remarks>
-    Public Function xGetProfileList() As Collection
+    Public Function GetProfileList() As Collection
 
         'Need to pull this information from the report template portion of the file
         'Returns null if the table has yet to be creted or 
@@ -3031,8 +3029,6 @@ Public Class BriveNorData
         'the client write function at the beginning/end of each day and we will have a working
         'client DB!!
 
-        Dim szJobID As String = Jobid.ToString
-
         ' ParentID, ParentType and NonChargable are left as they are.
         Dim tempRow() As DataRow = DataManager.dsJobData.Tables("Jobs").Select("jobid='" & Jobid.ToString & "'")
         If tempRow.Length = 1 Then
@@ -3208,21 +3204,19 @@ Public Class BriveNorData
         ' This was created for report generation.  Report generation requires either a +/- exact match
         ' So, summaries by week, by day, by project, by client and all descendents are serviced by this function.
         Dim lChildTable As String 'Get all the records from the table passed to this routine - but based on the objectid
-        Dim parentTable As String ' the column name in the child table that indicates the parent instance 
         Dim lChildFieldName As String ' the name of the unique field in the child table
         Dim ChildType As ObjectType 'The type of object in the child table
         Dim szQuery As String 'Query to execut against the child table
         Dim tmpCollection As New Collection ' declare the collection that will eventually hold the data
         Dim ChildCollection As New Collection
         Dim tmpJobDetail As JobDetails
-        Dim SubClientArray As DataRow()
+        Dim ChildRows As DataRow()
         Dim i As Integer
         ' Each level looks up its children and recurses. Client goes to its projects, project to
         ' its tasks, and task goes straight to jobs. Jobs from the children are collected first,
         ' then the jobs parented on this object.
         Select Case sObjectType
             Case ObjectType.Client
-                parentTable = "Clients"
                 lChildTable = "Projects"
                 lChildFieldName = "ProjectID"
                 ChildType = ObjectType.Project
@@ -3241,14 +3235,12 @@ Public Class BriveNorData
 
             Case ObjectType.Project
                 '''This If/else loop is started because we were dealing with a vairable scope issue
-                parentTable = "projects"
                 lChildTable = "tasks"
                 lChildFieldName = "taskID"
                 ChildType = ObjectType.Task
                 szQuery = "projectid='" & ObjectID.ToString & "'"
 
             Case ObjectType.Task
-                parentTable = "tasks"
                 lChildTable = "jobs"
                 lChildFieldName = "parentid"
                 ChildType = ObjectType.Job
@@ -3256,14 +3248,14 @@ Public Class BriveNorData
         End Select
         If sObjectType <> ObjectType.Task Then ' exit the loop if it is a job
             'pull the array of descendent tasks into the array
-            SubClientArray = DataManager.dsProjects.Tables(lChildTable).Select(szQuery)
+            ChildRows = DataManager.dsProjects.Tables(lChildTable).Select(szQuery)
             Dim jObjectID As String
             'if this is anything other than a singular task - we get all the sub-objects and add
             'the specified job to the tmpCollection
-            For i = 0 To UBound(SubClientArray)
+            For i = 0 To UBound(ChildRows)
                 ' A child ID that is not valid GUID text makes New Guid throw and ends the whole
                 ' query.
-                jObjectID = SubClientArray(i)(lChildFieldName)
+                jObjectID = ChildRows(i)(lChildFieldName)
                 'We are now passing the original query's datespan to all the children
                 ChildCollection = GetJobList(ChildType, New Guid(jObjectID), startDate, endDate, getDescendents)
                 'add everything in the local cloection to the return cloection
@@ -3484,7 +3476,7 @@ Public Class BriveNorData
 
         'Corrects the formation of the odbc string time format to allow SQL compatibility
         'Takes the odbc format of yyyy/m/d h:m:s and convert it to 
-        Dim yyyy, mm, dd, hh, ss As Integer
+        Dim yyyy, mm, dd, hh, mi As Integer
         Dim sqlformatteddate As String
         ' Builds "yyyy-mm-dd hh:mm" with month, day, hour and minute padded to two digits.
         ' Example: 5 Mar 2005 9:07:42 gives "2005-03-05 09:07". Seconds are dropped.
@@ -3509,14 +3501,13 @@ Public Class BriveNorData
             sqlformatteddate = sqlformatteddate & " " & CStr(hh)
         End If
 
-        ' Despite its name, ss holds the minutes. The year is not padded, so a default Date (year
-        ' 1) becomes "1-01-01 00:00".
-        ss = DatePart(DateInterval.Minute, dateString)
+        ' The year is not padded, so a default Date (year 1) becomes "1-01-01 00:00".
+        mi = DatePart(DateInterval.Minute, dateString)
 
-        If ss < 10 Then
-            sqlformatteddate = sqlformatteddate & ":0" & ss
+        If mi < 10 Then
+            sqlformatteddate = sqlformatteddate & ":0" & mi
         Else
-            sqlformatteddate = sqlformatteddate & ":" & ss
+            sqlformatteddate = sqlformatteddate & ":" & mi
         End If
 
         Return sqlformatteddate
@@ -3609,11 +3600,10 @@ Public Class BriveNorData
         If tempRow.Length > 0 Then
             MsgBox("A report name with the specified row already exists", vbExclamation, "Invalid Name")
         Else
-            Dim nRow As DataRow
             With rptFormat
                 ' Values are positional: name, columns, profile name and template file must follow
                 ' the table's column order.
-                nRow = DataManager.dsSettings.Tables("ReportTemplates").Rows.Add(.Name, .Columns, .Profile.ProfileName, .TemplateFile)
+                DataManager.dsSettings.Tables("ReportTemplates").Rows.Add(.Name, .Columns, .Profile.ProfileName, .TemplateFile)
             End With
             DataManager.dsSettings.Tables("ReportTemplates").AcceptChanges()
         End If
@@ -3653,8 +3643,7 @@ Public Class BriveNorData
             If IsDBNull(column(0).Item("profile")) = False Then
                 GetReportFormat.Profile = GetProfile(column(0).Item("Profile"))
             Else
-                Dim RepProfile As New ProfileDetails
-                GetReportFormat.Profile = RepProfile
+                GetReportFormat.Profile = New ProfileDetails
             End If
             If IsDBNull(column(0).Item("InvoiceTemplate")) = False Then
                 GetReportFormat.TemplateFile = column(0).Item("InvoiceTemplate")
@@ -3674,22 +3663,22 @@ Public Class BriveNorData
     ''' <remarks>NewTask string should be a string of TaskName.Length or less
     ''' </remarks>
     Public Sub RenameItem(ByVal ItemType As ObjectType, ByVal ItemID As Guid, ByVal NewName As String)
-        Dim tmpstr As String
+        Dim nameColumn As String
         Dim tempRow() As DataRow
         Select Case ItemType
             Case ObjectType.Project
                 tempRow = DataManager.dsProjects.Tables("Projects").Select("projectid='" & ItemID.ToString & "'")
-                tmpstr = "projectname"
+                nameColumn = "projectname"
             Case ObjectType.Task
                 tempRow = DataManager.dsProjects.Tables("Tasks").Select("taskid='" & ItemID.ToString & "'")
-                tmpstr = "taskname"
+                nameColumn = "taskname"
             ' Any type other than Project or Task, Job included, renames a client.
             Case Else
                 tempRow = DataManager.dsProjects.Tables("Clients").Select("clientid='" & ItemID.ToString & "'")
-                tmpstr = "clientname"
+                nameColumn = "clientname"
         End Select
         If tempRow.Length = 1 Then
-            tempRow(0)(tmpstr) = NewName
+            tempRow(0)(nameColumn) = NewName
             tempRow(0).AcceptChanges()
         End If
         DataManager.WriteProjectFile()
