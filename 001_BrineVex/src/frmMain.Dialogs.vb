@@ -87,7 +87,7 @@ Partial Public Class frmMain
 
         If IsNothing(tvClients.SelectedNode) = False Then
             ' Only a job node's tag is JobDetails; its description is then preselected.
-            If BClass.GetObjectType(tvClients.SelectedNode.Tag) = -1 Then
+            If BClass.GetObjectType(tvClients.SelectedNode.Tag) = BriveNor.BriveNorData.ObjectType.Job Then
                 Dim j As BriveNor.BriveNorData.JobDetails
                 j = tvClients.SelectedNode.Tag
                 cmbDescription.SelectedItem = j.Description
@@ -132,8 +132,8 @@ Partial Public Class frmMain
     Private Sub ArchiveItem()
 
 
-        ' Style 4 gives Yes/No buttons. Nothing is archived unless Yes is chosen.
-        If MsgBox("This will mark  this item inactive and remove it from this list, you can reactivate it by selecting Inactive Items from the Tools menu.  Are you sure you want to mark this item inactive?", 4, "Mark Inactive?") = MsgBoxResult.Yes Then
+        ' Nothing is archived unless Yes is chosen.
+        If MsgBox("This will mark  this item inactive and remove it from this list, you can reactivate it by selecting Inactive Items from the Tools menu.  Are you sure you want to mark this item inactive?", MsgBoxStyle.YesNo, "Mark Inactive?") = MsgBoxResult.Yes Then
             Dim tmptalbe As String
             ' Root nodes are clients, and any node with a parent is archived as a project. The
             ' item is found by its node text.
@@ -340,7 +340,7 @@ Partial Public Class frmMain
             If timerestmins < 0 Then timerestmins = 0
 
 
-            BClass.UpdateJob(JobID, valid.StartTime, valid.EndTime, strComment, valid.Duration, timerestmins, 1)
+            BClass.UpdateJob(JobID, valid.StartTime, valid.EndTime, strComment, valid.Duration, timerestmins, BriveNor.BriveNorData.JobStatus.InProgress)
 
             lblJobID = JobID.ToString
 
@@ -388,7 +388,7 @@ Partial Public Class frmMain
 
             ' GetObjectType returns -1 for job nodes. For those nodes, parent keeps its default
             ' and edit mode has no item ID.
-            If BClass.GetObjectType(tvClients.SelectedNode.Tag) <> -1 Then
+            If BClass.GetObjectType(tvClients.SelectedNode.Tag) <> BriveNor.BriveNorData.ObjectType.Job Then
                 parent = CType(tvClients.SelectedNode.Tag, BriveNor.BriveNorData.TreeParentInfo)
             End If
         Else

@@ -31,7 +31,7 @@ Partial Public Class frmMain
         If IsNothing(tvClients.SelectedNode) = False Then
             ' A tag whose type reads as -1 is handled in this form as job details. Only other tags
             ' are cast to TreeParentInfo, so ParentDetails stays Nothing when a job is selected.
-            If BClass.GetObjectType(tvClients.SelectedNode.Tag) <> -1 Then ParentDetails = DirectCast(tvClients.SelectedNode.Tag, TreeParentInfo)
+            If BClass.GetObjectType(tvClients.SelectedNode.Tag) <> ObjectType.Job Then ParentDetails = DirectCast(tvClients.SelectedNode.Tag, TreeParentInfo)
         End If
         Dim boolNewItem As Boolean
 
@@ -223,7 +223,7 @@ Partial Public Class frmMain
         SelectedType = BClass.GetObjectType(tvClients.SelectedNode.Tag)
         ' Jobs open in their own details form and the main form is hidden. Every other type
         ' reopens the add form in update mode.
-        If SelectedType = -1 Then
+        If SelectedType = ObjectType.Job Then
             frmJobDetails = New frmJobDetails
             frmJobDetails.jobDetails = DirectCast(tvClients.SelectedNode.Tag, BriveNorData.JobDetails)
             frmJobDetails.PopulateForm()

@@ -68,7 +68,7 @@ Partial Public Class frmMain
         End If
         If IsNothing(tvClients.SelectedNode) = False Then
             Dim itemtype As BriveNor.BriveNorData.ObjectType = BClass.GetObjectType(tvClients.SelectedNode.Tag)
-            If itemtype <> -1 Then
+            If itemtype <> ObjectType.Job Then
                 treeitem = tvClients.SelectedNode.Tag
             End If
 

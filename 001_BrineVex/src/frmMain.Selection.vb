@@ -74,7 +74,7 @@ Partial Public Class frmMain
 
             ' Only client, project and task nodes carry a TreeParentInfo tag. Jobs (-1) and
             ' favourites carry something else, so casting them would fail.
-            If objType <> -1 And objType <> ObjectType.NotSelected Then
+            If objType <> ObjectType.Job And objType <> ObjectType.NotSelected Then
                 treeinfo = CType(tvClients.SelectedNode.Tag, TreeParentInfo)
             End If
 
@@ -156,7 +156,7 @@ Partial Public Class frmMain
 
                     If CopyObject.copyStatus = CopyStatusEnum.Available Then
                         ' A project can take a pasted task or a job (-1).
-                        If CopyObject.dataType = ObjectType.Task Or CopyObject.dataType = -1 Then
+                        If CopyObject.dataType = ObjectType.Task Or CopyObject.dataType = ObjectType.Job Then
                             mnuPaste2.Enabled = True
                         Else
                             mnuPaste2.Enabled = False
@@ -194,7 +194,7 @@ Partial Public Class frmMain
 
                     If CopyObject.copyStatus = CopyStatusEnum.Available Then
                         ' A task can only take a pasted job.
-                        If CopyObject.dataType = -1 Then
+                        If CopyObject.dataType = ObjectType.Job Then
                             mnuPaste2.Enabled = True
                         Else
                             mnuPaste2.Enabled = False
@@ -257,7 +257,7 @@ Partial Public Class frmMain
 
             ' Only non-job nodes are cast to TreeParentInfo. Jobs are read as JobDetails in Case
             ' Else.
-            If objType <> -1 Then
+            If objType <> ObjectType.Job Then
                 treeinfo = CType(tvClients.SelectedNode.Tag, TreeParentInfo)
             End If
 
@@ -323,7 +323,7 @@ Partial Public Class frmMain
                 objType = BClass.GetObjectType(tvClients.SelectedNode.Tag)
                 ' GetObjectType returns -1 for job nodes, whose tag is JobDetails and not
                 ' TreeParentInfo.
-                If objType <> -1 Then
+                If objType <> ObjectType.Job Then
                     treeinfo = CType(tvClients.SelectedNode.Tag, TreeParentInfo)
                 Else
                     jobinfo = CType(tvClients.SelectedNode.Tag, JobDetails)
@@ -401,7 +401,7 @@ Partial Public Class frmMain
                 cmdPause.Enabled = False
             ElseIf Not IsNothing(tvClients.SelectedNode) Then
                 Select Case BClass.GetObjectType(tvClients.SelectedNode.Tag)
-                    Case -1
+                    Case ObjectType.Job
                         Dim jobinfo As JobDetails
                         jobinfo = CType(tvClients.SelectedNode.Tag, JobDetails)
 
@@ -614,7 +614,7 @@ Partial Public Class frmMain
                     mnuArchive.Enabled = True
 
                     If CopyObject.copyStatus = CopyStatusEnum.Available Then
-                        If CopyObject.dataType = ObjectType.Task Or CopyObject.dataType = -1 Then
+                        If CopyObject.dataType = ObjectType.Task Or CopyObject.dataType = ObjectType.Job Then
                             mnuPaste.Enabled = True
                         Else
                             mnuPaste.Enabled = False
@@ -634,7 +634,7 @@ Partial Public Class frmMain
                     mnuArchive.Enabled = False
 
                     If CopyObject.copyStatus = CopyStatusEnum.Available Then
-                        If CopyObject.dataType = -1 Then
+                        If CopyObject.dataType = ObjectType.Job Then
                             mnuPaste.Enabled = True
                         Else
                             mnuPaste.Enabled = False

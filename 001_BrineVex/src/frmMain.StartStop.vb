@@ -354,7 +354,7 @@ Partial Public Class frmMain
                 ' from the stored job with the entered duration and rest.
                 If DataManager.Settings.EntryMethod = TimeEntryMode.BlockPunch Then
                 Else
-                    BClass.UpdateJob(JobID, strStartTime, strEndTime, JobDesc, strDuration, strRestTime, 0)
+                    BClass.UpdateJob(JobID, strStartTime, strEndTime, JobDesc, strDuration, strRestTime, JobStatus.Completed)
                     pgbMain.Value += 2
                 End If
 

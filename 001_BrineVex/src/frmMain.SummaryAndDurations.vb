@@ -316,7 +316,7 @@ Partial Public Class frmMain
                 pgbMain.Value = pgbMain.Value + 1
 
                 currentJobEndTime = DateAdd(DateInterval.Minute, currentJobDuration, currentJobStartTime)
-                BClass.UpdateJob(currentJobID, currentJobStartTime, currentJobEndTime, currentJobDescription, currentJobDuration, currentJobRest, 0)
+                BClass.UpdateJob(currentJobID, currentJobStartTime, currentJobEndTime, currentJobDescription, currentJobDuration, currentJobRest, BriveNorData.JobStatus.Completed)
                 pgbMain.Value = pgbMain.Value + 1
 
                 ' The job is re-read after the update so the node's Tag and label show the stored
