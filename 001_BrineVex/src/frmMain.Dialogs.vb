@@ -318,8 +318,8 @@ Partial Public Class frmMain
 
             Me.tbEndTime.Time = New TimeBoxControl.Time(times.HourAfterRounding, times.MinsAfterRounding)
 
-            ' lblJobID holds the running job's ID; it is empty while paused.
-            lblJobID = ""
+            ' RunningJobID holds the running job's ID; it is empty while paused.
+            RunningJobID = ""
             j.JobStatus = BriveNor.BriveNorData.JobStatus.Paused
             tvClients.SelectedNode.Text = BClass.GenerateJobString(j, valid.Duration, BriveNor.BriveNorData.DurationToMins(Me.txtRestTime.Text))
             tvClients.SelectedNode.ImageIndex = 5
@@ -342,7 +342,7 @@ Partial Public Class frmMain
 
             BClass.UpdateJob(JobID, valid.StartTime, valid.EndTime, strComment, valid.Duration, timerestmins, BriveNor.BriveNorData.JobStatus.InProgress)
 
-            lblJobID = JobID.ToString
+            RunningJobID = JobID.ToString
 
 
             j.JobStatus = BriveNor.BriveNorData.JobStatus.InProgress

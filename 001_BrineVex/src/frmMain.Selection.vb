@@ -532,7 +532,7 @@ Partial Public Class frmMain
         GetNewItemForm(ObjectType.Task, False)
     End Sub
 
-    Private Sub MenuItem3_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuExit.Click
+    Private Sub mnuExit_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuExit.Click
         Application.Exit()
     End Sub
 

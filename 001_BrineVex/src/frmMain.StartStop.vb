@@ -11,7 +11,7 @@ Partial Public Class frmMain
     ''' <summary>
     ''' This holds the text form of the ID of the job just started.
     ''' </summary>
-    Private lblJobID As String
+    Private RunningJobID As String
     ''' <summary>
     ''' When left at the default Date value, the summary covers the whole file.
     ''' </summary>
@@ -332,7 +332,7 @@ Partial Public Class frmMain
                 tvClients.SelectedNode.ImageIndex = 3
                 pgbMain.Value += 1
 
-                lblJobID = ""
+                RunningJobID = ""
 
                 'Finally remove the running job from
                 'the running jobs list.
@@ -392,9 +392,9 @@ Partial Public Class frmMain
 
                 pgbMain.Value += 1
 
-                ' The new job's ID is kept as text so it can be read back with New Guid(lblJobID).
+                ' The new job's ID is kept as text so it can be read back with New Guid(RunningJobID).
                 ' It is cleared once the job is stopped or added as completed.
-                lblJobID = tmpDetails.JobID.ToString
+                RunningJobID = tmpDetails.JobID.ToString
 
                 ' An end time later than the start time lets the user save the job as already
                 ' finished instead of running.
@@ -420,11 +420,11 @@ Partial Public Class frmMain
                         tv = tvClients.SelectedNode.Nodes.Add(BClass.GenerateJobString(tmpDetails, strDuration, strRestTime))
                         tv.ImageIndex = 3
                         tv.SelectedImageIndex = 4
-                        tv.Tag = BClass.GetJobDetails(New Guid(lblJobID))
+                        tv.Tag = BClass.GetJobDetails(New Guid(RunningJobID))
                         pgbMain.Value += 1
 
                         'Clear the last jobid saved
-                        lblJobID = ""
+                        RunningJobID = ""
                     Else
                         'If the user selects <No> then we carry on and add the
                         'task as a running task (even though an end time has been 
@@ -443,7 +443,7 @@ Partial Public Class frmMain
                         tv.SelectedImageIndex = 4
                         ' In this path the tag is read back from the database. When no end time
                         ' was entered, the tag is the local tmpDetails.
-                        tv.Tag = BClass.GetJobDetails(New Guid(lblJobID))
+                        tv.Tag = BClass.GetJobDetails(New Guid(RunningJobID))
 
                         'set the focus to a running task which as just been added.
                         tvClients.SelectedNode = tv

@@ -200,7 +200,7 @@ Partial Public Class frmMain
         Me.Show()
     End Sub
 
-    Private Sub frmJobDetails_Closed1(ByVal sender As Object, ByVal e As System.EventArgs) Handles frmJobDetails.Closed
+    Private Sub frmJobDetails_Closed(ByVal sender As Object, ByVal e As System.EventArgs) Handles frmJobDetails.Closed
         ' This assumes the selected node is still the job node that was opened for editing. Its
         ' Tag, icon and text are all overwritten.
         If frmJobDetails.chkHasChanged = True Then
