@@ -134,15 +134,15 @@ Partial Public Class frmMain
 
         ' Nothing is archived unless Yes is chosen.
         If MsgBox("This will mark  this item inactive and remove it from this list, you can reactivate it by selecting Inactive Items from the Tools menu.  Are you sure you want to mark this item inactive?", MsgBoxStyle.YesNo, "Mark Inactive?") = MsgBoxResult.Yes Then
-            Dim tmptalbe As String
+            Dim tableName As String
             ' Root nodes are clients, and any node with a parent is archived as a project. The
             ' item is found by its node text.
             If IsNothing(tvClients.SelectedNode.Parent) Then
-                tmptalbe = "Clients"
+                tableName = "Clients"
             Else
-                tmptalbe = "Projects"
+                tableName = "Projects"
             End If
-            BClass.ArchiveItem(tmptalbe, tvClients.SelectedNode.Text)
+            BClass.ArchiveItem(tableName, tvClients.SelectedNode.Text)
             ' The node is removed only after the data store has been updated.
             tvClients.SelectedNode.Remove()
         End If

@@ -574,7 +574,7 @@ Partial Public Class frmMain
         ' root client nodes.
         Dim NoRunningChildren As Boolean = True
         Details = ParentNode.Tag
-        Dim collAllStoppedNodes As New Collection
+        Dim collActiveSiblings As New Collection
 
         For Each SiblingNode In ParentNode.Parent.Nodes
             If BClass.GetObjectType(SiblingNode.Tag) <> BriveNorData.ObjectType.Job Then
@@ -595,7 +595,7 @@ Partial Public Class frmMain
                         ' This node is running a job and therefore reverting to stopped means
                         ' we would not change the icon, so do not examine the children
                         '
-                        collAllStoppedNodes.Add(SiblingDetails.ItemID.ToString)
+                        collActiveSiblings.Add(SiblingDetails.ItemID.ToString)
                     End If
                 End If
             Else
@@ -604,7 +604,7 @@ Partial Public Class frmMain
                 SiblingJob = SiblingNode.Tag
                 ' Any sibling job that is not stopped also counts as active.
                 If SiblingJob.JobStatus <> BriveNorData.JobStatus.Completed Then
-                    collAllStoppedNodes.Add(SiblingJob.JobID.ToString)
+                    collActiveSiblings.Add(SiblingJob.JobID.ToString)
                 End If
             End If
         Next
@@ -613,7 +613,7 @@ Partial Public Class frmMain
             Case ObjectType.Project
                 ParentNode.ImageIndex = 1
                 If SetStopped Then
-                    If RunningChildItems > 0 Or collAllStoppedNodes.Count > 0 Then
+                    If RunningChildItems > 0 Or collActiveSiblings.Count > 0 Then
                         '
                         ' No need to set the parent node, as the child nodes are still working
                         '
@@ -634,7 +634,7 @@ Partial Public Class frmMain
                 If SetStopped Then
                     ' Stopping a task re-checks one level up, so the project and then its client
                     ' are only reset when nothing beneath them is running.
-                    If collAllStoppedNodes.Count = 0 Then SetParentIcons(ParentNode.Parent, SetStopped, RunningChildItems)
+                    If collActiveSiblings.Count = 0 Then SetParentIcons(ParentNode.Parent, SetStopped, RunningChildItems)
                 Else
                     ParentNode.ImageIndex = 7
                     ParentNode.Parent.ImageIndex = 7

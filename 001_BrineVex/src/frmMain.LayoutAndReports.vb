@@ -352,20 +352,20 @@ Partial Public Class frmMain
     End Sub
 
     Private Sub mnuProjectReport_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuProjectReport.Click
-        Dim ProjectID As BriveNorData.ProjectDetails
+        Dim project As BriveNorData.ProjectDetails
         Dim ginfo As New BriveNorData.TreeParentInfo
         ' Needs a selected tree node whose Tag is a TreeParentInfo; with no selection there is no
         ' project to report on.
         If IsNothing(tvClients.SelectedNode) Then Exit Sub
         ginfo = CType(tvClients.SelectedNode.Tag, BriveNorData.TreeParentInfo)
 
-        ProjectID = BriveNorData.GetProjectDetails(ginfo.ItemID)
+        project = BriveNorData.GetProjectDetails(ginfo.ItemID)
 
         frmReports = New frmReports
         frmReports.Report = "Project total"
         frmReports.DateFrom = DateAdd(Microsoft.VisualBasic.DateInterval.Day, -7, Date.Today)
         frmReports.DateTo = Date.Today()
-        frmReports.ProjectID = ProjectID
+        frmReports.ProjectID = project
         ' Unlike ShowGraphs, the main form stays visible behind the project report.
         frmReports.Show()
     End Sub

@@ -439,52 +439,52 @@ Partial Public Class frmMain
             Dim TaskName As String
             TaskName = frmTaskDetails.txtName.Text
 
-            Dim pd1 As New TaskDetails
+            Dim task1 As New TaskDetails
             If frmTaskDetails.chkUpdateOnly.Checked Then
                 ' An update starts from the stored task, so fields this form does not edit are
                 ' kept. A new task only takes its ProjectID from the selected project node.
-                pd1 = BClass.GetTaskDetails(details.ItemID)
+                task1 = BClass.GetTaskDetails(details.ItemID)
             Else
-                pd1.ProjectID = details.ItemID
+                task1.ProjectID = details.ItemID
             End If
 
 
             Select Case frmTaskDetails.cmbChargable.Text
                 Case "Chargable"
-                    pd1.NonChargable = ChargableType.Chargable
+                    task1.NonChargable = ChargableType.Chargable
                 Case "Pre Sales"
-                    pd1.NonChargable = ChargableType.PreSales
+                    task1.NonChargable = ChargableType.PreSales
                 Case "Operational"
-                    pd1.NonChargable = ChargableType.Operational
+                    task1.NonChargable = ChargableType.Operational
 
                 Case Else
-                    pd1.NonChargable = ChargableType.NonChargable
+                    task1.NonChargable = ChargableType.NonChargable
 
             End Select
 
-            pd1.TaskName = TaskName
+            task1.TaskName = TaskName
 
 
             If frmTaskDetails.chkUpdateOnly.Checked = True Then
-                pd1.TaskID = details.ItemID
+                task1.TaskID = details.ItemID
                 isNew = False
             Else
-                If pd1.Exists Then
+                If task1.Exists Then
                     MsgBox("The specified task already exists for the specified project.  You cannot have duplicate tasks!", MsgBoxStyle.Exclamation, "Duplicate Task")
                     Exit Sub
                 End If
-                pd1.TaskID = PocketGuid.NewGuid
+                task1.TaskID = PocketGuid.NewGuid
                 isNew = True
                 UseIcon = 2 'task icon.
             End If
-            BClass.UpdateTask(pd1, isNew)
+            BClass.UpdateTask(task1, isNew)
 
 
             Dim newDeets As New TreeParentInfo
             details = newDeets
-            details.ItemID = pd1.TaskID
+            details.ItemID = task1.TaskID
             details.ItemType = BriveNorData.ObjectType.Task
-            details.Description = pd1.TaskName
+            details.Description = task1.TaskName
 
             If frmTaskDetails.chkUpdateOnly.Checked Then
                 tvClients.SelectedNode.Text = TaskName
@@ -492,7 +492,7 @@ Partial Public Class frmMain
                 ' The task's job nodes are reloaded so they reflect the new chargeable status.
                 If chargableStatusHasChanged Then
                     tvClients.SelectedNode.Nodes.Clear()
-                    GetChildJobs(pd1.TaskID, BriveNorData.ParentType.Task, tvClients.SelectedNode)
+                    GetChildJobs(task1.TaskID, BriveNorData.ParentType.Task, tvClients.SelectedNode)
                 End If
             Else
 
@@ -642,7 +642,7 @@ Partial Public Class frmMain
             Dim lookingInto As TreeNode
             Dim tni As New TreeParentInfo
             Dim td As TaskDetails
-            Dim TfNode As TreeNode, tni1 As TreeParentInfo
+            Dim projectNode As TreeNode, taskInfo As TreeParentInfo
             For Each dr In dRows
                 jd = BClass.MakeJobFromRow(dr)
                 'Get the client ID
@@ -664,17 +664,17 @@ Partial Public Class frmMain
                         BuildProjectNodes(lookingInto)
                     End If
 
-                    For Each TfNode In lookingInto.Nodes
-                        tni = CType(TfNode.Tag, TreeParentInfo)
+                    For Each projectNode In lookingInto.Nodes
+                        tni = CType(projectNode.Tag, TreeParentInfo)
                         If tni.ItemID.Equals(pd.ProjectID) Then
                             If jd.ParentType = BriveNorData.ObjectType.Task Then
                                 'get the tasks for this project.
-                                For Each Tn1 As TreeNode In TfNode.Nodes
-                                    If BClass.GetObjectType(Tn1.Tag) = BriveNorData.ObjectType.Job Then Continue For
-                                    tni1 = CType(Tn1.Tag, TreeParentInfo)
-                                    If tni1.ItemID.Equals(jd.ParentID) Then
+                                For Each taskNode As TreeNode In projectNode.Nodes
+                                    If BClass.GetObjectType(taskNode.Tag) = BriveNorData.ObjectType.Job Then Continue For
+                                    taskInfo = CType(taskNode.Tag, TreeParentInfo)
+                                    If taskInfo.ItemID.Equals(jd.ParentID) Then
                                         'We found our job!! Each task's jobs are loaded once.
-                                        If Tn1.Nodes.Count = 0 Then GetChildJobs(jd.ParentID, jd.ParentType, Tn1)
+                                        If taskNode.Nodes.Count = 0 Then GetChildJobs(jd.ParentID, jd.ParentType, taskNode)
                                         Exit For
 
                                     End If
