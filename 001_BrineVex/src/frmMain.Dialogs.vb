@@ -403,7 +403,6 @@ Partial Public Class frmMain
 
                 Me.frmProjectProperties = New frmProjectProperties
                 Dim p As BriveNor.BriveNorData.ProjectDetails
-                Dim ParentID As Guid
                 If EditItem Then
                     p = BriveNor.BriveNorData.GetProjectDetails(parent.ItemID)
                     frmProjectProperties.ProjectID = p.ProjectID
@@ -422,7 +421,6 @@ Partial Public Class frmMain
                 Else
                     Me.frmProjectProperties.lblCaption.Text = "Please enter the details of the project to add"
                     p = New BriveNor.BriveNorData.ProjectDetails
-                    ParentID = BriveNor.PocketGuid.NewGuid
 
 
                     ' A new project has no children to show, so the children tab is hidden.

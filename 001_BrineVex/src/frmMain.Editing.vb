@@ -488,8 +488,6 @@ Partial Public Class frmMain
                     Source_ProjectDetails.ClientID = Target_ClientDetails.ClientID
                     BClass.AddProject(Source_ProjectDetails)
 
-                    Dim MyCopyClient As Object
-                    MyCopyClient = CopyObject.copyData
                     Dim MyTable As DataTable
                     MyTable = DataManager.dsProjects.Tables("Tasks")
                     ' This copies only task records, each with a fresh ID under the new project.
@@ -572,7 +570,6 @@ Partial Public Class frmMain
         Dim Details, SiblingDetails As TreeParentInfo
         ' ParentNode must have a parent, so this applies to project and task nodes only, never to
         ' root client nodes.
-        Dim NoRunningChildren As Boolean = True
         Details = ParentNode.Tag
         Dim collActiveSiblings As New Collection
 
@@ -651,7 +648,6 @@ Partial Public Class frmMain
         SaveFileDialog1.FileName = "BriveNor.bpf"
         SaveFileDialog1.InitialDirectory = "\My Documents"
         If SaveFileDialog1.ShowDialog() = Windows.Forms.DialogResult.OK Then
-            Dim Me1 As String = Mid(SaveFileDialog1.FileName, Len(SaveFileDialog1.FileName))
             Cursor.Current = Cursors.WaitCursor
             ' The tree is cleared before the new file is assigned, so no nodes from the previous
             ' file remain.
@@ -695,11 +691,6 @@ Partial Public Class frmMain
                             ' 10:30 and 15 minutes of rest gives 75 minutes.
                             Dim lastDuration As TimeFormat = FormatDuration(DateDiff(DateInterval.Minute, selectedJob.StartTime, Now) - selectedJob.Rest)
                             lblSummary.Text = "Job in progress for " & lastDuration.FormatedDuration & " " & lastDuration.FormatString
-                            Dim intCounter As Integer
-                            If intCounter < 10 Then
-
-                            End If
-
                         End If
                     End If
 

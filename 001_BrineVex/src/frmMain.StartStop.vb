@@ -47,18 +47,9 @@ Partial Public Class frmMain
         cmbDescription.SelectedItem = JobDetails.Description
         cmbDescription.Text = JobDetails.Description
 
-        Dim iMonth As Integer
-        Dim iWeek As Integer
         'Set the date selector in the GUI
-        iMonth = DatePart(DateInterval.Hour, JobDetails.StartTime, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)
-        iWeek = DatePart(DateInterval.Minute, JobDetails.StartTime, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)
-
         ' The picker takes only the calendar date. Times of day go to the time boxes below.
         Me.m_JobDatePicker.Value = New Date(Year(JobDetails.StartTime), Month(JobDetails.StartTime), DateAndTime.Day(JobDetails.StartTime))
-
-        If DatePart(DateInterval.Minute, JobDetails.StartTime, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1) < 10 Then
-            iWeek = DatePart(DateInterval.Minute, JobDetails.StartTime, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)
-        End If
 
         'Set the time and duration boxes
         If DataManager.Settings.EntryMethod = TimeEntryMode.FullTimer Then
@@ -300,7 +291,7 @@ Partial Public Class frmMain
         Select Case cmdStartStop.Text
             Case "Stop"
                 'Update the description based on the previously entered Job details
-                JobID = CType(j, JobDetails).JobID
+                JobID = j.JobID
 
                 'Make sure we have the latest details for the
                 'To Do list item.
@@ -348,7 +339,7 @@ Partial Public Class frmMain
                 pgbMain.Value += 3
 
             Case "Update"
-                JobID = CType(j, BriveNorData.JobDetails).JobID
+                JobID = j.JobID
 
                 ' In ClockStamped mode nothing is written here. The node text is still rebuilt
                 ' from the stored job with the entered duration and rest.

@@ -319,8 +319,7 @@ Partial Public Class frmMain
 
             ' The tag is rebuilt from the saved values, so it always carries the ID that was
             ' actually written.
-            Dim newDeets As New TreeParentInfo
-            details = newDeets
+            details = New TreeParentInfo
             details.ItemID = proj1.ProjectID
             details.ItemType = BriveNorData.ObjectType.Project
             details.Description = proj1.ProjectName
@@ -480,8 +479,7 @@ Partial Public Class frmMain
             BClass.UpdateTask(task1, isNew)
 
 
-            Dim newDeets As New TreeParentInfo
-            details = newDeets
+            details = New TreeParentInfo
             details.ItemID = task1.TaskID
             details.ItemType = BriveNorData.ObjectType.Task
             details.Description = task1.TaskName
@@ -742,9 +740,6 @@ Partial Public Class frmMain
         ProjectTree.ImageIndex = 1
         ProjectTree.SelectedImageIndex = 4
 
-        Dim p As New TreeParentInfo
-
-        Details = p
         Details.Description = Project.ProjectName
         Details.ItemID = Project.ProjectID
         Details.ItemType = BriveNorData.ObjectType.Project

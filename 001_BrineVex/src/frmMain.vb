@@ -466,7 +466,7 @@ Partial Public Class frmMain
 
             Dim strID As String = projView.Item("ProjectID")
             ' An ID that is not a valid GUID string throws here and stops the tree build.
-            Dim projID As Guid = New Guid(strID.ToString)
+            Dim projID As Guid = New Guid(strID)
 
             Dim newProjectData As New TreeParentInfo
             With newProjectData
@@ -519,7 +519,6 @@ Partial Public Class frmMain
 
         Dim strJobDesc As String
 
-        Dim JobEndTime As DateTime
         Dim JobStartTime As DateTime = Today
 
         ' An out-of-range day count is reset to 7 and written back to Settings, so the bad value
@@ -566,8 +565,6 @@ Partial Public Class frmMain
                 End If
                 .nonChargable = jobView.Item("nonchargable")
             End With
-            Dim strStartDate As DateTime = FormatDateTime(newJobData.StartTime, DateFormat.GeneralDate)
-            JobEndTime = FormatDateTime(newJobData.EndTime, DateFormat.GeneralDate)
             ' A running job has no final duration yet, so its label shows the minutes from its
             ' start time until now.
             If newJobData.JobStatus = JobStatus.InProgress Then
