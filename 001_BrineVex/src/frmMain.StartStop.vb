@@ -149,10 +149,10 @@ Partial Public Class frmMain
         Dim j As BriveNorData.JobDetails
 
         Dim JobDesc As String
-        Dim strStartTime As Date
-        Dim strEndTime As Date
-        Dim strDuration As Integer
-        Dim strRestTime As Integer
+        Dim dtStartTime As Date
+        Dim dtEndTime As Date
+        Dim intDuration As Integer
+        Dim intRestTime As Integer
         Dim JobID As Guid
 
         Dim tv As TreeNode
@@ -256,21 +256,21 @@ Partial Public Class frmMain
                                                     txtRestTime.Text)
             End If
 
-            strStartTime = TimeData.StartTime
+            dtStartTime = TimeData.StartTime
             'If we are adding a completed task, then also...
             If TimeData.isCompleteStartStop Then
-                strEndTime = TimeData.EndTime
-                strDuration = TimeData.Duration
+                dtEndTime = TimeData.EndTime
+                intDuration = TimeData.Duration
                 ' The end box is rewritten with the validated end time, so the screen shows what
                 ' will be saved.
                 Me.tbEndTime.Time = New TimeBoxControl.Time(TimeData.EndTime.Hour, TimeData.EndTime.Minute)
             Else
-                strEndTime = Now
+                dtEndTime = Now
                 'Set the stop time of the job
-                strDuration = DateDiff(DateInterval.Minute, strStartTime, strEndTime)
+                intDuration = DateDiff(DateInterval.Minute, dtStartTime, dtEndTime)
             End If
             'Set the duration and rest time
-            strRestTime = TimeData.RestTime
+            intRestTime = TimeData.RestTime
 
 
         Catch ex As Exception
@@ -301,12 +301,12 @@ Partial Public Class frmMain
                 'to the job duration the rest added when an earlier Stop
                 'was pressed.
                 If j.JobStatus = JobStatus.Paused AndAlso DateDiff(DateInterval.Minute, Now, TimeData.EndTime) = 0 Then
-                    strRestTime = DateDiff(DateInterval.Minute, j.EndTime, Now) + strRestTime
+                    intRestTime = DateDiff(DateInterval.Minute, j.EndTime, Now) + intRestTime
                 End If
 
                 'Ensure the database's running job table is cleared
                 'of the currently being stopped job.
-                BClass.FinishJob(JobID, strEndTime, strDuration, JobDesc, strRestTime)
+                BClass.FinishJob(JobID, dtEndTime, intDuration, JobDesc, intRestTime)
                 pgbMain.Value += 1
 
                 'Get the latest job information
@@ -345,11 +345,11 @@ Partial Public Class frmMain
                 ' from the stored job with the entered duration and rest.
                 If DataManager.Settings.EntryMethod = TimeEntryMode.BlockPunch Then
                 Else
-                    BClass.UpdateJob(JobID, strStartTime, strEndTime, JobDesc, strDuration, strRestTime, JobStatus.Completed)
+                    BClass.UpdateJob(JobID, dtStartTime, dtEndTime, JobDesc, intDuration, intRestTime, JobStatus.Completed)
                     pgbMain.Value += 2
                 End If
 
-                tvClients.SelectedNode.Text = BClass.GenerateJobString(BClass.GetJobDetails(JobID), strDuration, strRestTime)
+                tvClients.SelectedNode.Text = BClass.GenerateJobString(BClass.GetJobDetails(JobID), intDuration, intRestTime)
                 pgbMain.Value += 1
 
                 'Get the latest job information
@@ -371,7 +371,7 @@ Partial Public Class frmMain
                     .nonChargable = BClass.isObjectNonChargable(ParentInfo.ItemType, ParentInfo.ItemID)
                     .ParentID = j_parentID
                     .Description = JobDesc
-                    .StartTime = strStartTime
+                    .StartTime = dtStartTime
                     .Duration = 0
                     ' The default Date value stands for "no end time yet" on a running job.
                     .EndTime = CDate(Nothing)
@@ -392,14 +392,14 @@ Partial Public Class frmMain
                 If (tbEndTime.Time > tbStartTime.Time) Then
                     If MsgBox("You have entered an end time for this job, would you like to end the job using the time you have specified?", MsgBoxStyle.YesNo, "Add completed job?") = MsgBoxResult.Yes Then
                         'Calculate the correct duration value
-                        strDuration = DateDiff(DateInterval.Minute, strStartTime, strEndTime)
+                        intDuration = DateDiff(DateInterval.Minute, dtStartTime, dtEndTime)
 
                         'Write the completed task data to the database
                         With tmpDetails
                             .JobStatus = JobStatus.Completed
-                            .Duration = strDuration
-                            .EndTime = strEndTime
-                            .Rest = strRestTime
+                            .Duration = intDuration
+                            .EndTime = dtEndTime
+                            .Rest = intRestTime
                         End With
 
                         BClass.AddJob(tmpDetails)
@@ -408,7 +408,7 @@ Partial Public Class frmMain
 
                         Refresh()
                         'Add the node to the treeview
-                        tv = tvClients.SelectedNode.Nodes.Add(BClass.GenerateJobString(tmpDetails, strDuration, strRestTime))
+                        tv = tvClients.SelectedNode.Nodes.Add(BClass.GenerateJobString(tmpDetails, intDuration, intRestTime))
                         tv.ImageIndex = 3
                         tv.SelectedImageIndex = 4
                         tv.Tag = BClass.GetJobDetails(New Guid(RunningJobID))
@@ -428,7 +428,7 @@ Partial Public Class frmMain
                         'node and set its image index to running job, and last of all
                         'set its row id so we can update it later without having to search
                         'for it again.
-                        tv = tvClients.SelectedNode.Nodes.Add(BClass.GenerateJobString(tmpDetails, strDuration, strRestTime))
+                        tv = tvClients.SelectedNode.Nodes.Add(BClass.GenerateJobString(tmpDetails, intDuration, intRestTime))
                         pgbMain.Value += 1
                         tv.ImageIndex = 6
                         tv.SelectedImageIndex = 4
