@@ -533,11 +533,9 @@ Partial Public Class frmMain
 
         Select Case itemType
             Case ObjectType.Client
-                'Description
                 lblSummary.Text = ""
 
             Case ObjectType.Project
-                'JobTask
 
                 'First seach for and add the rest time for all the main tasks
                 dr = DataManager.dsProjects.Tables("tasks").Select("ProjectID='" & ItemID.ToString & "'")
@@ -580,7 +578,6 @@ Partial Public Class frmMain
                 End If
 
             Case ObjectType.Task
-                'Groups
 
                 'first get all the tasks associated with the group
                 dr = DataManager.dsJobData.Tables("Jobs").Select("parenttype=0 and parentid='" & ItemID.ToString & "'")

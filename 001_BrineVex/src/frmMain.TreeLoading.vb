@@ -272,7 +272,7 @@ Partial Public Class frmMain
 
 
             ' Matching is on exact combo text. Anything other than the three listed strings is
-            ' stored as ctNonChargable.
+            ' stored as ChargableType.NonChargable.
             Select Case frmProjectProperties.cmbChargable.Text
                 Case "Chargable"
                     proj1.nonChargable = ChargableType.Chargable
@@ -626,7 +626,7 @@ Partial Public Class frmMain
     End Sub
 
     ''' <summary>
-    ''' The filter compares jobstatus with the numeric text of jsRunning, so paused jobs are not
+    ''' The filter compares jobstatus with the numeric text of JobStatus.InProgress, so paused jobs are not
     ''' picked up. Each running job is traced back to its project and client: through its task when
     ''' the parent is a task, otherwise directly.
     ''' </summary>
