@@ -31,7 +31,7 @@ Partial Public Class frmMain
         If IsNothing(tvClients.SelectedNode) = False Then
             ' A tag whose type reads as -1 is handled in this form as job details. Only other tags
             ' are cast to TreeParentInfo, so ParentDetails stays Nothing when a job is selected.
-            If BClass.GetObjectType(tvClients.SelectedNode.Tag) <> -1 Then ParentDetails = DirectCast(tvClients.SelectedNode.Tag, TreeParentInfo)
+            If BClass.GetObjectType(tvClients.SelectedNode.Tag) <> ObjectType.Job Then ParentDetails = DirectCast(tvClients.SelectedNode.Tag, TreeParentInfo)
         End If
         Dim boolNewItem As Boolean
 
@@ -223,7 +223,7 @@ Partial Public Class frmMain
         SelectedType = BClass.GetObjectType(tvClients.SelectedNode.Tag)
         ' Jobs open in their own details form and the main form is hidden. Every other type
         ' reopens the add form in update mode.
-        If SelectedType = -1 Then
+        If SelectedType = ObjectType.Job Then
             frmJobDetails = New frmJobDetails
             frmJobDetails.jobDetails = DirectCast(tvClients.SelectedNode.Tag, BriveNorData.JobDetails)
             frmJobDetails.PopulateForm()
@@ -488,8 +488,6 @@ Partial Public Class frmMain
                     Source_ProjectDetails.ClientID = Target_ClientDetails.ClientID
                     BClass.AddProject(Source_ProjectDetails)
 
-                    Dim MyCopyClient As Object
-                    MyCopyClient = CopyObject.copyData
                     Dim MyTable As DataTable
                     MyTable = DataManager.dsProjects.Tables("Tasks")
                     ' This copies only task records, each with a fresh ID under the new project.
@@ -572,9 +570,8 @@ Partial Public Class frmMain
         Dim Details, SiblingDetails As TreeParentInfo
         ' ParentNode must have a parent, so this applies to project and task nodes only, never to
         ' root client nodes.
-        Dim NoRunningChildren As Boolean = True
         Details = ParentNode.Tag
-        Dim collAllStoppedNodes As New Collection
+        Dim collActiveSiblings As New Collection
 
         For Each SiblingNode In ParentNode.Parent.Nodes
             If BClass.GetObjectType(SiblingNode.Tag) <> BriveNorData.ObjectType.Job Then
@@ -595,7 +592,7 @@ Partial Public Class frmMain
                         ' This node is running a job and therefore reverting to stopped means
                         ' we would not change the icon, so do not examine the children
                         '
-                        collAllStoppedNodes.Add(SiblingDetails.ItemID.ToString)
+                        collActiveSiblings.Add(SiblingDetails.ItemID.ToString)
                     End If
                 End If
             Else
@@ -604,7 +601,7 @@ Partial Public Class frmMain
                 SiblingJob = SiblingNode.Tag
                 ' Any sibling job that is not stopped also counts as active.
                 If SiblingJob.JobStatus <> BriveNorData.JobStatus.Completed Then
-                    collAllStoppedNodes.Add(SiblingJob.JobID.ToString)
+                    collActiveSiblings.Add(SiblingJob.JobID.ToString)
                 End If
             End If
         Next
@@ -613,7 +610,7 @@ Partial Public Class frmMain
             Case ObjectType.Project
                 ParentNode.ImageIndex = 1
                 If SetStopped Then
-                    If RunningChildItems > 0 Or collAllStoppedNodes.Count > 0 Then
+                    If RunningChildItems > 0 Or collActiveSiblings.Count > 0 Then
                         '
                         ' No need to set the parent node, as the child nodes are still working
                         '
@@ -634,7 +631,7 @@ Partial Public Class frmMain
                 If SetStopped Then
                     ' Stopping a task re-checks one level up, so the project and then its client
                     ' are only reset when nothing beneath them is running.
-                    If collAllStoppedNodes.Count = 0 Then SetParentIcons(ParentNode.Parent, SetStopped, RunningChildItems)
+                    If collActiveSiblings.Count = 0 Then SetParentIcons(ParentNode.Parent, SetStopped, RunningChildItems)
                 Else
                     ParentNode.ImageIndex = 7
                     ParentNode.Parent.ImageIndex = 7
@@ -651,7 +648,6 @@ Partial Public Class frmMain
         SaveFileDialog1.FileName = "BriveNor.bpf"
         SaveFileDialog1.InitialDirectory = "\My Documents"
         If SaveFileDialog1.ShowDialog() = Windows.Forms.DialogResult.OK Then
-            Dim Me1 As String = Mid(SaveFileDialog1.FileName, Len(SaveFileDialog1.FileName))
             Cursor.Current = Cursors.WaitCursor
             ' The tree is cleared before the new file is assigned, so no nodes from the previous
             ' file remain.
@@ -695,11 +691,6 @@ Partial Public Class frmMain
                             ' 10:30 and 15 minutes of rest gives 75 minutes.
                             Dim lastDuration As TimeFormat = FormatDuration(DateDiff(DateInterval.Minute, selectedJob.StartTime, Now) - selectedJob.Rest)
                             lblSummary.Text = "Job in progress for " & lastDuration.FormatedDuration & " " & lastDuration.FormatString
-                            Dim intCounter As Integer
-                            If intCounter < 10 Then
-
-                            End If
-
                         End If
                     End If
 

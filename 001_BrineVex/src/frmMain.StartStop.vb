@@ -11,7 +11,7 @@ Partial Public Class frmMain
     ''' <summary>
     ''' This holds the text form of the ID of the job just started.
     ''' </summary>
-    Private lblJobID As String
+    Private RunningJobID As String
     ''' <summary>
     ''' When left at the default Date value, the summary covers the whole file.
     ''' </summary>
@@ -47,18 +47,9 @@ Partial Public Class frmMain
         cmbDescription.SelectedItem = JobDetails.Description
         cmbDescription.Text = JobDetails.Description
 
-        Dim iMonth As Integer
-        Dim iWeek As Integer
         'Set the date selector in the GUI
-        iMonth = DatePart(DateInterval.Hour, JobDetails.StartTime, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)
-        iWeek = DatePart(DateInterval.Minute, JobDetails.StartTime, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)
-
         ' The picker takes only the calendar date. Times of day go to the time boxes below.
         Me.m_JobDatePicker.Value = New Date(Year(JobDetails.StartTime), Month(JobDetails.StartTime), DateAndTime.Day(JobDetails.StartTime))
-
-        If DatePart(DateInterval.Minute, JobDetails.StartTime, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1) < 10 Then
-            iWeek = DatePart(DateInterval.Minute, JobDetails.StartTime, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)
-        End If
 
         'Set the time and duration boxes
         If DataManager.Settings.EntryMethod = TimeEntryMode.FullTimer Then
@@ -158,10 +149,10 @@ Partial Public Class frmMain
         Dim j As BriveNorData.JobDetails
 
         Dim JobDesc As String
-        Dim strStartTime As Date
-        Dim strEndTime As Date
-        Dim strDuration As Integer
-        Dim strRestTime As Integer
+        Dim dtStartTime As Date
+        Dim dtEndTime As Date
+        Dim intDuration As Integer
+        Dim intRestTime As Integer
         Dim JobID As Guid
 
         Dim tv As TreeNode
@@ -265,21 +256,21 @@ Partial Public Class frmMain
                                                     txtRestTime.Text)
             End If
 
-            strStartTime = TimeData.StartTime
+            dtStartTime = TimeData.StartTime
             'If we are adding a completed task, then also...
             If TimeData.isCompleteStartStop Then
-                strEndTime = TimeData.EndTime
-                strDuration = TimeData.Duration
+                dtEndTime = TimeData.EndTime
+                intDuration = TimeData.Duration
                 ' The end box is rewritten with the validated end time, so the screen shows what
                 ' will be saved.
                 Me.tbEndTime.Time = New TimeBoxControl.Time(TimeData.EndTime.Hour, TimeData.EndTime.Minute)
             Else
-                strEndTime = Now
+                dtEndTime = Now
                 'Set the stop time of the job
-                strDuration = DateDiff(DateInterval.Minute, strStartTime, strEndTime)
+                intDuration = DateDiff(DateInterval.Minute, dtStartTime, dtEndTime)
             End If
             'Set the duration and rest time
-            strRestTime = TimeData.RestTime
+            intRestTime = TimeData.RestTime
 
 
         Catch ex As Exception
@@ -300,7 +291,7 @@ Partial Public Class frmMain
         Select Case cmdStartStop.Text
             Case "Stop"
                 'Update the description based on the previously entered Job details
-                JobID = CType(j, JobDetails).JobID
+                JobID = j.JobID
 
                 'Make sure we have the latest details for the
                 'To Do list item.
@@ -310,12 +301,12 @@ Partial Public Class frmMain
                 'to the job duration the rest added when an earlier Stop
                 'was pressed.
                 If j.JobStatus = JobStatus.Paused AndAlso DateDiff(DateInterval.Minute, Now, TimeData.EndTime) = 0 Then
-                    strRestTime = DateDiff(DateInterval.Minute, j.EndTime, Now) + strRestTime
+                    intRestTime = DateDiff(DateInterval.Minute, j.EndTime, Now) + intRestTime
                 End If
 
                 'Ensure the database's running job table is cleared
                 'of the currently being stopped job.
-                BClass.FinishJob(JobID, strEndTime, strDuration, JobDesc, strRestTime)
+                BClass.FinishJob(JobID, dtEndTime, intDuration, JobDesc, intRestTime)
                 pgbMain.Value += 1
 
                 'Get the latest job information
@@ -332,7 +323,7 @@ Partial Public Class frmMain
                 tvClients.SelectedNode.ImageIndex = 3
                 pgbMain.Value += 1
 
-                lblJobID = ""
+                RunningJobID = ""
 
                 'Finally remove the running job from
                 'the running jobs list.
@@ -348,17 +339,17 @@ Partial Public Class frmMain
                 pgbMain.Value += 3
 
             Case "Update"
-                JobID = CType(j, BriveNorData.JobDetails).JobID
+                JobID = j.JobID
 
                 ' In ClockStamped mode nothing is written here. The node text is still rebuilt
                 ' from the stored job with the entered duration and rest.
                 If DataManager.Settings.EntryMethod = TimeEntryMode.BlockPunch Then
                 Else
-                    BClass.UpdateJob(JobID, strStartTime, strEndTime, JobDesc, strDuration, strRestTime, 0)
+                    BClass.UpdateJob(JobID, dtStartTime, dtEndTime, JobDesc, intDuration, intRestTime, JobStatus.Completed)
                     pgbMain.Value += 2
                 End If
 
-                tvClients.SelectedNode.Text = BClass.GenerateJobString(BClass.GetJobDetails(JobID), strDuration, strRestTime)
+                tvClients.SelectedNode.Text = BClass.GenerateJobString(BClass.GetJobDetails(JobID), intDuration, intRestTime)
                 pgbMain.Value += 1
 
                 'Get the latest job information
@@ -380,7 +371,7 @@ Partial Public Class frmMain
                     .nonChargable = BClass.isObjectNonChargable(ParentInfo.ItemType, ParentInfo.ItemID)
                     .ParentID = j_parentID
                     .Description = JobDesc
-                    .StartTime = strStartTime
+                    .StartTime = dtStartTime
                     .Duration = 0
                     ' The default Date value stands for "no end time yet" on a running job.
                     .EndTime = CDate(Nothing)
@@ -392,23 +383,23 @@ Partial Public Class frmMain
 
                 pgbMain.Value += 1
 
-                ' The new job's ID is kept as text so it can be read back with New Guid(lblJobID).
+                ' The new job's ID is kept as text so it can be read back with New Guid(RunningJobID).
                 ' It is cleared once the job is stopped or added as completed.
-                lblJobID = tmpDetails.JobID.ToString
+                RunningJobID = tmpDetails.JobID.ToString
 
                 ' An end time later than the start time lets the user save the job as already
                 ' finished instead of running.
                 If (tbEndTime.Time > tbStartTime.Time) Then
                     If MsgBox("You have entered an end time for this job, would you like to end the job using the time you have specified?", MsgBoxStyle.YesNo, "Add completed job?") = MsgBoxResult.Yes Then
                         'Calculate the correct duration value
-                        strDuration = DateDiff(DateInterval.Minute, strStartTime, strEndTime)
+                        intDuration = DateDiff(DateInterval.Minute, dtStartTime, dtEndTime)
 
                         'Write the completed task data to the database
                         With tmpDetails
                             .JobStatus = JobStatus.Completed
-                            .Duration = strDuration
-                            .EndTime = strEndTime
-                            .Rest = strRestTime
+                            .Duration = intDuration
+                            .EndTime = dtEndTime
+                            .Rest = intRestTime
                         End With
 
                         BClass.AddJob(tmpDetails)
@@ -417,14 +408,14 @@ Partial Public Class frmMain
 
                         Refresh()
                         'Add the node to the treeview
-                        tv = tvClients.SelectedNode.Nodes.Add(BClass.GenerateJobString(tmpDetails, strDuration, strRestTime))
+                        tv = tvClients.SelectedNode.Nodes.Add(BClass.GenerateJobString(tmpDetails, intDuration, intRestTime))
                         tv.ImageIndex = 3
                         tv.SelectedImageIndex = 4
-                        tv.Tag = BClass.GetJobDetails(New Guid(lblJobID))
+                        tv.Tag = BClass.GetJobDetails(New Guid(RunningJobID))
                         pgbMain.Value += 1
 
                         'Clear the last jobid saved
-                        lblJobID = ""
+                        RunningJobID = ""
                     Else
                         'If the user selects <No> then we carry on and add the
                         'task as a running task (even though an end time has been 
@@ -437,13 +428,13 @@ Partial Public Class frmMain
                         'node and set its image index to running job, and last of all
                         'set its row id so we can update it later without having to search
                         'for it again.
-                        tv = tvClients.SelectedNode.Nodes.Add(BClass.GenerateJobString(tmpDetails, strDuration, strRestTime))
+                        tv = tvClients.SelectedNode.Nodes.Add(BClass.GenerateJobString(tmpDetails, intDuration, intRestTime))
                         pgbMain.Value += 1
                         tv.ImageIndex = 6
                         tv.SelectedImageIndex = 4
                         ' In this path the tag is read back from the database. When no end time
                         ' was entered, the tag is the local tmpDetails.
-                        tv.Tag = BClass.GetJobDetails(New Guid(lblJobID))
+                        tv.Tag = BClass.GetJobDetails(New Guid(RunningJobID))
 
                         'set the focus to a running task which as just been added.
                         tvClients.SelectedNode = tv
@@ -542,11 +533,9 @@ Partial Public Class frmMain
 
         Select Case itemType
             Case ObjectType.Client
-                'Description
                 lblSummary.Text = ""
 
             Case ObjectType.Project
-                'JobTask
 
                 'First seach for and add the rest time for all the main tasks
                 dr = DataManager.dsProjects.Tables("tasks").Select("ProjectID='" & ItemID.ToString & "'")
@@ -589,7 +578,6 @@ Partial Public Class frmMain
                 End If
 
             Case ObjectType.Task
-                'Groups
 
                 'first get all the tasks associated with the group
                 dr = DataManager.dsJobData.Tables("Jobs").Select("parenttype=0 and parentid='" & ItemID.ToString & "'")

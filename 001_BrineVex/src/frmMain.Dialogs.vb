@@ -87,7 +87,7 @@ Partial Public Class frmMain
 
         If IsNothing(tvClients.SelectedNode) = False Then
             ' Only a job node's tag is JobDetails; its description is then preselected.
-            If BClass.GetObjectType(tvClients.SelectedNode.Tag) = -1 Then
+            If BClass.GetObjectType(tvClients.SelectedNode.Tag) = BriveNor.BriveNorData.ObjectType.Job Then
                 Dim j As BriveNor.BriveNorData.JobDetails
                 j = tvClients.SelectedNode.Tag
                 cmbDescription.SelectedItem = j.Description
@@ -132,17 +132,17 @@ Partial Public Class frmMain
     Private Sub ArchiveItem()
 
 
-        ' Style 4 gives Yes/No buttons. Nothing is archived unless Yes is chosen.
-        If MsgBox("This will mark  this item inactive and remove it from this list, you can reactivate it by selecting Inactive Items from the Tools menu.  Are you sure you want to mark this item inactive?", 4, "Mark Inactive?") = MsgBoxResult.Yes Then
-            Dim tmptalbe As String
+        ' Nothing is archived unless Yes is chosen.
+        If MsgBox("This will mark  this item inactive and remove it from this list, you can reactivate it by selecting Inactive Items from the Tools menu.  Are you sure you want to mark this item inactive?", MsgBoxStyle.YesNo, "Mark Inactive?") = MsgBoxResult.Yes Then
+            Dim tableName As String
             ' Root nodes are clients, and any node with a parent is archived as a project. The
             ' item is found by its node text.
             If IsNothing(tvClients.SelectedNode.Parent) Then
-                tmptalbe = "Clients"
+                tableName = "Clients"
             Else
-                tmptalbe = "Projects"
+                tableName = "Projects"
             End If
-            BClass.ArchiveItem(tmptalbe, tvClients.SelectedNode.Text)
+            BClass.ArchiveItem(tableName, tvClients.SelectedNode.Text)
             ' The node is removed only after the data store has been updated.
             tvClients.SelectedNode.Remove()
         End If
@@ -318,8 +318,8 @@ Partial Public Class frmMain
 
             Me.tbEndTime.Time = New TimeBoxControl.Time(times.HourAfterRounding, times.MinsAfterRounding)
 
-            ' lblJobID holds the running job's ID; it is empty while paused.
-            lblJobID = ""
+            ' RunningJobID holds the running job's ID; it is empty while paused.
+            RunningJobID = ""
             j.JobStatus = BriveNor.BriveNorData.JobStatus.Paused
             tvClients.SelectedNode.Text = BClass.GenerateJobString(j, valid.Duration, BriveNor.BriveNorData.DurationToMins(Me.txtRestTime.Text))
             tvClients.SelectedNode.ImageIndex = 5
@@ -340,9 +340,9 @@ Partial Public Class frmMain
             If timerestmins < 0 Then timerestmins = 0
 
 
-            BClass.UpdateJob(JobID, valid.StartTime, valid.EndTime, strComment, valid.Duration, timerestmins, 1)
+            BClass.UpdateJob(JobID, valid.StartTime, valid.EndTime, strComment, valid.Duration, timerestmins, BriveNor.BriveNorData.JobStatus.InProgress)
 
-            lblJobID = JobID.ToString
+            RunningJobID = JobID.ToString
 
 
             j.JobStatus = BriveNor.BriveNorData.JobStatus.InProgress
@@ -388,7 +388,7 @@ Partial Public Class frmMain
 
             ' GetObjectType returns -1 for job nodes. For those nodes, parent keeps its default
             ' and edit mode has no item ID.
-            If BClass.GetObjectType(tvClients.SelectedNode.Tag) <> -1 Then
+            If BClass.GetObjectType(tvClients.SelectedNode.Tag) <> BriveNor.BriveNorData.ObjectType.Job Then
                 parent = CType(tvClients.SelectedNode.Tag, BriveNor.BriveNorData.TreeParentInfo)
             End If
         Else
@@ -403,7 +403,6 @@ Partial Public Class frmMain
 
                 Me.frmProjectProperties = New frmProjectProperties
                 Dim p As BriveNor.BriveNorData.ProjectDetails
-                Dim ParentID As Guid
                 If EditItem Then
                     p = BriveNor.BriveNorData.GetProjectDetails(parent.ItemID)
                     frmProjectProperties.ProjectID = p.ProjectID
@@ -422,7 +421,6 @@ Partial Public Class frmMain
                 Else
                     Me.frmProjectProperties.lblCaption.Text = "Please enter the details of the project to add"
                     p = New BriveNor.BriveNorData.ProjectDetails
-                    ParentID = BriveNor.PocketGuid.NewGuid
 
 
                     ' A new project has no children to show, so the children tab is hidden.
