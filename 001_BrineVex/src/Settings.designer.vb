@@ -2,8 +2,6 @@
 Partial Class settings
     Inherits System.Windows.Forms.Form
 
-    Friend WithEvents chkDurationEntry As System.Windows.Forms.CheckBox
-
     Public Sub New()
         MyBase.New()
 

@@ -2,14 +2,7 @@ Imports BriveNor
 
 Public Class settings
     Public bClass As BriveNorData
-    Public DataMan As BriveNorData.DataManager
     Public RebuildTreeView As Boolean = False
-    Dim DefaultList() = New Object() {"Client", "Project", "Task", "Job Description", "Date", "Duration"}
-    ''' <summary>
-    ''' Each value is a distinct power of two and pairs by index with DefaultList.
-    ''' </summary>
-    Dim DefValList() As Object = New Object() {1, 2, 4, 8, 16, 32}
-    Dim SelectedColumn As Integer
 
     Private Sub SaveAndExit()
         BriveNorData.DataManager.Settings.SuspendWrite = True

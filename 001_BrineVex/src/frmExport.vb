@@ -5,13 +5,7 @@ Imports System.Data.Common
 Imports BriveNor.BriveNorData
 Public Class frmExport
 
-    Public Shared WithEvents DataMan As DataManager = New DataManager
-
-    Private DefaultList() As Object = New Object() {"Client", "Project", "Task", "Job Description", "Date", "Duration"}
-    Private DefValList() As Object = New Object() {1, 2, 4, 8, 16, 32}
-
     Public bClass As BriveNor.BriveNorData
-    Private SelectedColumn As Integer
 
     Private ds As New DataSet
 
@@ -98,7 +92,6 @@ Public Class frmExport
         Next
         TempString = Mid(TempString, 1, Len(TempString) - 1)
 
-        Dim ArchiveDate As Date = FormatDateTime(DateAdd(DateInterval.Day, 1, Me.m_EndPicker.Value), DateFormat.ShortDate)
 
         Dim resultset As New Collection
 

@@ -1,8 +1,5 @@
 Public Class frmJobDetails
 
-    Public Shared WithEvents DataMan As New BriveNor.BriveNorData.DataManager
-
-
  ''' <summary>
  ''' The shared data object is taken from the main form when this form is created.
  ''' </summary>

@@ -11,8 +11,6 @@ Public Class frmProjectProperties
 
     Public ProjectID As Guid
     Private dsetData As New DataSet
-    Private bClass As New BriveNorData
-    Private DataMan As New BriveNorData.DataManager
 
     ' Information variables
     Private Info As ProjectInfo

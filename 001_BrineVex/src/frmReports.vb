@@ -439,11 +439,9 @@ Public Class frmReports
     ' date is included. This first filter only tests whether any job falls in the range.
     Dim selectstr As String = "starttime >= '" & BriveNorData.toSQLDate(CDate(dpStartDate.Value.ToShortDateString)) & "' and endtime < '" & BriveNorData.toSQLDate(DateAdd(DateInterval.Day, 1, dpEndDate.Value)) & "'"
     Dim ind As Integer = 0
-    Dim CurrentDate As DateTime
     Dim dr As System.Data.DataRowView
     Dim value As Integer
     Dim ChargableReportDate As DateTime
-    CurrentDate = dpEndDate.Value
     Dim s As New ChartControl.Series
     dv.RowFilter = selectstr
     ' If the filter cannot be applied, the method returns with no chart and no No Data label.
@@ -492,12 +490,10 @@ Public Class frmReports
     Dim selectstr As String = "starttime >= '" & BriveNorData.toSQLDate(CDate(dpStartDate.Value.ToShortDateString)) & "' and endtime < '" & BriveNorData.toSQLDate(DateAdd(DateInterval.Day, 1, dpEndDate.Value)) & "'"
     Dim dr As System.Data.DataRowView
     Dim value As Integer
-    Dim CurrentDate As DateTime
     Dim ind As Integer = 0
     Dim cumulateInd As Integer
     Dim ExportData As String
     Dim ChargableReportDate As DateTime
-    CurrentDate = dpEndDate.Value
     cumulateInd = 0
     dv.RowFilter = selectstr
     If dv.Count = 0 Then
@@ -539,12 +535,10 @@ Public Class frmReports
     Dim dv As DataView = BriveNorData.DataManager.dsJobData.Tables("Jobs").DefaultView
     Dim selectstr As String = "starttime >= '" & BriveNorData.toSQLDate(CDate(dpStartDate.Value.ToShortDateString)) & "' and endtime < '" & BriveNorData.toSQLDate(DateAdd(DateInterval.Day, 1, dpEndDate.Value)) & "'"
     Dim dr As System.Data.DataRowView
-    Dim CurrentDate As DateTime
     Dim ind As Integer = 0
     Dim cumulateInd As Integer
     Dim ExportData As String
     Dim ChargableReportDate As DateTime
-    CurrentDate = dpEndDate.Value
     cumulateInd = 0
     dv.RowFilter = selectstr
     If dv.Count = 0 Then
@@ -582,8 +576,6 @@ Public Class frmReports
     Cursor.Current = Cursors.WaitCursor
     Dim nc As Integer = 0
     Dim ChargableReportDate As DateTime
-    Dim ind As Integer = 1
-    Dim EndDate As DateTime = dpEndDate.Value
     Dim sNonChargable As New ChartControl.Series
     Dim sNC As New ChartControl.Series
     Dim sOperational As New ChartControl.Series
@@ -660,9 +652,6 @@ Public Class frmReports
     Dim DayTotal As Integer = 0
     Dim totalUtilized As Integer = 0
     Dim TotalUC As Integer = 0
-    Dim totalPresales As Integer = 0
-    Dim PresalesUtilized As Integer = 0
-    Dim EndDate As DateTime = dpEndDate.Value
     Dim dr As System.Data.DataRowView
     Dim dv As DataView = BriveNorData.DataManager.dsJobData.Tables("Jobs").DefaultView
     Dim selectstr As String = "starttime >= '" & BriveNorData.toSQLDate(CDate(dpStartDate.Value.ToShortDateString)) & "' and endtime < '" & BriveNorData.toSQLDate(DateAdd(DateInterval.Day, 1, dpEndDate.Value)) & "'"
@@ -743,9 +732,6 @@ Public Class frmReports
     Dim DayTotal As Integer = 0
     Dim totalUtilized As Integer = 0
     Dim TotalUC As Integer = 0
-    Dim totalPresales As Integer = 0
-    Dim PresalesUtilized As Integer = 0
-    Dim EndDate As DateTime = dpEndDate.Value
     Dim dr As System.Data.DataRowView
     Dim dv As DataView = BriveNorData.DataManager.dsJobData.Tables("Jobs").DefaultView
     Dim selectstr As String = "starttime >= '" & BriveNorData.toSQLDate(CDate(dpStartDate.Value.ToShortDateString)) & "' and endtime < '" & BriveNorData.toSQLDate(DateAdd(DateInterval.Day, 1, dpEndDate.Value)) & "'"
@@ -824,8 +810,6 @@ Public Class frmReports
     Dim ChargableReportDate As DateTime
     Dim pcount As Integer = 0
     Dim PresalesUtilized As Integer = 0
-    Dim ChargableReportHours As Integer = 1
-    Dim EndDate As DateTime = dpEndDate.Value
     Dim s As New ChartControl.Series
     dv.Sort = "starttime"
     dv.RowFilter = selectstr
@@ -876,7 +860,6 @@ Public Class frmReports
     Dim TotalUtilized As Integer = 0
     Dim ChargableReportDate As DateTime
     Dim ChargableReportHours As Integer = 0
-    Dim EndDate As DateTime = dpEndDate.Value
     dv.Sort = "starttime"
     dv.RowFilter = selectstr
     If dv.Count = 0 Then
@@ -940,7 +923,6 @@ Public Class frmReports
     Dim TotalUtilized As Integer = 0
     Dim ChargableReportDate As DateTime
     Dim ChargableReportHours As Integer = 0
-    Dim EndDate As DateTime = dpEndDate.Value
     dv.Sort = "starttime"
     dv.RowFilter = selectstr
     If dv.Count = 0 Then
@@ -1053,7 +1035,6 @@ Public Class frmReports
   Private Sub TimeSheetReport()
 
         Cursor.Current = Cursors.WaitCursor
-    Dim DateFrame As Date
     Dim parents() As DataRow
     Dim JobDets As BriveNorData.JobDetails
     Dim clientdr As DataRow
@@ -1065,24 +1046,16 @@ Public Class frmReports
     Dim dr As DataTable
     Dim startfield As String
     Dim Rowsreturned As Integer
-    Dim TotalDuration As Integer = 0
     Dim tf As BriveNorData.TimeFormat
     Dim DisplayText As String
     Dim TaskName As String
         Dim Task As Guid
     Dim DefaultText() As Object = {"Client", "Project", "Task", "Job Description", "Date", "Duration", "Start", "End", "Pause"}
     Dim SelectFields() As Object = {"clientname", "projname", "taskname", "comment", "starttime", "duration-resttime", "starttime", "endtime", "resttime"}
-    Dim TextLabels As String = ""
         Dim mProject As Guid
 
-    For Rowsreturned = 0 To UBound(SelectFields)
-      TextLabels = TextLabels & SelectFields(Rowsreturned) & ","
-    Next
-    'chop off the last comma
-        TextLabels = Mid(TextLabels, 1, Len(TextLabels) - 1)
 
 
-        DateFrame = FormatDateTime(DateAdd(DateInterval.Day, 1, dpEndDate.Value), DateFormat.ShortDate)
     projectIDs = New Collection
     ' Uses the main form's data object for GetJobList.
     BClass = frmMain.BClass
@@ -1218,7 +1191,6 @@ Public Class frmReports
                         ' Net minutes are stored unformatted so the exports and graphs can add
                         ' them. Pause is stored already formatted.
                         Case "duration-resttime"
-                            TotalDuration = TotalDuration + JobDets.Duration - JobDets.Rest
                             DisplayText = JobDets.Duration - JobDets.Rest
                         Case "endtime"
                             DisplayText = FormatDateTime(JobDets.EndTime, DateFormat.ShortTime)
@@ -1238,7 +1210,6 @@ Public Class frmReports
             Else
                 BuildTimeSheetGraph(dr.DefaultView)
             End If
-            If TotalDuration > 0 Then tf = BriveNorData.FormatDuration(TotalDuration)
             Cursor.Current = Cursors.Default
         End Sub
 
@@ -1250,17 +1221,15 @@ Public Class frmReports
     Private Sub BuildClientPercentGraph(ByVal dv As DataView)
 
         Cursor.Current = Cursors.WaitCursor
-        Dim charToCalc, TotCharToCalc As Integer
+        Dim TotCharToCalc As Integer
         Dim searchstr As String
         Dim pieColours() As Object = {Color.Blue, Color.Red, Color.Green, Color.Purple, Color.Orange, Color.Teal, Color.Gray, Color.Tan}
-        Dim ind As Integer
         Dim Clients As New Collection
         Dim ClientName As String
         Dim hours As Integer
         Dim dr As System.Data.DataRowView
         Dim tf As BriveNorData.TimeFormat
         Dim PieColour As Integer
-        Dim CurrentDate As DateTime
         Dim s As PieControl.Series
         KillChart()
         pcPie = New PieControl.Pie
@@ -1286,8 +1255,6 @@ Public Class frmReports
             ' Colours cycle through the eight entries of pieColours, so a ninth client reuses
             ' blue.
             If PieColour >= 8 Then PieColour = 0
-            CurrentDate = dpStartDate.Value
-            CurrentDate = CDate(CurrentDate.ToShortDateString)
             dv.Sort = "date"
             s.SeriesColor = pieColours(PieColour)
             hours = 0
@@ -1399,8 +1366,7 @@ Public Class frmReports
         Dim col As String
     Dim line As String
     Dim TotalDuration As Integer = 0
-        Dim rowind, colind As Integer
-        Dim ExportDate As DateTime
+        Dim colind As Integer
     If lv.Count = 0 Then
       MsgBox("There is no data to export", MsgBoxStyle.Information, "Nothing to export")
       Exit Sub
@@ -1411,7 +1377,6 @@ Public Class frmReports
     Next
     ExportItems = ExportItems & vbCrLf
     lv.Sort = "date,start"
-    ExportDate = CDate(dpStartDate.Value.ToShortDateString)
     For Each dr In lv
       line = ""
       For colind = 0 To DefaultText.Length - 1
@@ -1448,8 +1413,7 @@ Public Class frmReports
         Dim col As String
         Dim line As String
         Dim TotalDuration As Integer = 0
-        Dim rowind, colind As Integer
-        Dim ExportDate As DateTime
+        Dim colind As Integer
         If lv.Count = 0 Then
             MsgBox("There is no data to export", MsgBoxStyle.Information, "Nothing to export")
             Exit Sub
@@ -1461,7 +1425,6 @@ Public Class frmReports
         Next
         ExportItems = ExportItems & "</tr>" & vbCrLf
         lv.Sort = "date,start"
-        ExportDate = CDate(dpStartDate.Value.ToShortDateString)
         For Each dr In lv
             line = "<tr>"
             For colind = 0 To DefaultText.Length - 1
@@ -1493,7 +1456,6 @@ Public Class frmReports
   Private Sub HoursByClientExport()
     Cursor.Current = Cursors.WaitCursor
     Dim TotalDuration As Integer
-    Dim DefaultText() As Object = {"Client", "Project", "Task", "Job Description", "Date", "Duration", "Start", "End", "Pause"}
         Dim dr As System.Data.DataRowView
         Dim lv As DataView = ds.Tables("ReportView").DefaultView
     lv.RowFilter = ""
@@ -1504,7 +1466,6 @@ Public Class frmReports
     Dim dt As DataTable
     Dim ndr As DataRow
         Dim colind, rowind As Integer
-        Dim ExportDate As DateTime
     If lv.Count = 0 Then
       Cursor.Current = Cursors.Default
       MsgBox("There is no data to export", MsgBoxStyle.Information, "Nothing to export")
@@ -1574,7 +1535,6 @@ Public Class frmReports
     Cursor.Current = Cursors.WaitCursor
     Dim TotalDuration As Integer
     Dim OtherClients As Integer
-    Dim DefaultText() As Object = {"Client", "Project", "Task", "Job Description", "Date", "Duration", "Start", "End", "Pause"}
         Dim dr As System.Data.DataRowView
         Dim lv As DataView = ds.Tables("ReportView").DefaultView
     lv.RowFilter = ""
@@ -1584,7 +1544,6 @@ Public Class frmReports
     Dim dt As DataTable
     Dim ndr As DataRow
         Dim colind, rowind As Integer
-        Dim ExportDate As DateTime
     If lv.Count = 0 Then
       Cursor.Current = Cursors.Default
       MsgBox("There is no data to export", MsgBoxStyle.Information, "Nothing to export")
@@ -1661,7 +1620,6 @@ Public Class frmReports
     Dim ChargableReportHours As Integer = 0
     Dim ncheck As Integer
         Dim ChargableReportDate As DateTime
-    Dim EndDate As DateTime = dpEndDate.Value
     Dim selectstr As String = "starttime >= '" & BriveNorData.toSQLDate(CDate(dpStartDate.Value.ToShortDateString)) & "' and endtime < '" & BriveNorData.toSQLDate(DateAdd(DateInterval.Day, 1, dpEndDate.Value)) & "'"
     dv.Sort = "starttime"
     dv.RowFilter = selectstr
@@ -1717,7 +1675,6 @@ Public Class frmReports
         Dim ExportData As String
         Dim ChargableReportDate As DateTime
     Dim ChargableReportHours As Integer = 0
-    Dim EndDate As DateTime = dpEndDate.Value
     Dim selectstr As String = "starttime >= '" & BriveNorData.toSQLDate(CDate(dpStartDate.Value.ToShortDateString)) & "' and endtime < '" & BriveNorData.toSQLDate(DateAdd(DateInterval.Day, 1, dpEndDate.Value)) & "'"
     dv.Sort = "starttime"
     dv.RowFilter = selectstr
@@ -1783,7 +1740,6 @@ Public Class frmReports
         Dim ExportData As String
         Dim ChargableReportDate As DateTime
     Dim ChargableReportHours As Integer = 0
-    Dim EndDate As DateTime = dpEndDate.Value
     Dim selectstr As String = "starttime >= '" & BriveNorData.toSQLDate(CDate(dpStartDate.Value.ToShortDateString)) & "' and endtime < '" & BriveNorData.toSQLDate(DateAdd(DateInterval.Day, 1, dpEndDate.Value)) & "'"
     dv.Sort = "starttime"
     dv.RowFilter = selectstr
@@ -1883,14 +1839,11 @@ Public Class frmReports
     dv.Sort = "starttime"
     ' As in the other reports, the day windows start at midnight of the start date.
     Dim ChargableReportDate As Date = CDate(dpStartDate.Value.ToShortDateString)
-    Dim total, budget As Integer
-    budget = pd.BudgetHours * 60
     Do While ChargableReportDate < DateAdd(DateInterval.Day, 1, dpEndDate.Value)
       searchstr = "starttime >= '" & BriveNorData.toSQLDate(ChargableReportDate) & "' and endtime < '" & BriveNorData.toSQLDate(DateAdd(DateInterval.Day, 1, ChargableReportDate)) & "' and " & sFilter
       dv.RowFilter = searchstr
       For Each dr In dv
         hours = hours + dr("duration") - dr("rest")
-        total = total + dr("duration") - dr("rest")
       Next
       s.AddXY(hours / 60, DatePart(DateInterval.Day, ChargableReportDate))
       hours = 0
@@ -1918,7 +1871,7 @@ Public Class frmReports
     Dim mProjectID As Guid
     Dim dr As DataRowView
     Dim dv As DataView
-    Dim budget, total, hours, filterhours, alltotal As Integer
+    Dim total, hours, filterhours, alltotal As Integer
     ' Reached only after the project combo exists. The placeholder means no project is chosen, and
     ' nothing is written.
     If cmbProjects.Text = "<Select a project>" Then Exit Sub
@@ -1944,7 +1897,6 @@ Public Class frmReports
     dv = BriveNorData.DataManager.dsJobData.Tables("Jobs").DefaultView
     dv.Sort = "starttime"
     Dim ChargableReportDate As Date = CDate(dpStartDate.Value.ToShortDateString)
-    budget = pd.BudgetHours * 60
     Do While ChargableReportDate < DateAdd(DateInterval.Day, 1, dpEndDate.Value)
       searchstr = "starttime >= '" & BriveNorData.toSQLDate(ChargableReportDate) & "' and endtime < '" & BriveNorData.toSQLDate(DateAdd(DateInterval.Day, 1, ChargableReportDate)) & "' and " & FilterStr
       dv.RowFilter = searchstr
@@ -1989,7 +1941,7 @@ Public Class frmReports
     Dim mProjectID As Guid
     Dim dr As DataRowView
     Dim dv As DataView
-    Dim budget, total, hours, filterhours, alltotal As Integer
+    Dim total, hours, filterhours, alltotal As Integer
     If cmbProjects.Text = "<Select a project>" Then Exit Sub
     'Extract the client & project name
     Dim obj As String = cmbProjects.Text
@@ -2013,7 +1965,6 @@ Public Class frmReports
     dv = BriveNorData.DataManager.dsJobData.Tables("Jobs").DefaultView
     dv.Sort = "starttime"
     Dim ChargableReportDate As Date = CDate(dpStartDate.Value.ToShortDateString)
-    budget = pd.BudgetHours * 60
     Do While ChargableReportDate < DateAdd(DateInterval.Day, 1, dpEndDate.Value)
       searchstr = "starttime >= '" & BriveNorData.toSQLDate(ChargableReportDate) & "' and endtime < '" & BriveNorData.toSQLDate(DateAdd(DateInterval.Day, 1, ChargableReportDate)) & "' and " & FilterStr
       dv.RowFilter = searchstr

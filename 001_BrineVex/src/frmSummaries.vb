@@ -5,8 +5,6 @@ Imports BriveNor.BriveNorData
 ''' </summary>
 Public Class frmSummaries
 
-    Public Shared WithEvents DataMan As New DataManager
-
     Public Sub New()
         MyBase.New()
 
@@ -70,7 +68,6 @@ Public Class frmSummaries
     ''' Rebuilds the report table for the picked day from scratch and then redraws the list from it.
     ''' </summary>
     Private Sub BuildAgendaView()
-        Dim strSearch As String
         Dim strTemp As String
 
 
@@ -84,13 +81,8 @@ Public Class frmSummaries
         Dim aryFieldCodes() As Object = {"clientname", "projname", "taskname", "comment", "starttime", "duration-resttime", "starttime", "endtime", "resttime", "jobid"}
 
 
-        Dim abc As Integer
         Dim i As Integer
 
-        For i = 0 To UBound(aryFieldCodes)
-            strSearch = strSearch & aryFieldCodes(i) & ","
-        Next
-        strSearch = Mid(strSearch, 1, Len(strSearch) - 1)
 
         Dim drTemp As DataRow
         Dim JobList As Collection = New Collection
@@ -233,7 +225,6 @@ Public Class frmSummaries
                                 ' The net value is stored unformatted, for example Duration 90 and
                                 ' Rest 15 give 75, so BuildJobList can add it up before formatting
                                 ' it.
-                                abc = abc + ajobid.Duration - ajobid.Rest
                                 strAddData = ajobid.Duration - ajobid.Rest
                             Case "endtime"
                                 strAddData = FormatDateTime(ajobid.EndTime, DateFormat.ShortTime)
@@ -254,10 +245,6 @@ Public Class frmSummaries
                 ' toggle to DESC.
                 dtDailySummary.DefaultView.Sort = "Date"
                 BuildJobList(dtDailySummary.DefaultView)
-                Dim tfReportTotal As TimeFormat
-                If abc > 0 Then
-                    tfReportTotal = FormatDuration(abc)
-                End If
             End With
             Cursor.Current = Cursors.Default
         End If

@@ -4,9 +4,7 @@ Public Class frmTaskDetails
     Dim dsetData As New DataSet
     Public TaskID As Guid
 
-    Dim bClass As New BriveNorData
     Dim DataMan As New BriveNorData.DataManager
-    Dim TotalMins As Long
 
     Private Structure TaskInfo
         Dim totalTime As BriveNorData.TimeFormat
@@ -25,8 +23,6 @@ Public Class frmTaskDetails
         InitializeComponent()
         'Add any initialization after the InitializeComponent() call
         Dim OptionsFont As Font
-        Dim aResources() As String
-        aResources = System.Reflection.Assembly.GetExecutingAssembly().GetManifestResourceNames()
         OptionsFont = New Font("Tahoma", DataMan.Settings.MainFontSize, FontStyle.Regular)
         lblCaption.Font = OptionsFont
 
