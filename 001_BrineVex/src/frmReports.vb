@@ -577,7 +577,7 @@ Public Class frmReports
     Dim nc As Integer = 0
     Dim ChargableReportDate As DateTime
     Dim sNonChargable As New ChartControl.Series
-    Dim sNC As New ChartControl.Series
+    Dim sChargable As New ChartControl.Series
     Dim sOperational As New ChartControl.Series
     Dim sPreSales As New ChartControl.Series
     Dim dr As System.Data.DataRowView
@@ -608,7 +608,7 @@ Public Class frmReports
         ' Pre Sales series.
         Select Case thisType
           Case 0
-            sNC.AddXY(nc / 60, DatePart(DateInterval.Day, ChargableReportDate))
+            sChargable.AddXY(nc / 60, DatePart(DateInterval.Day, ChargableReportDate))
           Case 1
             sNonChargable.AddXY(nc / 60, DatePart(DateInterval.Day, ChargableReportDate))
           Case 3
@@ -624,15 +624,15 @@ Public Class frmReports
             ChargableReportDate = DateAdd(DateInterval.Day, 1, ChargableReportDate)
         Loop
     PlaceLineChart("Hours worked per day by type", 1)
-    sNC.SeriesColor = Color.Red
-    sNC.SeriesLabel = "Chargable"
+    sChargable.SeriesColor = Color.Red
+    sChargable.SeriesLabel = "Chargable"
     sOperational.SeriesColor = Color.Yellow
     sOperational.SeriesLabel = "Operational"
     sNonChargable.SeriesColor = Color.Blue
     sNonChargable.SeriesLabel = "Non Chargable"
     sPreSales.SeriesColor = Color.Green
     sPreSales.SeriesLabel = "Pre Sales"
-    lchart.AddSeries(sNC)
+    lchart.AddSeries(sChargable)
     lchart.AddSeries(sOperational)
     lchart.AddSeries(sNonChargable)
     lchart.AddSeries(sPreSales)
@@ -646,12 +646,12 @@ Public Class frmReports
   ''' </summary>
   Private Sub GetDayHoursTypeExport()
     Dim nc As Integer = 0
-    Dim cncTotal As Integer = 0
+    Dim totalChargable As Integer = 0
     Dim ChargableReportDate As DateTime
-    Dim ind As Integer = 1
+    Dim dayChargable As Integer = 1
     Dim DayTotal As Integer = 0
     Dim totalUtilized As Integer = 0
-    Dim TotalUC As Integer = 0
+    Dim totalPreSales As Integer = 0
     Dim dr As System.Data.DataRowView
     Dim dv As DataView = BriveNorData.DataManager.dsJobData.Tables("Jobs").DefaultView
     Dim selectstr As String = "starttime >= '" & BriveNorData.toSQLDate(CDate(dpStartDate.Value.ToShortDateString)) & "' and endtime < '" & BriveNorData.toSQLDate(DateAdd(DateInterval.Day, 1, dpEndDate.Value)) & "'"
@@ -666,20 +666,18 @@ Public Class frmReports
     Dim thisType As Integer
     ExportData = "Export of data from BriveNor" & vbCrLf & "This report is the number of hours worked per day by their type between " & dpStartDate.Value.ToShortDateString & " and " & dpEndDate.Value.ToShortDateString & vbCrLf & vbCrLf
     ExportData = ExportData & "Date" & vbTab & "Chargable" & vbTab & "Non Chargable" & vbTab & "Operational" & vbTab & "Pre Sales" & vbTab & "Day Total" & vbCrLf
-    Dim ncTotal As Integer = 0
-    Dim OCTotal As Integer = 0
-    Dim OcTotal2 As Integer = 0
-    Dim p2total As Integer = 0
-    Dim ptotal2 As Integer = 0
+    Dim dayPreSales As Integer = 0
+    Dim dayNonChargable As Integer = 0
+    Dim totalNonChargable As Integer = 0
+    Dim dayOperational As Integer = 0
+    Dim totalOperational As Integer = 0
     ChargableReportDate = thisDate
     Do While ChargableReportDate < DateAdd(DateInterval.Day, 1, dpEndDate.Value)
-      ind = 0
-      OCTotal = 0
-      p2total = 0
-      ncTotal = 0
+      dayChargable = 0
+      dayNonChargable = 0
+      dayOperational = 0
+      dayPreSales = 0
       DayTotal = 0
-      ' The per-day variables fill the columns in header order: ind is Chargable, OCTotal Non
-      ' Chargable, p2total Operational and ncTotal Pre Sales.
       For thisType = 0 To BriveNorData.ChargableType.Operational
         selectstr = "starttime >= '" & BriveNorData.toSQLDate(ChargableReportDate) & "' and endtime < '" & BriveNorData.toSQLDate(DateAdd(DateInterval.Day, 1, ChargableReportDate)) & "' and nonchargable=" & thisType
         dv.RowFilter = selectstr
@@ -688,17 +686,17 @@ Public Class frmReports
         Next
         Select Case thisType
           Case BriveNorData.ChargableType.Chargable
-            ind = nc
-            cncTotal = cncTotal + nc
+            dayChargable = nc
+            totalChargable = totalChargable + nc
           Case BriveNorData.ChargableType.NonChargable
-            OCTotal = nc
-            OcTotal2 = OcTotal2 + nc
+            dayNonChargable = nc
+            totalNonChargable = totalNonChargable + nc
           Case BriveNorData.ChargableType.Operational
-            p2total = nc
-            ptotal2 = ptotal2 + nc
+            dayOperational = nc
+            totalOperational = totalOperational + nc
           Case Else
-            ncTotal = nc
-            TotalUC = TotalUC + nc
+            dayPreSales = nc
+            totalPreSales = totalPreSales + nc
         End Select
 
         ' Every type is added to DayTotal and totalUtilized, so totalUtilized is all net time in
@@ -708,14 +706,14 @@ Public Class frmReports
         nc = 0
       Next
       ExportData = ExportData & FormatDateTime(ChargableReportDate, DateFormat.ShortDate) & vbTab
-      ExportData = ExportData & BriveNorData.FormatDuration(ind).FormatedDuration & vbTab
-      ExportData = ExportData & BriveNorData.FormatDuration(OCTotal).FormatedDuration & vbTab
-      ExportData = ExportData & BriveNorData.FormatDuration(p2total).FormatedDuration & vbTab
-      ExportData = ExportData & BriveNorData.FormatDuration(ncTotal).FormatedDuration & vbTab
+      ExportData = ExportData & BriveNorData.FormatDuration(dayChargable).FormatedDuration & vbTab
+      ExportData = ExportData & BriveNorData.FormatDuration(dayNonChargable).FormatedDuration & vbTab
+      ExportData = ExportData & BriveNorData.FormatDuration(dayOperational).FormatedDuration & vbTab
+      ExportData = ExportData & BriveNorData.FormatDuration(dayPreSales).FormatedDuration & vbTab
       ExportData = ExportData & BriveNorData.FormatDuration(DayTotal).FormatedDuration & vbCrLf
       ChargableReportDate = DateAdd(DateInterval.Day, 1, ChargableReportDate)
     Loop
-    ExportData = ExportData & "Totals" & vbTab & BriveNorData.FormatDuration(cncTotal).FormatedDuration & vbTab & BriveNorData.FormatDuration(OcTotal2).FormatedDuration & vbTab & BriveNorData.FormatDuration(ptotal2).FormatedDuration & vbTab & BriveNorData.FormatDuration(TotalUC).FormatedDuration & vbTab & BriveNorData.FormatDuration(totalUtilized).FormatedDuration & vbCrLf
+    ExportData = ExportData & "Totals" & vbTab & BriveNorData.FormatDuration(totalChargable).FormatedDuration & vbTab & BriveNorData.FormatDuration(totalNonChargable).FormatedDuration & vbTab & BriveNorData.FormatDuration(totalOperational).FormatedDuration & vbTab & BriveNorData.FormatDuration(totalPreSales).FormatedDuration & vbTab & BriveNorData.FormatDuration(totalUtilized).FormatedDuration & vbCrLf
     ExportData = ExportData & vbCrLf & vbCrLf & BriveNorData.FormatDuration(totalUtilized).FormatedDuration & " hours total for this " & DateDiff(DateInterval.Day, dpStartDate.Value, dpEndDate.Value) + 1 & " day period"
     ExportData = ExportData & vbCrLf & vbCrLf & "BriveNor © 2003-2005 LormeVan Limited, all rights reserved"
     WriteTextFile("DayHoursTypeExport", ExportData)
@@ -726,12 +724,12 @@ Public Class frmReports
   ''' </summary>
   Private Sub GetDayHoursTypeHTML()
     Dim nc As Integer = 0
-    Dim cncTotal As Integer = 0
+    Dim totalChargable As Integer = 0
     Dim ChargableReportDate As DateTime
-    Dim ind As Integer = 1
+    Dim dayChargable As Integer = 1
     Dim DayTotal As Integer = 0
     Dim totalUtilized As Integer = 0
-    Dim TotalUC As Integer = 0
+    Dim totalPreSales As Integer = 0
     Dim dr As System.Data.DataRowView
     Dim dv As DataView = BriveNorData.DataManager.dsJobData.Tables("Jobs").DefaultView
     Dim selectstr As String = "starttime >= '" & BriveNorData.toSQLDate(CDate(dpStartDate.Value.ToShortDateString)) & "' and endtime < '" & BriveNorData.toSQLDate(DateAdd(DateInterval.Day, 1, dpEndDate.Value)) & "'"
@@ -746,17 +744,17 @@ Public Class frmReports
     Dim thisType As Integer
     ExportData = InitHTMLReport() & "<table border=""0"" width=""800""><tr><td width=100%>Hours worked per day by type</td></tr><tr><td width=50>Period</td><td> " & dpStartDate.Value.ToShortDateString & " to " & dpEndDate.Value.ToShortDateString & "</td></tr></table>" & vbCrLf
     ExportData = ExportData & "<table border=""0"" width=""800""><tr><th>Date</th><th>Chargable</th><th>Non Chargable</th><th>Operational</th><th>Pre Sales</th><th>Day Total</th></tr>" & vbCrLf
-    Dim ncTotal As Integer = 0
-    Dim OCTotal As Integer = 0
-    Dim OcTotal2 As Integer = 0
-    Dim p2total As Integer = 0
-    Dim ptotal2 As Integer = 0
+    Dim dayPreSales As Integer = 0
+    Dim dayNonChargable As Integer = 0
+    Dim totalNonChargable As Integer = 0
+    Dim dayOperational As Integer = 0
+    Dim totalOperational As Integer = 0
     ChargableReportDate = thisDate
     Do While ChargableReportDate < DateAdd(DateInterval.Day, 1, dpEndDate.Value)
-      ind = 0
-      OCTotal = 0
-      p2total = 0
-      ncTotal = 0
+      dayChargable = 0
+      dayNonChargable = 0
+      dayOperational = 0
+      dayPreSales = 0
       DayTotal = 0
       For thisType = 0 To BriveNorData.ChargableType.Operational
         selectstr = "starttime >= '" & BriveNorData.toSQLDate(ChargableReportDate) & "' and endtime < '" & BriveNorData.toSQLDate(DateAdd(DateInterval.Day, 1, ChargableReportDate)) & "' and nonchargable=" & thisType
@@ -766,17 +764,17 @@ Public Class frmReports
         Next
         Select Case thisType
           Case BriveNorData.ChargableType.Chargable
-            ind = nc
-            cncTotal = cncTotal + nc
+            dayChargable = nc
+            totalChargable = totalChargable + nc
           Case BriveNorData.ChargableType.NonChargable
-            OCTotal = nc
-            OcTotal2 = OcTotal2 + nc
+            dayNonChargable = nc
+            totalNonChargable = totalNonChargable + nc
           Case BriveNorData.ChargableType.Operational
-            p2total = nc
-            ptotal2 = ptotal2 + nc
+            dayOperational = nc
+            totalOperational = totalOperational + nc
           Case Else
-            ncTotal = nc
-            TotalUC = TotalUC + nc
+            dayPreSales = nc
+            totalPreSales = totalPreSales + nc
         End Select
 
         DayTotal = DayTotal + nc
@@ -784,14 +782,14 @@ Public Class frmReports
         nc = 0
       Next
       ExportData = ExportData & "<tr><td>" & FormatDateTime(ChargableReportDate, DateFormat.ShortDate) & "</td><td>"
-      ExportData = ExportData & BriveNorData.FormatDuration(ind).FormatedDuration & "</td><td>"
-      ExportData = ExportData & BriveNorData.FormatDuration(OCTotal).FormatedDuration & "</td><td>"
-      ExportData = ExportData & BriveNorData.FormatDuration(p2total).FormatedDuration & "</td><td>"
-      ExportData = ExportData & BriveNorData.FormatDuration(ncTotal).FormatedDuration & "</td><td>"
+      ExportData = ExportData & BriveNorData.FormatDuration(dayChargable).FormatedDuration & "</td><td>"
+      ExportData = ExportData & BriveNorData.FormatDuration(dayNonChargable).FormatedDuration & "</td><td>"
+      ExportData = ExportData & BriveNorData.FormatDuration(dayOperational).FormatedDuration & "</td><td>"
+      ExportData = ExportData & BriveNorData.FormatDuration(dayPreSales).FormatedDuration & "</td><td>"
       ExportData = ExportData & BriveNorData.FormatDuration(DayTotal).FormatedDuration & "</td></tr>" & vbCrLf
       ChargableReportDate = DateAdd(DateInterval.Day, 1, ChargableReportDate)
     Loop
-    ExportData = ExportData & "<tr><th>Totals</th><td>" & BriveNorData.FormatDuration(cncTotal).FormatedDuration & "</td><td>" & BriveNorData.FormatDuration(OcTotal2).FormatedDuration & "</td><td>" & BriveNorData.FormatDuration(ptotal2).FormatedDuration & "</td><td>" & BriveNorData.FormatDuration(TotalUC).FormatedDuration & "</td><td>" & BriveNorData.FormatDuration(totalUtilized).FormatedDuration & "</td></tr></table>" & vbCrLf
+    ExportData = ExportData & "<tr><th>Totals</th><td>" & BriveNorData.FormatDuration(totalChargable).FormatedDuration & "</td><td>" & BriveNorData.FormatDuration(totalNonChargable).FormatedDuration & "</td><td>" & BriveNorData.FormatDuration(totalOperational).FormatedDuration & "</td><td>" & BriveNorData.FormatDuration(totalPreSales).FormatedDuration & "</td><td>" & BriveNorData.FormatDuration(totalUtilized).FormatedDuration & "</td></tr></table>" & vbCrLf
     ExportData = ExportData & "<table border=""0"" width=""800""><tr><td valign=""center"" style=""color:silver;text-align:center"">" & "BriveNor © 2003-2005 LormeVan Limited, all rights reserved" & "</td></tr></table>"
     ExportData = ExportData & FinalizeHTMLReport()
     WriteHTMLFile("DayHoursTypeExport", ExportData)
