@@ -109,7 +109,7 @@ Public Class frmProjectProperties
             newRow(2) = Tasks(i).Item("taskid")
             ' Type 0 marks a task and -1 a job. CreateChildListView maps 0 to image 0 and anything
             ' else to image 1.
-            newRow(3) = 0
+            newRow(3) = BriveNorData.ObjectType.Task
             childList.Rows.Add(newRow)
 
             ' find the child jobs
@@ -150,7 +150,7 @@ Public Class frmProjectProperties
             newRow(0) = subJobs(i).Item("description")
             newRow(1) = subJobs(i).Item("starttime")
             newRow(2) = subJobs(i).Item("JobID")
-            newRow(3) = -1
+            newRow(3) = BriveNorData.ObjectType.Job
             childList.Rows.Add(newRow)
 
             ' TotalDuration is not reset after the task loop, so the first and last dates span
@@ -210,7 +210,7 @@ Public Class frmProjectProperties
                 newItem.SubItems.Add(FormatDateTime(BriveNorData.fromSQLDate(strDate), DateFormat.ShortDate))
             End If
             strDate = dRowV.Row(2)
-            If dRowV.Row(3) = 0 Then
+            If dRowV.Row(3) = BriveNorData.ObjectType.Task Then
                 newItem.ImageIndex = 0
             Else
                 newItem.ImageIndex = 1

@@ -603,15 +603,13 @@ Public Class frmReports
         For Each dr In dv
           nc = nc + (dr.Item("duration") - dr.Item("rest"))
         Next
-        ' The literal cases here and the ChargableType names used in the exports must refer to the
-        ' same values, or the chart and the exports disagree. Every value not listed goes to the
-        ' Pre Sales series.
+        ' Every value not listed goes to the Pre Sales series.
         Select Case thisType
-          Case 0
+          Case BriveNorData.ChargableType.Chargable
             sChargable.AddXY(nc / 60, DatePart(DateInterval.Day, ChargableReportDate))
-          Case 1
+          Case BriveNorData.ChargableType.NonChargable
             sNonChargable.AddXY(nc / 60, DatePart(DateInterval.Day, ChargableReportDate))
-          Case 3
+          Case BriveNorData.ChargableType.Operational
             sOperational.AddXY(nc / 60, DatePart(DateInterval.Day, ChargableReportDate))
           Case Else
             sPreSales.AddXY(nc / 60, DatePart(DateInterval.Day, ChargableReportDate))

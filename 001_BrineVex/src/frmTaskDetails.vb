@@ -125,7 +125,7 @@ Public Class frmTaskDetails
             Duration += drSubItems(i)!duration - drSubItems(i)!rest
 
             ' Every row built here is a job, so Type is always -1.
-            strValues(3) = -1
+            strValues(3) = BriveNorData.ObjectType.Job
             dt.Rows.Add(strValues)
         Next
         'Populate information
