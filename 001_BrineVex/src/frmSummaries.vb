@@ -161,19 +161,19 @@ Public Class frmSummaries
                                     ' guard stops the task lookup repeating once the name is
                                     ' found.
                                     If tmptaskname = "" Then
-                                        dr = DataManager.dsProjects.Tables("tasks").Select("taskid='" & CStr(ajobid.ParentID.ToString) & "'")
+                                        dr = DataManager.dsProjects.Tables("tasks").Select("taskid='" & ajobid.ParentID.ToString & "'")
                                         If dr.Length = 1 Then
                                             strTemp = dr(0).Item("TaskID")
                                             TaskID = New Guid(strTemp)
                                             tmptaskname = dr(0).Item("taskname")
                                             strTemp = dr(0).Item("Projectid") '--This is in the Task
                                             ProjectID = New Guid(strTemp)
-                                            drt1 = DataManager.dsProjects.Tables("Projects").Select("projectID='" & CStr(ProjectID.ToString) & "'")
+                                            drt1 = DataManager.dsProjects.Tables("Projects").Select("projectID='" & ProjectID.ToString & "'")
                                             If drt1.Length = 1 Then
                                                 tmpprojname = drt1(0).Item("ProjectName")
                                                 strTemp = drt1(0).Item("ClientID") '--This is in the project
                                                 ClientID = New Guid(strTemp)
-                                                drt1 = DataManager.dsProjects.Tables("Clients").Select("ClientID='" & CStr(ClientID.ToString) & "'")
+                                                drt1 = DataManager.dsProjects.Tables("Clients").Select("ClientID='" & ClientID.ToString & "'")
                                                 If drt1.Length = 1 Then
                                                     tmpclientname = drt1(0).Item("ClientName")
                                                 End If
@@ -182,20 +182,20 @@ Public Class frmSummaries
                                     End If
                                 End If
                                 If ajobid.ParentType = ObjectType.Project Then
-                                    drt1 = DataManager.dsProjects.Tables("Projects").Select("projectid='" & CStr(ajobid.ParentID.ToString) & "'")
+                                    drt1 = DataManager.dsProjects.Tables("Projects").Select("projectid='" & ajobid.ParentID.ToString & "'")
                                     ProjectID = ajobid.ParentID
                                     If drt1.Length = 1 Then
                                         tmpprojname = drt1(0).Item("ProjectName")
                                         strTemp = drt1(0).Item("ClientID") '--This is in the project
                                         ClientID = New Guid(strTemp)
-                                        drt1 = DataManager.dsProjects.Tables("Clients").Select("ClientID='" & CStr(ClientID.ToString) & "'")
+                                        drt1 = DataManager.dsProjects.Tables("Clients").Select("ClientID='" & ClientID.ToString & "'")
                                         If drt1.Length = 1 Then
                                             tmpclientname = drt1(0).Item("ClientName")
                                         End If
                                     End If
                                 End If
                                 If ajobid.ParentType = ObjectType.Client Then
-                                    drt1 = DataManager.dsProjects.Tables("Clients").Select("ClientID='" & CStr(ajobid.ParentID.ToString) & "'")
+                                    drt1 = DataManager.dsProjects.Tables("Clients").Select("ClientID='" & ajobid.ParentID.ToString & "'")
                                     ClientID = ajobid.ParentID
                                     If drt1.Length = 1 Then
                                         tmpclientname = drt1(0).Item("ClientName")
