@@ -42,7 +42,7 @@ Public Class Inactive
 
 #Region " Form Load procedures "
 
-    Private Sub Unarchive_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub Inactive_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         LoadArchivedList()
         Dim myFont As New Font("Tahoma", 8, FontStyle.Regular)
         Label2.Font = myFont

@@ -232,12 +232,12 @@ Public Class frmJobDetails
         Me.CalculateDuration()
  End Sub
 
- Private Sub tbStartTime_ValueChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles tbStartTime.TimeChanged
+ Private Sub tbStartTime_TimeChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles tbStartTime.TimeChanged
         Me.chkHasChanged = True
         Me.CalculateDuration()
  End Sub
 
- Private Sub tbEndTime_ValueChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles tbEndTime.TimeChanged
+ Private Sub tbEndTime_TimeChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles tbEndTime.TimeChanged
         Me.chkHasChanged = True
         Me.CalculateDuration()
  End Sub

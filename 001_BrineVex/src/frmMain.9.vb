@@ -365,7 +365,7 @@ Partial Public Class frmMain
         frmReports.Report = "Project total"
         frmReports.DateFrom = DateAdd(Microsoft.VisualBasic.DateInterval.Day, -7, Date.Today)
         frmReports.DateTo = Date.Today()
-        frmReports.ProjectID = ProjectID
+        frmReports.Project = ProjectID
         ' Unlike ShowGraphs, the main form stays visible behind the project report.
         frmReports.Show()
     End Sub

@@ -64,7 +64,7 @@ Public Class frmReports
     ''' Report is "Project total", since that method reads ProjectDetail.ProjectID and BudgetHours
     ''' directly.
     ''' </summary>
-    Public WriteOnly Property ProjectID() As BriveNorData.ProjectDetails
+    Public WriteOnly Property Project() As BriveNorData.ProjectDetails
         Set(ByVal Value As BriveNorData.ProjectDetails)
             ProjectDetail = Value
         End Set
@@ -131,11 +131,11 @@ Public Class frmReports
   ''' Handles CloseUp rather than a value change, so the report is rebuilt once when the picker
   ''' closes instead of on every step.
   ''' </summary>
-  Private Sub dpStartDate_ValueChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles dpStartDate.CloseUp
+  Private Sub dpStartDate_CloseUp(ByVal sender As Object, ByVal e As System.EventArgs) Handles dpStartDate.CloseUp
     SelectReport()
   End Sub
 
-  Private Sub dpEndDate_ValueChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles dpEndDate.CloseUp
+  Private Sub dpEndDate_CloseUp(ByVal sender As Object, ByVal e As System.EventArgs) Handles dpEndDate.CloseUp
     SelectReport()
   End Sub
 
