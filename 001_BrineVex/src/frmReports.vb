@@ -1050,8 +1050,6 @@ Public Class frmReports
     Dim SelectFields() As Object = {"clientname", "projname", "taskname", "comment", "starttime", "duration-resttime", "starttime", "endtime", "resttime"}
         Dim mProject As Guid
 
-
-
     projectIDs = New Collection
     ' Uses the main form's data object for GetJobList.
     BClass = frmMain.BClass

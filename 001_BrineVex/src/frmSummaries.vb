@@ -83,7 +83,6 @@ Public Class frmSummaries
 
         Dim i As Integer
 
-
         Dim drTemp As DataRow
         Dim JobList As Collection = New Collection
         Dim JobDetail As JobDetails
