@@ -64,7 +64,7 @@ Public Class frmReports
     ''' Report is "Project total", since that method reads ProjectDetail.ProjectID and BudgetHours
     ''' directly.
     ''' </summary>
-    Public WriteOnly Property ProjectID() As BriveNorData.ProjectDetails
+    Public WriteOnly Property Project() As BriveNorData.ProjectDetails
         Set(ByVal Value As BriveNorData.ProjectDetails)
             ProjectDetail = Value
         End Set
@@ -131,11 +131,11 @@ Public Class frmReports
   ''' Handles CloseUp rather than a value change, so the report is rebuilt once when the picker
   ''' closes instead of on every step.
   ''' </summary>
-  Private Sub dpStartDate_ValueChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles dpStartDate.CloseUp
+  Private Sub dpStartDate_CloseUp(ByVal sender As Object, ByVal e As System.EventArgs) Handles dpStartDate.CloseUp
     SelectReport()
   End Sub
 
-  Private Sub dpEndDate_ValueChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles dpEndDate.CloseUp
+  Private Sub dpEndDate_CloseUp(ByVal sender As Object, ByVal e As System.EventArgs) Handles dpEndDate.CloseUp
     SelectReport()
   End Sub
 
@@ -439,11 +439,9 @@ Public Class frmReports
     ' date is included. This first filter only tests whether any job falls in the range.
     Dim selectstr As String = "starttime >= '" & BriveNorData.toSQLDate(CDate(dpStartDate.Value.ToShortDateString)) & "' and endtime < '" & BriveNorData.toSQLDate(DateAdd(DateInterval.Day, 1, dpEndDate.Value)) & "'"
     Dim ind As Integer = 0
-    Dim CurrentDate As DateTime
     Dim dr As System.Data.DataRowView
     Dim value As Integer
     Dim ChargableReportDate As DateTime
-    CurrentDate = dpEndDate.Value
     Dim s As New ChartControl.Series
     dv.RowFilter = selectstr
     ' If the filter cannot be applied, the method returns with no chart and no No Data label.
@@ -492,12 +490,10 @@ Public Class frmReports
     Dim selectstr As String = "starttime >= '" & BriveNorData.toSQLDate(CDate(dpStartDate.Value.ToShortDateString)) & "' and endtime < '" & BriveNorData.toSQLDate(DateAdd(DateInterval.Day, 1, dpEndDate.Value)) & "'"
     Dim dr As System.Data.DataRowView
     Dim value As Integer
-    Dim CurrentDate As DateTime
     Dim ind As Integer = 0
     Dim cumulateInd As Integer
     Dim ExportData As String
     Dim ChargableReportDate As DateTime
-    CurrentDate = dpEndDate.Value
     cumulateInd = 0
     dv.RowFilter = selectstr
     If dv.Count = 0 Then
@@ -539,12 +535,10 @@ Public Class frmReports
     Dim dv As DataView = BriveNorData.DataManager.dsJobData.Tables("Jobs").DefaultView
     Dim selectstr As String = "starttime >= '" & BriveNorData.toSQLDate(CDate(dpStartDate.Value.ToShortDateString)) & "' and endtime < '" & BriveNorData.toSQLDate(DateAdd(DateInterval.Day, 1, dpEndDate.Value)) & "'"
     Dim dr As System.Data.DataRowView
-    Dim CurrentDate As DateTime
     Dim ind As Integer = 0
     Dim cumulateInd As Integer
     Dim ExportData As String
     Dim ChargableReportDate As DateTime
-    CurrentDate = dpEndDate.Value
     cumulateInd = 0
     dv.RowFilter = selectstr
     If dv.Count = 0 Then
@@ -582,10 +576,8 @@ Public Class frmReports
     Cursor.Current = Cursors.WaitCursor
     Dim nc As Integer = 0
     Dim ChargableReportDate As DateTime
-    Dim ind As Integer = 1
-    Dim EndDate As DateTime = dpEndDate.Value
     Dim sNonChargable As New ChartControl.Series
-    Dim sNC As New ChartControl.Series
+    Dim sChargable As New ChartControl.Series
     Dim sOperational As New ChartControl.Series
     Dim sPreSales As New ChartControl.Series
     Dim dr As System.Data.DataRowView
@@ -611,15 +603,13 @@ Public Class frmReports
         For Each dr In dv
           nc = nc + (dr.Item("duration") - dr.Item("rest"))
         Next
-        ' The literal cases here and the ChargableType names used in the exports must refer to the
-        ' same values, or the chart and the exports disagree. Every value not listed goes to the
-        ' Pre Sales series.
+        ' Every value not listed goes to the Pre Sales series.
         Select Case thisType
-          Case 0
-            sNC.AddXY(nc / 60, DatePart(DateInterval.Day, ChargableReportDate))
-          Case 1
+          Case BriveNorData.ChargableType.Chargable
+            sChargable.AddXY(nc / 60, DatePart(DateInterval.Day, ChargableReportDate))
+          Case BriveNorData.ChargableType.NonChargable
             sNonChargable.AddXY(nc / 60, DatePart(DateInterval.Day, ChargableReportDate))
-          Case 3
+          Case BriveNorData.ChargableType.Operational
             sOperational.AddXY(nc / 60, DatePart(DateInterval.Day, ChargableReportDate))
           Case Else
             sPreSales.AddXY(nc / 60, DatePart(DateInterval.Day, ChargableReportDate))
@@ -632,15 +622,15 @@ Public Class frmReports
             ChargableReportDate = DateAdd(DateInterval.Day, 1, ChargableReportDate)
         Loop
     PlaceLineChart("Hours worked per day by type", 1)
-    sNC.SeriesColor = Color.Red
-    sNC.SeriesLabel = "Chargable"
+    sChargable.SeriesColor = Color.Red
+    sChargable.SeriesLabel = "Chargable"
     sOperational.SeriesColor = Color.Yellow
     sOperational.SeriesLabel = "Operational"
     sNonChargable.SeriesColor = Color.Blue
     sNonChargable.SeriesLabel = "Non Chargable"
     sPreSales.SeriesColor = Color.Green
     sPreSales.SeriesLabel = "Pre Sales"
-    lchart.AddSeries(sNC)
+    lchart.AddSeries(sChargable)
     lchart.AddSeries(sOperational)
     lchart.AddSeries(sNonChargable)
     lchart.AddSeries(sPreSales)
@@ -654,15 +644,12 @@ Public Class frmReports
   ''' </summary>
   Private Sub GetDayHoursTypeExport()
     Dim nc As Integer = 0
-    Dim cncTotal As Integer = 0
+    Dim totalChargable As Integer = 0
     Dim ChargableReportDate As DateTime
-    Dim ind As Integer = 1
+    Dim dayChargable As Integer = 1
     Dim DayTotal As Integer = 0
     Dim totalUtilized As Integer = 0
-    Dim TotalUC As Integer = 0
-    Dim totalPresales As Integer = 0
-    Dim PresalesUtilized As Integer = 0
-    Dim EndDate As DateTime = dpEndDate.Value
+    Dim totalPreSales As Integer = 0
     Dim dr As System.Data.DataRowView
     Dim dv As DataView = BriveNorData.DataManager.dsJobData.Tables("Jobs").DefaultView
     Dim selectstr As String = "starttime >= '" & BriveNorData.toSQLDate(CDate(dpStartDate.Value.ToShortDateString)) & "' and endtime < '" & BriveNorData.toSQLDate(DateAdd(DateInterval.Day, 1, dpEndDate.Value)) & "'"
@@ -677,20 +664,18 @@ Public Class frmReports
     Dim thisType As Integer
     ExportData = "Export of data from BriveNor" & vbCrLf & "This report is the number of hours worked per day by their type between " & dpStartDate.Value.ToShortDateString & " and " & dpEndDate.Value.ToShortDateString & vbCrLf & vbCrLf
     ExportData = ExportData & "Date" & vbTab & "Chargable" & vbTab & "Non Chargable" & vbTab & "Operational" & vbTab & "Pre Sales" & vbTab & "Day Total" & vbCrLf
-    Dim ncTotal As Integer = 0
-    Dim OCTotal As Integer = 0
-    Dim OcTotal2 As Integer = 0
-    Dim p2total As Integer = 0
-    Dim ptotal2 As Integer = 0
+    Dim dayPreSales As Integer = 0
+    Dim dayNonChargable As Integer = 0
+    Dim totalNonChargable As Integer = 0
+    Dim dayOperational As Integer = 0
+    Dim totalOperational As Integer = 0
     ChargableReportDate = thisDate
     Do While ChargableReportDate < DateAdd(DateInterval.Day, 1, dpEndDate.Value)
-      ind = 0
-      OCTotal = 0
-      p2total = 0
-      ncTotal = 0
+      dayChargable = 0
+      dayNonChargable = 0
+      dayOperational = 0
+      dayPreSales = 0
       DayTotal = 0
-      ' The per-day variables fill the columns in header order: ind is Chargable, OCTotal Non
-      ' Chargable, p2total Operational and ncTotal Pre Sales.
       For thisType = 0 To BriveNorData.ChargableType.Operational
         selectstr = "starttime >= '" & BriveNorData.toSQLDate(ChargableReportDate) & "' and endtime < '" & BriveNorData.toSQLDate(DateAdd(DateInterval.Day, 1, ChargableReportDate)) & "' and nonchargable=" & thisType
         dv.RowFilter = selectstr
@@ -699,17 +684,17 @@ Public Class frmReports
         Next
         Select Case thisType
           Case BriveNorData.ChargableType.Chargable
-            ind = nc
-            cncTotal = cncTotal + nc
+            dayChargable = nc
+            totalChargable = totalChargable + nc
           Case BriveNorData.ChargableType.NonChargable
-            OCTotal = nc
-            OcTotal2 = OcTotal2 + nc
+            dayNonChargable = nc
+            totalNonChargable = totalNonChargable + nc
           Case BriveNorData.ChargableType.Operational
-            p2total = nc
-            ptotal2 = ptotal2 + nc
+            dayOperational = nc
+            totalOperational = totalOperational + nc
           Case Else
-            ncTotal = nc
-            TotalUC = TotalUC + nc
+            dayPreSales = nc
+            totalPreSales = totalPreSales + nc
         End Select
 
         ' Every type is added to DayTotal and totalUtilized, so totalUtilized is all net time in
@@ -719,14 +704,14 @@ Public Class frmReports
         nc = 0
       Next
       ExportData = ExportData & FormatDateTime(ChargableReportDate, DateFormat.ShortDate) & vbTab
-      ExportData = ExportData & BriveNorData.FormatDuration(ind).FormatedDuration & vbTab
-      ExportData = ExportData & BriveNorData.FormatDuration(OCTotal).FormatedDuration & vbTab
-      ExportData = ExportData & BriveNorData.FormatDuration(p2total).FormatedDuration & vbTab
-      ExportData = ExportData & BriveNorData.FormatDuration(ncTotal).FormatedDuration & vbTab
+      ExportData = ExportData & BriveNorData.FormatDuration(dayChargable).FormatedDuration & vbTab
+      ExportData = ExportData & BriveNorData.FormatDuration(dayNonChargable).FormatedDuration & vbTab
+      ExportData = ExportData & BriveNorData.FormatDuration(dayOperational).FormatedDuration & vbTab
+      ExportData = ExportData & BriveNorData.FormatDuration(dayPreSales).FormatedDuration & vbTab
       ExportData = ExportData & BriveNorData.FormatDuration(DayTotal).FormatedDuration & vbCrLf
       ChargableReportDate = DateAdd(DateInterval.Day, 1, ChargableReportDate)
     Loop
-    ExportData = ExportData & "Totals" & vbTab & BriveNorData.FormatDuration(cncTotal).FormatedDuration & vbTab & BriveNorData.FormatDuration(OcTotal2).FormatedDuration & vbTab & BriveNorData.FormatDuration(ptotal2).FormatedDuration & vbTab & BriveNorData.FormatDuration(TotalUC).FormatedDuration & vbTab & BriveNorData.FormatDuration(totalUtilized).FormatedDuration & vbCrLf
+    ExportData = ExportData & "Totals" & vbTab & BriveNorData.FormatDuration(totalChargable).FormatedDuration & vbTab & BriveNorData.FormatDuration(totalNonChargable).FormatedDuration & vbTab & BriveNorData.FormatDuration(totalOperational).FormatedDuration & vbTab & BriveNorData.FormatDuration(totalPreSales).FormatedDuration & vbTab & BriveNorData.FormatDuration(totalUtilized).FormatedDuration & vbCrLf
     ExportData = ExportData & vbCrLf & vbCrLf & BriveNorData.FormatDuration(totalUtilized).FormatedDuration & " hours total for this " & DateDiff(DateInterval.Day, dpStartDate.Value, dpEndDate.Value) + 1 & " day period"
     ExportData = ExportData & vbCrLf & vbCrLf & "BriveNor © 2003-2005 LormeVan Limited, all rights reserved"
     WriteTextFile("DayHoursTypeExport", ExportData)
@@ -737,15 +722,12 @@ Public Class frmReports
   ''' </summary>
   Private Sub GetDayHoursTypeHTML()
     Dim nc As Integer = 0
-    Dim cncTotal As Integer = 0
+    Dim totalChargable As Integer = 0
     Dim ChargableReportDate As DateTime
-    Dim ind As Integer = 1
+    Dim dayChargable As Integer = 1
     Dim DayTotal As Integer = 0
     Dim totalUtilized As Integer = 0
-    Dim TotalUC As Integer = 0
-    Dim totalPresales As Integer = 0
-    Dim PresalesUtilized As Integer = 0
-    Dim EndDate As DateTime = dpEndDate.Value
+    Dim totalPreSales As Integer = 0
     Dim dr As System.Data.DataRowView
     Dim dv As DataView = BriveNorData.DataManager.dsJobData.Tables("Jobs").DefaultView
     Dim selectstr As String = "starttime >= '" & BriveNorData.toSQLDate(CDate(dpStartDate.Value.ToShortDateString)) & "' and endtime < '" & BriveNorData.toSQLDate(DateAdd(DateInterval.Day, 1, dpEndDate.Value)) & "'"
@@ -760,17 +742,17 @@ Public Class frmReports
     Dim thisType As Integer
     ExportData = InitHTMLReport() & "<table border=""0"" width=""800""><tr><td width=100%>Hours worked per day by type</td></tr><tr><td width=50>Period</td><td> " & dpStartDate.Value.ToShortDateString & " to " & dpEndDate.Value.ToShortDateString & "</td></tr></table>" & vbCrLf
     ExportData = ExportData & "<table border=""0"" width=""800""><tr><th>Date</th><th>Chargable</th><th>Non Chargable</th><th>Operational</th><th>Pre Sales</th><th>Day Total</th></tr>" & vbCrLf
-    Dim ncTotal As Integer = 0
-    Dim OCTotal As Integer = 0
-    Dim OcTotal2 As Integer = 0
-    Dim p2total As Integer = 0
-    Dim ptotal2 As Integer = 0
+    Dim dayPreSales As Integer = 0
+    Dim dayNonChargable As Integer = 0
+    Dim totalNonChargable As Integer = 0
+    Dim dayOperational As Integer = 0
+    Dim totalOperational As Integer = 0
     ChargableReportDate = thisDate
     Do While ChargableReportDate < DateAdd(DateInterval.Day, 1, dpEndDate.Value)
-      ind = 0
-      OCTotal = 0
-      p2total = 0
-      ncTotal = 0
+      dayChargable = 0
+      dayNonChargable = 0
+      dayOperational = 0
+      dayPreSales = 0
       DayTotal = 0
       For thisType = 0 To BriveNorData.ChargableType.Operational
         selectstr = "starttime >= '" & BriveNorData.toSQLDate(ChargableReportDate) & "' and endtime < '" & BriveNorData.toSQLDate(DateAdd(DateInterval.Day, 1, ChargableReportDate)) & "' and nonchargable=" & thisType
@@ -780,17 +762,17 @@ Public Class frmReports
         Next
         Select Case thisType
           Case BriveNorData.ChargableType.Chargable
-            ind = nc
-            cncTotal = cncTotal + nc
+            dayChargable = nc
+            totalChargable = totalChargable + nc
           Case BriveNorData.ChargableType.NonChargable
-            OCTotal = nc
-            OcTotal2 = OcTotal2 + nc
+            dayNonChargable = nc
+            totalNonChargable = totalNonChargable + nc
           Case BriveNorData.ChargableType.Operational
-            p2total = nc
-            ptotal2 = ptotal2 + nc
+            dayOperational = nc
+            totalOperational = totalOperational + nc
           Case Else
-            ncTotal = nc
-            TotalUC = TotalUC + nc
+            dayPreSales = nc
+            totalPreSales = totalPreSales + nc
         End Select
 
         DayTotal = DayTotal + nc
@@ -798,14 +780,14 @@ Public Class frmReports
         nc = 0
       Next
       ExportData = ExportData & "<tr><td>" & FormatDateTime(ChargableReportDate, DateFormat.ShortDate) & "</td><td>"
-      ExportData = ExportData & BriveNorData.FormatDuration(ind).FormatedDuration & "</td><td>"
-      ExportData = ExportData & BriveNorData.FormatDuration(OCTotal).FormatedDuration & "</td><td>"
-      ExportData = ExportData & BriveNorData.FormatDuration(p2total).FormatedDuration & "</td><td>"
-      ExportData = ExportData & BriveNorData.FormatDuration(ncTotal).FormatedDuration & "</td><td>"
+      ExportData = ExportData & BriveNorData.FormatDuration(dayChargable).FormatedDuration & "</td><td>"
+      ExportData = ExportData & BriveNorData.FormatDuration(dayNonChargable).FormatedDuration & "</td><td>"
+      ExportData = ExportData & BriveNorData.FormatDuration(dayOperational).FormatedDuration & "</td><td>"
+      ExportData = ExportData & BriveNorData.FormatDuration(dayPreSales).FormatedDuration & "</td><td>"
       ExportData = ExportData & BriveNorData.FormatDuration(DayTotal).FormatedDuration & "</td></tr>" & vbCrLf
       ChargableReportDate = DateAdd(DateInterval.Day, 1, ChargableReportDate)
     Loop
-    ExportData = ExportData & "<tr><th>Totals</th><td>" & BriveNorData.FormatDuration(cncTotal).FormatedDuration & "</td><td>" & BriveNorData.FormatDuration(OcTotal2).FormatedDuration & "</td><td>" & BriveNorData.FormatDuration(ptotal2).FormatedDuration & "</td><td>" & BriveNorData.FormatDuration(TotalUC).FormatedDuration & "</td><td>" & BriveNorData.FormatDuration(totalUtilized).FormatedDuration & "</td></tr></table>" & vbCrLf
+    ExportData = ExportData & "<tr><th>Totals</th><td>" & BriveNorData.FormatDuration(totalChargable).FormatedDuration & "</td><td>" & BriveNorData.FormatDuration(totalNonChargable).FormatedDuration & "</td><td>" & BriveNorData.FormatDuration(totalOperational).FormatedDuration & "</td><td>" & BriveNorData.FormatDuration(totalPreSales).FormatedDuration & "</td><td>" & BriveNorData.FormatDuration(totalUtilized).FormatedDuration & "</td></tr></table>" & vbCrLf
     ExportData = ExportData & "<table border=""0"" width=""800""><tr><td valign=""center"" style=""color:silver;text-align:center"">" & "BriveNor © 2003-2005 LormeVan Limited, all rights reserved" & "</td></tr></table>"
     ExportData = ExportData & FinalizeHTMLReport()
     WriteHTMLFile("DayHoursTypeExport", ExportData)
@@ -824,8 +806,6 @@ Public Class frmReports
     Dim ChargableReportDate As DateTime
     Dim pcount As Integer = 0
     Dim PresalesUtilized As Integer = 0
-    Dim ChargableReportHours As Integer = 1
-    Dim EndDate As DateTime = dpEndDate.Value
     Dim s As New ChartControl.Series
     dv.Sort = "starttime"
     dv.RowFilter = selectstr
@@ -876,7 +856,6 @@ Public Class frmReports
     Dim TotalUtilized As Integer = 0
     Dim ChargableReportDate As DateTime
     Dim ChargableReportHours As Integer = 0
-    Dim EndDate As DateTime = dpEndDate.Value
     dv.Sort = "starttime"
     dv.RowFilter = selectstr
     If dv.Count = 0 Then
@@ -940,7 +919,6 @@ Public Class frmReports
     Dim TotalUtilized As Integer = 0
     Dim ChargableReportDate As DateTime
     Dim ChargableReportHours As Integer = 0
-    Dim EndDate As DateTime = dpEndDate.Value
     dv.Sort = "starttime"
     dv.RowFilter = selectstr
     If dv.Count = 0 Then
@@ -1053,7 +1031,6 @@ Public Class frmReports
   Private Sub TimeSheetReport()
 
         Cursor.Current = Cursors.WaitCursor
-    Dim DateFrame As Date
     Dim parents() As DataRow
     Dim JobDets As BriveNorData.JobDetails
     Dim clientdr As DataRow
@@ -1065,24 +1042,14 @@ Public Class frmReports
     Dim dr As DataTable
     Dim startfield As String
     Dim Rowsreturned As Integer
-    Dim TotalDuration As Integer = 0
     Dim tf As BriveNorData.TimeFormat
     Dim DisplayText As String
     Dim TaskName As String
         Dim Task As Guid
     Dim DefaultText() As Object = {"Client", "Project", "Task", "Job Description", "Date", "Duration", "Start", "End", "Pause"}
     Dim SelectFields() As Object = {"clientname", "projname", "taskname", "comment", "starttime", "duration-resttime", "starttime", "endtime", "resttime"}
-    Dim TextLabels As String = ""
         Dim mProject As Guid
 
-    For Rowsreturned = 0 To UBound(SelectFields)
-      TextLabels = TextLabels & SelectFields(Rowsreturned) & ","
-    Next
-    'chop off the last comma
-        TextLabels = Mid(TextLabels, 1, Len(TextLabels) - 1)
-
-
-        DateFrame = FormatDateTime(DateAdd(DateInterval.Day, 1, dpEndDate.Value), DateFormat.ShortDate)
     projectIDs = New Collection
     ' Uses the main form's data object for GetJobList.
     BClass = frmMain.BClass
@@ -1218,7 +1185,6 @@ Public Class frmReports
                         ' Net minutes are stored unformatted so the exports and graphs can add
                         ' them. Pause is stored already formatted.
                         Case "duration-resttime"
-                            TotalDuration = TotalDuration + JobDets.Duration - JobDets.Rest
                             DisplayText = JobDets.Duration - JobDets.Rest
                         Case "endtime"
                             DisplayText = FormatDateTime(JobDets.EndTime, DateFormat.ShortTime)
@@ -1238,7 +1204,6 @@ Public Class frmReports
             Else
                 BuildTimeSheetGraph(dr.DefaultView)
             End If
-            If TotalDuration > 0 Then tf = BriveNorData.FormatDuration(TotalDuration)
             Cursor.Current = Cursors.Default
         End Sub
 
@@ -1250,17 +1215,15 @@ Public Class frmReports
     Private Sub BuildClientPercentGraph(ByVal dv As DataView)
 
         Cursor.Current = Cursors.WaitCursor
-        Dim charToCalc, TotCharToCalc As Integer
+        Dim TotCharToCalc As Integer
         Dim searchstr As String
         Dim pieColours() As Object = {Color.Blue, Color.Red, Color.Green, Color.Purple, Color.Orange, Color.Teal, Color.Gray, Color.Tan}
-        Dim ind As Integer
         Dim Clients As New Collection
         Dim ClientName As String
         Dim hours As Integer
         Dim dr As System.Data.DataRowView
         Dim tf As BriveNorData.TimeFormat
         Dim PieColour As Integer
-        Dim CurrentDate As DateTime
         Dim s As PieControl.Series
         KillChart()
         pcPie = New PieControl.Pie
@@ -1286,8 +1249,6 @@ Public Class frmReports
             ' Colours cycle through the eight entries of pieColours, so a ninth client reuses
             ' blue.
             If PieColour >= 8 Then PieColour = 0
-            CurrentDate = dpStartDate.Value
-            CurrentDate = CDate(CurrentDate.ToShortDateString)
             dv.Sort = "date"
             s.SeriesColor = pieColours(PieColour)
             hours = 0
@@ -1399,8 +1360,7 @@ Public Class frmReports
         Dim col As String
     Dim line As String
     Dim TotalDuration As Integer = 0
-        Dim rowind, colind As Integer
-        Dim ExportDate As DateTime
+        Dim colind As Integer
     If lv.Count = 0 Then
       MsgBox("There is no data to export", MsgBoxStyle.Information, "Nothing to export")
       Exit Sub
@@ -1411,7 +1371,6 @@ Public Class frmReports
     Next
     ExportItems = ExportItems & vbCrLf
     lv.Sort = "date,start"
-    ExportDate = CDate(dpStartDate.Value.ToShortDateString)
     For Each dr In lv
       line = ""
       For colind = 0 To DefaultText.Length - 1
@@ -1448,8 +1407,7 @@ Public Class frmReports
         Dim col As String
         Dim line As String
         Dim TotalDuration As Integer = 0
-        Dim rowind, colind As Integer
-        Dim ExportDate As DateTime
+        Dim colind As Integer
         If lv.Count = 0 Then
             MsgBox("There is no data to export", MsgBoxStyle.Information, "Nothing to export")
             Exit Sub
@@ -1461,7 +1419,6 @@ Public Class frmReports
         Next
         ExportItems = ExportItems & "</tr>" & vbCrLf
         lv.Sort = "date,start"
-        ExportDate = CDate(dpStartDate.Value.ToShortDateString)
         For Each dr In lv
             line = "<tr>"
             For colind = 0 To DefaultText.Length - 1
@@ -1493,7 +1450,6 @@ Public Class frmReports
   Private Sub HoursByClientExport()
     Cursor.Current = Cursors.WaitCursor
     Dim TotalDuration As Integer
-    Dim DefaultText() As Object = {"Client", "Project", "Task", "Job Description", "Date", "Duration", "Start", "End", "Pause"}
         Dim dr As System.Data.DataRowView
         Dim lv As DataView = ds.Tables("ReportView").DefaultView
     lv.RowFilter = ""
@@ -1504,7 +1460,6 @@ Public Class frmReports
     Dim dt As DataTable
     Dim ndr As DataRow
         Dim colind, rowind As Integer
-        Dim ExportDate As DateTime
     If lv.Count = 0 Then
       Cursor.Current = Cursors.Default
       MsgBox("There is no data to export", MsgBoxStyle.Information, "Nothing to export")
@@ -1574,7 +1529,6 @@ Public Class frmReports
     Cursor.Current = Cursors.WaitCursor
     Dim TotalDuration As Integer
     Dim OtherClients As Integer
-    Dim DefaultText() As Object = {"Client", "Project", "Task", "Job Description", "Date", "Duration", "Start", "End", "Pause"}
         Dim dr As System.Data.DataRowView
         Dim lv As DataView = ds.Tables("ReportView").DefaultView
     lv.RowFilter = ""
@@ -1584,7 +1538,6 @@ Public Class frmReports
     Dim dt As DataTable
     Dim ndr As DataRow
         Dim colind, rowind As Integer
-        Dim ExportDate As DateTime
     If lv.Count = 0 Then
       Cursor.Current = Cursors.Default
       MsgBox("There is no data to export", MsgBoxStyle.Information, "Nothing to export")
@@ -1661,7 +1614,6 @@ Public Class frmReports
     Dim ChargableReportHours As Integer = 0
     Dim ncheck As Integer
         Dim ChargableReportDate As DateTime
-    Dim EndDate As DateTime = dpEndDate.Value
     Dim selectstr As String = "starttime >= '" & BriveNorData.toSQLDate(CDate(dpStartDate.Value.ToShortDateString)) & "' and endtime < '" & BriveNorData.toSQLDate(DateAdd(DateInterval.Day, 1, dpEndDate.Value)) & "'"
     dv.Sort = "starttime"
     dv.RowFilter = selectstr
@@ -1717,7 +1669,6 @@ Public Class frmReports
         Dim ExportData As String
         Dim ChargableReportDate As DateTime
     Dim ChargableReportHours As Integer = 0
-    Dim EndDate As DateTime = dpEndDate.Value
     Dim selectstr As String = "starttime >= '" & BriveNorData.toSQLDate(CDate(dpStartDate.Value.ToShortDateString)) & "' and endtime < '" & BriveNorData.toSQLDate(DateAdd(DateInterval.Day, 1, dpEndDate.Value)) & "'"
     dv.Sort = "starttime"
     dv.RowFilter = selectstr
@@ -1783,7 +1734,6 @@ Public Class frmReports
         Dim ExportData As String
         Dim ChargableReportDate As DateTime
     Dim ChargableReportHours As Integer = 0
-    Dim EndDate As DateTime = dpEndDate.Value
     Dim selectstr As String = "starttime >= '" & BriveNorData.toSQLDate(CDate(dpStartDate.Value.ToShortDateString)) & "' and endtime < '" & BriveNorData.toSQLDate(DateAdd(DateInterval.Day, 1, dpEndDate.Value)) & "'"
     dv.Sort = "starttime"
     dv.RowFilter = selectstr
@@ -1883,14 +1833,11 @@ Public Class frmReports
     dv.Sort = "starttime"
     ' As in the other reports, the day windows start at midnight of the start date.
     Dim ChargableReportDate As Date = CDate(dpStartDate.Value.ToShortDateString)
-    Dim total, budget As Integer
-    budget = pd.BudgetHours * 60
     Do While ChargableReportDate < DateAdd(DateInterval.Day, 1, dpEndDate.Value)
       searchstr = "starttime >= '" & BriveNorData.toSQLDate(ChargableReportDate) & "' and endtime < '" & BriveNorData.toSQLDate(DateAdd(DateInterval.Day, 1, ChargableReportDate)) & "' and " & sFilter
       dv.RowFilter = searchstr
       For Each dr In dv
         hours = hours + dr("duration") - dr("rest")
-        total = total + dr("duration") - dr("rest")
       Next
       s.AddXY(hours / 60, DatePart(DateInterval.Day, ChargableReportDate))
       hours = 0
@@ -1918,7 +1865,7 @@ Public Class frmReports
     Dim mProjectID As Guid
     Dim dr As DataRowView
     Dim dv As DataView
-    Dim budget, total, hours, filterhours, alltotal As Integer
+    Dim total, hours, filterhours, alltotal As Integer
     ' Reached only after the project combo exists. The placeholder means no project is chosen, and
     ' nothing is written.
     If cmbProjects.Text = "<Select a project>" Then Exit Sub
@@ -1944,7 +1891,6 @@ Public Class frmReports
     dv = BriveNorData.DataManager.dsJobData.Tables("Jobs").DefaultView
     dv.Sort = "starttime"
     Dim ChargableReportDate As Date = CDate(dpStartDate.Value.ToShortDateString)
-    budget = pd.BudgetHours * 60
     Do While ChargableReportDate < DateAdd(DateInterval.Day, 1, dpEndDate.Value)
       searchstr = "starttime >= '" & BriveNorData.toSQLDate(ChargableReportDate) & "' and endtime < '" & BriveNorData.toSQLDate(DateAdd(DateInterval.Day, 1, ChargableReportDate)) & "' and " & FilterStr
       dv.RowFilter = searchstr
@@ -1989,7 +1935,7 @@ Public Class frmReports
     Dim mProjectID As Guid
     Dim dr As DataRowView
     Dim dv As DataView
-    Dim budget, total, hours, filterhours, alltotal As Integer
+    Dim total, hours, filterhours, alltotal As Integer
     If cmbProjects.Text = "<Select a project>" Then Exit Sub
     'Extract the client & project name
     Dim obj As String = cmbProjects.Text
@@ -2013,7 +1959,6 @@ Public Class frmReports
     dv = BriveNorData.DataManager.dsJobData.Tables("Jobs").DefaultView
     dv.Sort = "starttime"
     Dim ChargableReportDate As Date = CDate(dpStartDate.Value.ToShortDateString)
-    budget = pd.BudgetHours * 60
     Do While ChargableReportDate < DateAdd(DateInterval.Day, 1, dpEndDate.Value)
       searchstr = "starttime >= '" & BriveNorData.toSQLDate(ChargableReportDate) & "' and endtime < '" & BriveNorData.toSQLDate(DateAdd(DateInterval.Day, 1, ChargableReportDate)) & "' and " & FilterStr
       dv.RowFilter = searchstr

@@ -5,8 +5,6 @@ Imports BriveNor.BriveNorData
 ''' </summary>
 Public Class frmSummaries
 
-    Public Shared WithEvents DataMan As New DataManager
-
     Public Sub New()
         MyBase.New()
 
@@ -70,7 +68,6 @@ Public Class frmSummaries
     ''' Rebuilds the report table for the picked day from scratch and then redraws the list from it.
     ''' </summary>
     Private Sub BuildAgendaView()
-        Dim strSearch As String
         Dim strTemp As String
 
 
@@ -84,13 +81,7 @@ Public Class frmSummaries
         Dim aryFieldCodes() As Object = {"clientname", "projname", "taskname", "comment", "starttime", "duration-resttime", "starttime", "endtime", "resttime", "jobid"}
 
 
-        Dim abc As Integer
         Dim i As Integer
-
-        For i = 0 To UBound(aryFieldCodes)
-            strSearch = strSearch & aryFieldCodes(i) & ","
-        Next
-        strSearch = Mid(strSearch, 1, Len(strSearch) - 1)
 
         Dim drTemp As DataRow
         Dim JobList As Collection = New Collection
@@ -169,19 +160,19 @@ Public Class frmSummaries
                                     ' guard stops the task lookup repeating once the name is
                                     ' found.
                                     If tmptaskname = "" Then
-                                        dr = DataManager.dsProjects.Tables("tasks").Select("taskid='" & CStr(ajobid.ParentID.ToString) & "'")
+                                        dr = DataManager.dsProjects.Tables("tasks").Select("taskid='" & ajobid.ParentID.ToString & "'")
                                         If dr.Length = 1 Then
                                             strTemp = dr(0).Item("TaskID")
                                             TaskID = New Guid(strTemp)
                                             tmptaskname = dr(0).Item("taskname")
                                             strTemp = dr(0).Item("Projectid") '--This is in the Task
                                             ProjectID = New Guid(strTemp)
-                                            drt1 = DataManager.dsProjects.Tables("Projects").Select("projectID='" & CStr(ProjectID.ToString) & "'")
+                                            drt1 = DataManager.dsProjects.Tables("Projects").Select("projectID='" & ProjectID.ToString & "'")
                                             If drt1.Length = 1 Then
                                                 tmpprojname = drt1(0).Item("ProjectName")
                                                 strTemp = drt1(0).Item("ClientID") '--This is in the project
                                                 ClientID = New Guid(strTemp)
-                                                drt1 = DataManager.dsProjects.Tables("Clients").Select("ClientID='" & CStr(ClientID.ToString) & "'")
+                                                drt1 = DataManager.dsProjects.Tables("Clients").Select("ClientID='" & ClientID.ToString & "'")
                                                 If drt1.Length = 1 Then
                                                     tmpclientname = drt1(0).Item("ClientName")
                                                 End If
@@ -190,20 +181,20 @@ Public Class frmSummaries
                                     End If
                                 End If
                                 If ajobid.ParentType = ObjectType.Project Then
-                                    drt1 = DataManager.dsProjects.Tables("Projects").Select("projectid='" & CStr(ajobid.ParentID.ToString) & "'")
+                                    drt1 = DataManager.dsProjects.Tables("Projects").Select("projectid='" & ajobid.ParentID.ToString & "'")
                                     ProjectID = ajobid.ParentID
                                     If drt1.Length = 1 Then
                                         tmpprojname = drt1(0).Item("ProjectName")
                                         strTemp = drt1(0).Item("ClientID") '--This is in the project
                                         ClientID = New Guid(strTemp)
-                                        drt1 = DataManager.dsProjects.Tables("Clients").Select("ClientID='" & CStr(ClientID.ToString) & "'")
+                                        drt1 = DataManager.dsProjects.Tables("Clients").Select("ClientID='" & ClientID.ToString & "'")
                                         If drt1.Length = 1 Then
                                             tmpclientname = drt1(0).Item("ClientName")
                                         End If
                                     End If
                                 End If
                                 If ajobid.ParentType = ObjectType.Client Then
-                                    drt1 = DataManager.dsProjects.Tables("Clients").Select("ClientID='" & CStr(ajobid.ParentID.ToString) & "'")
+                                    drt1 = DataManager.dsProjects.Tables("Clients").Select("ClientID='" & ajobid.ParentID.ToString & "'")
                                     ClientID = ajobid.ParentID
                                     If drt1.Length = 1 Then
                                         tmpclientname = drt1(0).Item("ClientName")
@@ -233,7 +224,6 @@ Public Class frmSummaries
                                 ' The net value is stored unformatted, for example Duration 90 and
                                 ' Rest 15 give 75, so BuildJobList can add it up before formatting
                                 ' it.
-                                abc = abc + ajobid.Duration - ajobid.Rest
                                 strAddData = ajobid.Duration - ajobid.Rest
                             Case "endtime"
                                 strAddData = FormatDateTime(ajobid.EndTime, DateFormat.ShortTime)
@@ -254,10 +244,6 @@ Public Class frmSummaries
                 ' toggle to DESC.
                 dtDailySummary.DefaultView.Sort = "Date"
                 BuildJobList(dtDailySummary.DefaultView)
-                Dim tfReportTotal As TimeFormat
-                If abc > 0 Then
-                    tfReportTotal = FormatDuration(abc)
-                End If
             End With
             Cursor.Current = Cursors.Default
         End If
